@@ -1,0 +1,226 @@
+' Stand-in of the host: the global properties that the parts call (Tables, Vars, Forms …).
+Imports System.IO
+Imports System.Windows.Forms
+
+Namespace Foxtable
+
+    Public Module GlobalProperties
+
+        Public Property ProjectPath As String = ""
+        Public Property Vars As New VarsCollection
+        Public Property FileSys As New FileSystem
+        Public Property Forms As New FormsCollection
+        Public Property Tables As New TablesCollection
+        Public Property DataTables As New DataTablesCollection
+        Public Property Functions As New FunctionsCollection
+        Public Property Connections As New ConnectionsCollection
+
+        ''' <summary>Starts a project afresh: its path ends with a separator, as the code appends to it.</summary>
+        Friend Sub Reset(ByVal path As String)
+            ProjectPath = path
+            Vars = New VarsCollection
+            Forms = New FormsCollection
+            Tables = New TablesCollection
+            DataTables = New DataTablesCollection
+            Functions = New FunctionsCollection
+            Connections = New ConnectionsCollection
+        End Sub
+
+        ''' <summary>The host shows no splash form here: nothing to close.</summary>
+        Public Sub CloseSplashForm()
+        End Sub
+
+        ''' <summary>The host's connection dialog: what the user typed, "" on cancel.</summary>
+        Public Function EditConnectionString(ByVal current As String) As String
+            Using f As New Form(), t As New TextBox(), ok As New Button(), cancel As New Button()
+                f.Text = "连接字符串"
+                f.Width = 480
+                f.Height = 130
+                t.Name = "ConnectionString"
+                t.Text = current
+                t.SetBounds(10, 10, 440, 24)
+                ok.Text = "确定"
+                ok.DialogResult = DialogResult.OK
+                ok.SetBounds(280, 50, 80, 26)
+                cancel.Text = "取消"
+                cancel.DialogResult = DialogResult.Cancel
+                cancel.SetBounds(370, 50, 80, 26)
+                f.Controls.AddRange(New Control() {t, ok, cancel})
+                f.AcceptButton = ok
+                f.CancelButton = cancel
+                f.StartPosition = FormStartPosition.CenterScreen
+                If f.ShowDialog() <> DialogResult.OK Then Return ""
+                Return t.Text.Trim()
+            End Using
+        End Function
+
+    End Module
+
+    ''' <summary>The project's variables: declared with Add, read and written by name.</summary>
+    Public Class VarsCollection
+        Private ReadOnly values As New Dictionary(Of String, Object)(StringComparer.OrdinalIgnoreCase)
+
+        Public Sub Add(ByVal name As String, ByVal type As Type)
+            values(name) = If(type.IsValueType, Activator.CreateInstance(type), Nothing)
+        End Sub
+
+        Public Function Contains(ByVal name As String) As Boolean
+            Return values.ContainsKey(name)
+        End Function
+
+        Default Public Property Item(ByVal name As String) As Object
+            Get
+                Return Var(name)
+            End Get
+            Set(ByVal value As Object)
+                Var(name) = value
+            End Set
+        End Property
+
+        Public Property Var(ByVal name As String) As Object
+            Get
+                If Not values.ContainsKey(name) Then Throw New ArgumentException("变量 " & name & " 不存在")
+                Return values(name)
+            End Get
+            Set(ByVal value As Object)
+                If Not values.ContainsKey(name) Then Throw New ArgumentException("变量 " & name & " 不存在")
+                values(name) = value
+            End Set
+        End Property
+
+        Public ReadOnly Property Count As Integer
+            Get
+                Return values.Count
+            End Get
+        End Property
+    End Class
+
+    ''' <summary>File helpers; Windows paths of the code are mapped to this system's separator.</summary>
+    Public Class FileSystem
+        Public Shared Function Map(ByVal p As String) As String
+            If p Is Nothing Then Return p
+            If Path.DirectorySeparatorChar = "/"c Then p = p.Replace("\"c, "/"c)
+            Return p
+        End Function
+
+        Public Function ReadAllText(ByVal file As String) As String
+            Return System.IO.File.ReadAllText(Map(file))
+        End Function
+
+        Public Function ReadAllText(ByVal file As String, ByVal encoding As System.Text.Encoding) As String
+            Return System.IO.File.ReadAllText(Map(file), encoding)
+        End Function
+
+        Public Sub WriteAllText(ByVal file As String, ByVal text As String, ByVal append As Boolean)
+            If append Then
+                System.IO.File.AppendAllText(Map(file), text)
+            Else
+                System.IO.File.WriteAllText(Map(file), text)
+            End If
+        End Sub
+
+        Public Sub WriteAllText(ByVal file As String, ByVal text As String, ByVal append As Boolean, ByVal encoding As System.Text.Encoding)
+            If append Then
+                System.IO.File.AppendAllText(Map(file), text, encoding)
+            Else
+                System.IO.File.WriteAllText(Map(file), text, encoding)
+            End If
+        End Sub
+
+        Public Function FileExists(ByVal file As String) As Boolean
+            Return System.IO.File.Exists(Map(file))
+        End Function
+
+        Public Sub DeleteFile(ByVal file As String)
+            System.IO.File.Delete(Map(file))
+        End Sub
+
+        Public Function DirectoryExists(ByVal dir As String) As Boolean
+            Return Directory.Exists(Map(dir))
+        End Function
+
+        Public Sub CreateDirectory(ByVal dir As String)
+            Directory.CreateDirectory(Map(dir))
+        End Sub
+
+        Public Sub CopyFile(ByVal source As String, ByVal target As String, Optional ByVal overwrite As Boolean = False)
+            System.IO.File.Copy(Map(source), Map(target), overwrite)
+        End Sub
+
+        Public Function GetParentPath(ByVal p As String) As String
+            Return Path.GetDirectoryName(Map(p).TrimEnd(Path.DirectorySeparatorChar))
+        End Function
+    End Class
+
+    ''' <summary>The host's own reversible text cipher: a keyed stream over UTF-8, written as Base64.</summary>
+    Public Class EncryptFunction
+        Private Shared Function Stream(ByVal length As Integer, ByVal key1 As String, ByVal key2 As String) As Byte()
+            Dim result(length - 1) As Byte
+            Using sha As System.Security.Cryptography.SHA256 = System.Security.Cryptography.SHA256.Create()
+                Dim block As Integer = 0
+                Dim pos As Integer = 0
+                While pos < length
+                    Dim h() As Byte = sha.ComputeHash(System.Text.Encoding.UTF8.GetBytes(key1 & ChrW(0) & key2 & ChrW(0) & block))
+                    For Each b As Byte In h
+                        If pos >= length Then Exit For
+                        result(pos) = b
+                        pos += 1
+                    Next
+                    block += 1
+                End While
+            End Using
+            Return result
+        End Function
+
+        Public Shared Function EncryptText(ByVal text As String, ByVal key1 As String, ByVal key2 As String) As String
+            Dim data() As Byte = System.Text.Encoding.UTF8.GetBytes(If(text, ""))
+            Dim k() As Byte = Stream(data.Length, key1, key2)
+            For i As Integer = 0 To data.Length - 1
+                data(i) = data(i) Xor k(i)
+            Next
+            Return Convert.ToBase64String(data)
+        End Function
+
+        ''' <summary>The plain text, or "" where the text is no cipher of these keys' form.</summary>
+        Public Shared Function DecryptText(ByVal text As String, ByVal key1 As String, ByVal key2 As String) As String
+            Dim data() As Byte
+            Try
+                data = Convert.FromBase64String(If(text, "").Trim())
+            Catch ex As FormatException
+                Return ""
+            End Try
+            Dim k() As Byte = Stream(data.Length, key1, key2)
+            For i As Integer = 0 To data.Length - 1
+                data(i) = data(i) Xor k(i)
+            Next
+            Return System.Text.Encoding.UTF8.GetString(data)
+        End Function
+    End Class
+
+    ''' <summary>The host's configuration items; the code only clears them.</summary>
+    Public Class ProjectConfig
+        Public Shared ReadOnly Items As New Dictionary(Of String, String)
+        Public Shared Sub ClearConfigItem()
+            Items.Clear()
+        End Sub
+    End Class
+
+    Public Class BeforeOpenProjectEventArgs
+        Inherits EventArgs
+        Public Property File As String
+        Public Property Cancel As Boolean
+    End Class
+
+    Public Class BeforeCloseProjectEventArgs
+        Inherits EventArgs
+        Public Property Cancel As Boolean
+    End Class
+
+    Public Class BeforeConnectOuterDataSourceEventArgs
+        Inherits EventArgs
+        Public Property Name As String
+        Public Property ProjectPath As String
+        Public Property ConnectionString As String = ""
+    End Class
+
+End Namespace

@@ -1,0 +1,44 @@
+' Test helper: answers the message boxes and dialogs that the code shows, in the order queued,
+' and keeps the text of each one it answered.
+Imports System.Reflection
+Imports System.Windows.Forms
+
+Public Class Dialogs
+    ''' <summary>Answers to give: a button's text ("Yes", "No", "OK", "确定" …), or "=text" to type into the dialog's text box and press OK.</summary>
+    Public Shared ReadOnly Answers As New Queue(Of String)
+    ''' <summary>The texts of the dialogs answered ("caption|message").</summary>
+    Public Shared ReadOnly Seen As New List(Of String)
+    Private Shared installed As Boolean
+
+    Public Shared Sub Reset(ByVal ParamArray answersToGive() As String)
+        If Not installed Then
+            AddHandler Application.Idle, AddressOf OnIdle
+            installed = True
+        End If
+        Answers.Clear()
+        Seen.Clear()
+        For Each a In answersToGive
+            Answers.Enqueue(a)
+        Next
+    End Sub
+
+    Private Shared Sub OnIdle(ByVal sender As Object, ByVal e As EventArgs)
+        For Each f As Form In Application.OpenForms.Cast(Of Form)().ToList()
+            If Not f.Modal OrElse Not f.Visible Then Continue For
+            Dim msg As FieldInfo = f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
+            Seen.Add(f.Text & "|" & If(msg Is Nothing, "", CStr(msg.GetValue(f))))
+            Dim answer As String = If(Answers.Count > 0, Answers.Dequeue(), "")
+            If answer.StartsWith("=") Then
+                Controls(f).OfType(Of TextBox)().First().Text = answer.Substring(1)
+                answer = "确定"
+            End If
+            Dim b As Button = Controls(f).OfType(Of Button)().FirstOrDefault(Function(x) x.Text.Replace("&", "") = answer)
+            If b Is Nothing Then b = Controls(f).OfType(Of Button)().First()
+            b.PerformClick()
+        Next
+    End Sub
+
+    Private Shared Function Controls(ByVal c As Control) As IEnumerable(Of Control)
+        Return c.Controls.Cast(Of Control)().SelectMany(Function(x) {x}.Concat(Controls(x)))
+    End Function
+End Class
