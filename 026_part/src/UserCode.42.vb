@@ -135,8 +135,4 @@ Partial Module UserCode
 #End Region
 #End Region
 
-    Private Function SqlText(ByVal value As Object) As String
-        Return CStr(value & "").Replace("'", "''")
-    End Function
-
 End Module

@@ -16,7 +16,14 @@ Namespace Foxtable
             Me.ConnectionString = connectionString
         End Sub
 
-        ''' <summary>The SQLite file a "Data Source=…" string names, relative to the project folder.</summary>
+        ''' <summary>A Jet connection string to an .xls workbook.</summary>
+        Public ReadOnly Property IsJet As Boolean
+            Get
+                Return If(ConnectionString, "").IndexOf("Microsoft.Jet", StringComparison.OrdinalIgnoreCase) >= 0 OrElse If(ConnectionString, "").IndexOf("Microsoft.ACE", StringComparison.OrdinalIgnoreCase) >= 0
+            End Get
+        End Property
+
+        ''' <summary>The file a "Data Source=…" string names, relative to the project folder.</summary>
         Public Function DataFile() As String
             For Each part As String In If(ConnectionString, "").Split(";"c)
                 Dim kv() As String = part.Split(New Char() {"="c}, 2)
@@ -35,6 +42,8 @@ Namespace Foxtable
             Dim isNew As Boolean = Not System.IO.File.Exists(file)
             db = New SqliteConnection("Data Source=" & file & ";Version=3")
             db.Open()
+            SqliteFunction.RegisterFunction(GetType(DatePartFunction))
+            SqliteFunction.RegisterFunction(GetType(ConvertFunction))
             Dim schema As String = Path.Combine(FileSystem.Map(ProjectPath), Name & ".sql")
             If isNew AndAlso System.IO.File.Exists(schema) Then
                 Using cmd As New SqliteCommand(System.IO.File.ReadAllText(schema), db)

@@ -20,7 +20,20 @@ Namespace Foxtable
                     dt.Base.Rows.Add(dt.Base.NewRow())
                 Next
                 dt.Base.AcceptChanges()
+                Dim src() As String = ini.Value(name, "Source").Split(":"c)
+                If src.Length = 2 Then
+                    dt.SourceName = src(0)
+                    dt.SourceTable = src(1)
+                    dt.LoadFilter = ini.Value(name, "LoadFilter")
+                End If
                 DataTables.Add(dt)
+            Next
+        End Sub
+
+        ''' <summary>Loads the tables kept in an outer data source, once the sources are connected.</summary>
+        Friend Shared Sub LoadOuterTables()
+            For Each dt As DataTable In DataTables
+                If dt.SourceName <> "" Then dt.Load()
             Next
         End Sub
     End Class
@@ -33,6 +46,20 @@ Namespace Foxtable
         Public ReadOnly Property DataCols As DataColCollection
         Private ReadOnly wrappers As New Dictionary(Of System.Data.DataRow, DataRow)
         Public Property Table As Table
+        ''' <summary>For a table kept in an outer data source: the source, its table, and which rows are loaded.</summary>
+        Public Property SourceName As String = ""
+        Public Property SourceTable As String = ""
+        Public Property LoadFilter As String = ""
+        Public Property LoadTop As Integer
+        Public Property LoadOrder As String = ""
+
+        ''' <summary>Loads the rows of the outer table that LoadFilter (and LoadTop) select.</summary>
+        Public Sub Load(Optional ByVal async As Boolean = False)
+            If SourceName = "" Then Return
+            Dim sql As String = "select " & If(LoadTop > 0, "top " & LoadTop & " ", "") & "* from [" & SourceTable & "]" &
+                If(LoadFilter <> "", " where " & LoadFilter, "") & If(LoadOrder <> "", " order by " & LoadOrder, "")
+            Fill(SqlLayer.Query(SourceName, sql))
+        End Sub
 
         Public Sub New(ByVal name As String, Optional ByVal part As String = "")
             Me.Name = name
@@ -43,6 +70,39 @@ Namespace Foxtable
             AddHandler Base.RowChanged, AddressOf OnRowChanged
             AddHandler Base.RowDeleted, AddressOf OnRowDeleted
         End Sub
+
+        ''' <summary>A data table holding the columns and rows of a query result.</summary>
+        Public Shared Function FromBase(ByVal name As String, ByVal t As System.Data.DataTable) As DataTable
+            Dim dt As New DataTable(name)
+            dt.Fill(t)
+            Return dt
+        End Function
+
+        ''' <summary>Replaces the columns and rows by those of a query result.</summary>
+        Public Sub Fill(ByVal t As System.Data.DataTable)
+            Base.Rows.Clear()
+            Base.Columns.Clear()
+            DataCols.Clear()
+            wrappers.Clear()
+            For Each c As System.Data.DataColumn In t.Columns
+                DataCols.Add(c.ColumnName, If(c.DataType Is GetType(Long), GetType(Integer), c.DataType))
+            Next
+            For Each r As System.Data.DataRow In t.Rows
+                Base.Rows.Add(r.ItemArray.Select(Function(v) If(TypeOf v Is Long, CObj(CInt(v)), v)).ToArray())
+            Next
+            Base.AcceptChanges()
+            If Table IsNot Nothing Then Table.Reset()
+        End Sub
+
+        ''' <summary>The distinct values of a column, "a|b|c", in order.</summary>
+        Public Function GetComboListString(ByVal col As String, Optional ByVal filter As String = "", Optional ByVal sort As String = "") As String
+            Dim values As New List(Of String)
+            For Each r In Base.Select(If(filter, ""), If(sort = "", col, sort))
+                Dim v As String = If(r(col) Is DBNull.Value, "", CStr(r(col)))
+                If v <> "" AndAlso Not values.Contains(v) Then values.Add(v)
+            Next
+            Return String.Join("|", values)
+        End Function
 
         ''' <summary>Raises an event of this table in its part.</summary>
         Public Function RaiseEvent_(ByVal method As String, ByVal e As Object) As Boolean
@@ -92,8 +152,9 @@ Namespace Foxtable
             Return (From r In Base.Select(If(filter, ""), If(sort, "")) Select Wrap(r)).ToList()
         End Function
 
-        Public Function Find(ByVal filter As String, Optional ByVal sort As String = "") As DataRow
-            Return [Select](filter, sort).FirstOrDefault()
+        ''' <summary>The row at a position (0 the first) among those the filter finds.</summary>
+        Public Function Find(ByVal filter As String, Optional ByVal sort As String = "", Optional ByVal index As Integer = 0) As DataRow
+            Return [Select](filter, sort).Skip(index).FirstOrDefault()
         End Function
 
         Public Function Compute(ByVal expression As String, Optional ByVal filter As String = "") As Object
@@ -112,9 +173,32 @@ Namespace Foxtable
             Next
         End Sub
 
-        ''' <summary>Commits the changes (the host's own tables live in the project).</summary>
+        ''' <summary>Commits the changes; a table kept in an outer data source writes them there, by its key _Identify.</summary>
         Public Sub Save()
+            If SourceName <> "" Then
+                For Each r As System.Data.DataRow In Base.Rows.Cast(Of System.Data.DataRow)().ToList()
+                    SaveRow(r)
+                Next
+            End If
             Base.AcceptChanges()
+        End Sub
+
+        Friend Sub SaveRow(ByVal r As System.Data.DataRow)
+            If SourceName = "" Then Return
+            Dim cols = Base.Columns.Cast(Of System.Data.DataColumn)().Where(Function(c) c.ColumnName <> "_Identify" AndAlso c.Expression = "").ToList()
+            Select Case r.RowState
+                Case System.Data.DataRowState.Added
+                    SqlLayer.Execute(SourceName, "INSERT INTO [" & SourceTable & "] (" & String.Join(",", cols.Select(Function(c) "[" & c.ColumnName & "]")) & ") VALUES (" &
+                        String.Join(",", cols.Select(Function(c, i) "@p" & i)) & ")", cols.Select(Function(c) r(c)).Select(Function(v) If(v Is DBNull.Value, Nothing, v)).ToArray())
+                    If Base.Columns.Contains("_Identify") Then r("_Identify") = CInt(SqlLayer.Query(SourceName, "select last_insert_rowid()").Rows(0)(0))
+                Case System.Data.DataRowState.Modified
+                    Dim values = cols.Select(Function(c) If(r(c) Is DBNull.Value, Nothing, r(c))).ToList()
+                    values.Add(r("_Identify"))
+                    SqlLayer.Execute(SourceName, "UPDATE [" & SourceTable & "] SET " & String.Join(",", cols.Select(Function(c, i) "[" & c.ColumnName & "]=@p" & i)) &
+                        " WHERE _Identify=@p" & cols.Count, values.ToArray())
+                Case System.Data.DataRowState.Deleted
+                    SqlLayer.Execute(SourceName, "DELETE FROM [" & SourceTable & "] WHERE _Identify=@p0", r("_Identify", System.Data.DataRowVersion.Original))
+            End Select
         End Sub
     End Class
 
@@ -138,6 +222,11 @@ Namespace Foxtable
                 Base.Caption = value
             End Set
         End Property
+        Public ReadOnly Property DataType As Type
+            Get
+                Return Base.DataType
+            End Get
+        End Property
         Public ReadOnly Property IsNumeric As Boolean
             Get
                 Return Array.IndexOf(New Type() {GetType(Integer), GetType(Long), GetType(Double), GetType(Decimal), GetType(Single), GetType(Short)}, Base.DataType) >= 0
@@ -158,7 +247,55 @@ Namespace Foxtable
                 Return Base.DataType Is GetType(Boolean)
             End Get
         End Property
+        ''' <summary>How the host extends the column (cached values, pictures); held only.</summary>
+        Public Property ExtendType As ExtendTypeEnum
+        Public Property DateTimeFormat As DateTimeFormatEnum
+        ''' <summary>For a picture column: whether its files are on an FTP site, the site, or the local folder.</summary>
+        Public Property Remote As Boolean
+        Public ReadOnly Property FTPClient As New FTPClient
+        Public Property DefaultFolder As String
+        ''' <summary>The display format of a numeric column ("0.00", "0.00%").</summary>
+        Public Property Format As String
+        Public Sub SetFormat(ByVal f As String)
+            Format = f
+        End Sub
+        Public Property Expression As String
+            Get
+                Return Base.Expression
+            End Get
+            Set(ByVal value As String)
+                Base.Expression = value
+            End Set
+        End Property
+        ''' <summary>The longest text the column takes (its MaxLength, or 255 where it sets none).</summary>
+        Public ReadOnly Property MaxLength As Integer
+            Get
+                Return If(Base.MaxLength > 0, Base.MaxLength, 255)
+            End Get
+        End Property
+        ''' <summary>Raises DataColChanged for a row as if its value had just been set.</summary>
+        Public Sub RaiseDataColChanged(ByVal r As DataRow)
+            DataTable.RaiseEvent_("DataColChanged", New DataColEventArgs(DataTable, r, Me, r(Name)))
+        End Sub
     End Class
+
+    Public Enum AggregateEnum
+        Count
+        Sum
+        Average
+        Max
+        Min
+        Std
+        StdPop
+        Var
+        VarPop
+    End Enum
+
+    Public Enum ExtendTypeEnum
+        无
+        数据缓存
+        Img
+    End Enum
 
     Public Class DataColCollection
         Implements IEnumerable(Of DataCol)
@@ -170,6 +307,9 @@ Namespace Foxtable
         Public Sub Add(ByVal name As String, ByVal type As Type)
             table.Base.Columns.Add(name, type)
             cols.Add(New DataCol(table, name))
+        End Sub
+        Friend Sub Clear()
+            cols.Clear()
         End Sub
         Default Public ReadOnly Property Item(ByVal name As String) As DataCol
             Get
@@ -237,12 +377,17 @@ Namespace Foxtable
             Return Base.IsNull(col)
         End Function
 
+        ''' <summary>A locked row refuses edits in the grid.</summary>
+        Public Property Locked As Boolean
+
         Public Sub Delete()
             Base.Delete()
         End Sub
 
         Public Sub Save()
-            If Base.RowState <> System.Data.DataRowState.Detached Then Base.AcceptChanges()
+            If Base.RowState = System.Data.DataRowState.Detached Then Return
+            DataTable.SaveRow(Base)
+            Base.AcceptChanges()
         End Sub
     End Class
 
@@ -279,133 +424,6 @@ Namespace Foxtable
         End Function
         Private Function GetEnumerator1() As IEnumerator Implements IEnumerable.GetEnumerator
             Return items.GetEnumerator()
-        End Function
-    End Class
-
-    ''' <summary>The grid view of a data table: its rows in the order and filter of a DataView.</summary>
-    Public Class Table
-        Public ReadOnly Property DataTable As DataTable
-        Public ReadOnly View As System.Data.DataView
-        Private _position As Integer
-
-        Public Sub New(ByVal dt As DataTable)
-            DataTable = dt
-            View = New System.Data.DataView(dt.Base)
-        End Sub
-
-        Public ReadOnly Property Name As String
-            Get
-                Return DataTable.Name
-            End Get
-        End Property
-
-        Public ReadOnly Property Rows As List(Of Row)
-            Get
-                Dim l As New List(Of Row)
-                For i As Integer = 0 To View.Count - 1
-                    l.Add(New Row(Me, DataTable.Wrap(View(i).Row), i))
-                Next
-                Return l
-            End Get
-        End Property
-
-        Public ReadOnly Property Count As Integer
-            Get
-                Return View.Count
-            End Get
-        End Property
-
-        Public Property Filter As String
-            Get
-                Return View.RowFilter
-            End Get
-            Set(ByVal value As String)
-                View.RowFilter = value
-            End Set
-        End Property
-
-        Public Property Sort As String
-            Get
-                Return View.Sort
-            End Get
-            Set(ByVal value As String)
-                View.Sort = value
-            End Set
-        End Property
-
-        Public Property Position As Integer
-            Get
-                Return If(_position < View.Count, _position, View.Count - 1)
-            End Get
-            Set(ByVal value As Integer)
-                _position = value
-            End Set
-        End Property
-
-        Public ReadOnly Property Current As Row
-            Get
-                Dim p As Integer = Position
-                If p < 0 Then Return Nothing
-                Return New Row(Me, DataTable.Wrap(View(p).Row), p)
-            End Get
-        End Property
-
-        ''' <summary>A cell of a visible row; the third argument, kept for the code's calls, changes nothing here.</summary>
-        Default Public Property Item(ByVal index As Integer, ByVal col As String, Optional ByVal original As Boolean = False) As Object
-            Get
-                Return Rows(index)(col)
-            End Get
-            Set(ByVal value As Object)
-                Rows(index)(col) = value
-            End Set
-        End Property
-
-        Public Function AddNew() As Row
-            Dim r As DataRow = DataTable.AddNew()
-            If r Is Nothing Then Return Nothing
-            For i As Integer = 0 To View.Count - 1
-                If View(i).Row Is r.Base Then _position = i
-            Next
-            Return Current
-        End Function
-    End Class
-
-    Public Class Row
-        Public ReadOnly Property Table As Table
-        Public ReadOnly Property DataRow As DataRow
-        Public ReadOnly Property Index As Integer
-        Public Sub New(ByVal t As Table, ByVal r As DataRow, ByVal index As Integer)
-            Table = t
-            DataRow = r
-            Me.Index = index
-        End Sub
-        Default Public Property Item(ByVal col As String) As Object
-            Get
-                Return DataRow(col)
-            End Get
-            Set(ByVal value As Object)
-                DataRow(col) = value
-            End Set
-        End Property
-        Public Function IsNull(ByVal col As String) As Boolean
-            Return DataRow.IsNull(col)
-        End Function
-        Public Sub Delete()
-            DataRow.Delete()
-        End Sub
-        Public Sub Save()
-            DataRow.Save()
-        End Sub
-    End Class
-
-    Public Class TablesCollection
-        Default Public ReadOnly Property Item(ByVal name As String) As Table
-            Get
-                Return DataTables(name).Table
-            End Get
-        End Property
-        Public Function Contains(ByVal name As String) As Boolean
-            Return DataTables.Contains(name)
         End Function
     End Class
 

@@ -14,6 +14,12 @@ Namespace Foxtable
         Public Property DataTables As New DataTablesCollection
         Public Property Functions As New FunctionsCollection
         Public Property Connections As New ConnectionsCollection
+        Public Property RibbonTabs As New RibbonMenu.ItemCollection
+        Public Property ContextMenus As New RibbonMenu.ItemCollection
+        ''' <summary>The table shown in the main window.</summary>
+        Public Property MainTable As Table
+        ''' <summary>The table that has the focus: the main table unless a form's grid has it.</summary>
+        Public Property CurrentTable As Table
 
         ''' <summary>Starts a project afresh: its path ends with a separator, as the code appends to it.</summary>
         Friend Sub Reset(ByVal path As String)
@@ -24,7 +30,30 @@ Namespace Foxtable
             DataTables = New DataTablesCollection
             Functions = New FunctionsCollection
             Connections = New ConnectionsCollection
+            RibbonTabs = New RibbonMenu.ItemCollection
+            ContextMenus = New RibbonMenu.ItemCollection
+            MainTable = Nothing
+            CurrentTable = Nothing
         End Sub
+
+        ''' <summary>Whether another program holds the file open (it cannot be opened for writing).</summary>
+        Public Function FileIsOpened(ByVal file As String) As Boolean
+            If Not System.IO.File.Exists(FileSystem.Map(file)) Then Return False
+            Try
+                Using fs As New FileStream(FileSystem.Map(file), FileMode.Open, FileAccess.ReadWrite, FileShare.None)
+                End Using
+                Return False
+            Catch ex As IOException
+                Return True
+            End Try
+        End Function
+
+        ''' <summary>The tables of a data source: the sheets ("Sheet1$") of a workbook, the tables of a database.</summary>
+        Public Function GetTableNamesFromConnection(ByVal name As String) As List(Of String)
+            Dim c As Connection = Connections(name)
+            If c.IsJet Then Return Workbook.ReadSheets(c.DataFile()).Select(Function(t) t.TableName).ToList()
+            Return SqlLayer.Query(name, "select name from sqlite_master where type='table' order by name").Rows.Cast(Of System.Data.DataRow)().Select(Function(r) CStr(r(0))).ToList()
+        End Function
 
         ''' <summary>The host shows no splash form here: nothing to close.</summary>
         Public Sub CloseSplashForm()
@@ -131,7 +160,7 @@ Namespace Foxtable
             Return System.IO.File.Exists(Map(file))
         End Function
 
-        Public Sub DeleteFile(ByVal file As String)
+        Public Sub DeleteFile(ByVal file As String, Optional ByVal ui As Microsoft.VisualBasic.FileIO.UIOption = 0, Optional ByVal recycle As Microsoft.VisualBasic.FileIO.RecycleOption = 0)
             System.IO.File.Delete(Map(file))
         End Sub
 
@@ -197,11 +226,17 @@ Namespace Foxtable
         End Function
     End Class
 
-    ''' <summary>The host's configuration items; the code only clears them.</summary>
+    ''' <summary>The host's configuration items: values kept by name for the session.</summary>
     Public Class ProjectConfig
-        Public Shared ReadOnly Items As New Dictionary(Of String, String)
+        Public Shared ReadOnly Items As New Dictionary(Of String, Object)(StringComparer.OrdinalIgnoreCase)
         Public Shared Sub ClearConfigItem()
             Items.Clear()
+        End Sub
+        Public Shared Function GetConfigValue(ByVal name As String, ByVal defaultValue As Object) As Object
+            Return If(Items.ContainsKey(name), Items(name), defaultValue)
+        End Function
+        Public Shared Sub SaveConfigValue(ByVal name As String, ByVal value As Object)
+            Items(name) = value
         End Sub
     End Class
 

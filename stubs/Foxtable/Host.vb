@@ -34,11 +34,13 @@ Namespace Foxtable
             Raise("ProjectEvents", "BeforeOpenProject", e)
             If e.Cancel Then Return False
             DataModel.LoadProjectTables()
+            RibbonMenu.RibbonLoader.Load(Path.Combine(folder, "Ribbon.txt"), GlobalProperties.RibbonTabs, GlobalProperties.ContextMenus)
             For Each name As String In Settings.List("Project", "OuterDataSources")
                 Dim c As New BeforeConnectOuterDataSourceEventArgs With {.Name = name, .ProjectPath = GlobalProperties.ProjectPath}
                 Raise("ProjectEvents", "BeforeConnectOuterDataSource", c)
                 GlobalProperties.Connections.Add(name, c.ConnectionString)
             Next
+            DataModel.LoadOuterTables()
             Raise("ProjectEvents", "Initialize")
             IsOpen = True
             Raise("ProjectEvents", "AfterOpenProject")

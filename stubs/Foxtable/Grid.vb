@@ -1,0 +1,484 @@
+' Stand-in of the host: the grid view of a data table (Table/Row/Col): its rows in the order and
+' filter of a DataView, the current cell, checked rows and column settings.
+Namespace Foxtable
+
+    Public Class Table
+        Public ReadOnly Property DataTable As DataTable
+        Public ReadOnly View As System.Data.DataView
+        Public ReadOnly Property Cols As ColCollection
+        Private _position As Integer
+        Friend ReadOnly CheckedRows As New HashSet(Of System.Data.DataRow)
+        ''' <summary>The column of the current cell.</summary>
+        Public Property ColSel As Integer
+        Public Property RowSel As Integer
+        Public Property ShowCheckBox As Boolean
+        Public Property ListMode As Boolean
+        Public Property AllowEdit As Boolean = True
+        Public Property ApplyFilter As Boolean = True
+        Public Property ApplySort As Boolean = True
+        Public ReadOnly Property PrintInfo As New PrintInfo
+        Public Property TreeVisible As Boolean
+        ''' <summary>The selected range: rows TopRow..BottomRow, columns LeftCol..RightCol (the current cell when nothing more is selected).</summary>
+        Public Property TopRow As Integer
+            Get
+                Return If(_top < 0, Position, _top)
+            End Get
+            Set(ByVal v As Integer)
+                _top = v
+            End Set
+        End Property
+        Public Property BottomRow As Integer
+            Get
+                Return If(_bottom < 0, Position, _bottom)
+            End Get
+            Set(ByVal v As Integer)
+                _bottom = v
+            End Set
+        End Property
+        Public Property LeftCol As Integer
+            Get
+                Return If(_left < 0, ColSel, _left)
+            End Get
+            Set(ByVal v As Integer)
+                _left = v
+            End Set
+        End Property
+        Public Property RightCol As Integer
+            Get
+                Return If(_right < 0, ColSel, _right)
+            End Get
+            Set(ByVal v As Integer)
+                _right = v
+            End Set
+        End Property
+        Private _top, _bottom, _left, _right As Integer
+        ''' <summary>The name of the view last opened.</summary>
+        Public Property ViewName As String
+
+        ''' <summary>The current cell's value as text.</summary>
+        Public ReadOnly Property Text As String
+            Get
+                Dim v As Object = If(Position < 0, Nothing, Value)
+                Return If(v Is Nothing, "", CStr(v))
+            End Get
+        End Property
+
+        ''' <summary>Counts, sums … the numeric cells of a range.</summary>
+        Public Function Aggregate(ByVal kind As AggregateEnum, ByVal top As Integer, ByVal left As Integer, ByVal bottom As Integer, ByVal right As Integer) As Double
+            Dim values As New List(Of Double)
+            Dim rs = Rows
+            For r As Integer = top To bottom
+                For c As Integer = left To right
+                    Dim v As Object = rs(r)(Cols(c).Name)
+                    If v IsNot Nothing AndAlso IsNumeric(v) Then values.Add(CDbl(v))
+                Next
+            Next
+            If values.Count = 0 Then Return 0
+            Dim mean As Double = values.Average()
+            Dim sq As Double = values.Sum(Function(x) (x - mean) ^ 2)
+            Select Case kind
+                Case AggregateEnum.Count : Return values.Count
+                Case AggregateEnum.Sum : Return values.Sum()
+                Case AggregateEnum.Average : Return mean
+                Case AggregateEnum.Max : Return values.Max()
+                Case AggregateEnum.Min : Return values.Min()
+                Case AggregateEnum.Var : Return If(values.Count > 1, sq / (values.Count - 1), 0)
+                Case AggregateEnum.VarPop : Return sq / values.Count
+                Case AggregateEnum.Std : Return If(values.Count > 1, Math.Sqrt(sq / (values.Count - 1)), 0)
+                Case AggregateEnum.StdPop : Return Math.Sqrt(sq / values.Count)
+            End Select
+            Return 0
+        End Function
+
+        Public Sub OpenView(ByVal name As String)
+            ViewName = name
+        End Sub
+
+        ''' <summary>Printing is not rebuilt: the request is recorded.</summary>
+        Public Sub Print(Optional ByVal preview As Boolean = False, Optional ByVal showDialog As Boolean = False)
+            Syscmd.Log.Add("Table.Print")
+        End Sub
+
+        Public Sub Refresh()
+        End Sub
+
+        Public Sub New(ByVal dt As DataTable)
+            DataTable = dt
+            View = New System.Data.DataView(dt.Base)
+            Cols = New ColCollection(Me)
+            _top = -1 : _bottom = -1 : _left = -1 : _right = -1
+        End Sub
+
+        Public ReadOnly Property Name As String
+            Get
+                Return DataTable.Name
+            End Get
+        End Property
+
+        ''' <summary>Loads the rows of a query: from a data source ("" for the host's own tables, written {name}).</summary>
+        Public Sub Fill(ByVal sql As String, ByVal dataSource As String, Optional ByVal [readOnly] As Boolean = False)
+            DataTable.Fill(SqlLayer.Query(dataSource, sql))
+            AllowEdit = Not [readOnly]
+        End Sub
+
+        Public Sub Fill(ByVal sql As String, ByVal [readOnly] As Boolean)
+            Fill(sql, "", [readOnly])
+        End Sub
+
+        Friend Sub Reset()
+            CheckedRows.Clear()
+            _position = 0
+            View.RowFilter = ""
+            View.Sort = ""
+        End Sub
+
+        Public ReadOnly Property Rows As List(Of Row)
+            Get
+                Dim l As New List(Of Row)
+                For i As Integer = 0 To View.Count - 1
+                    l.Add(New Row(Me, DataTable.Wrap(View(i).Row), i))
+                Next
+                Return l
+            End Get
+        End Property
+
+        Public ReadOnly Property Count As Integer
+            Get
+                Return View.Count
+            End Get
+        End Property
+
+        Public Property Filter As String
+            Get
+                Return View.RowFilter
+            End Get
+            Set(ByVal value As String)
+                View.RowFilter = value
+            End Set
+        End Property
+
+        Public Property Sort As String
+            Get
+                Return View.Sort
+            End Get
+            Set(ByVal value As String)
+                View.Sort = value
+            End Set
+        End Property
+
+        Public Property Position As Integer
+            Get
+                Return Math.Min(_position, View.Count - 1)
+            End Get
+            Set(ByVal value As Integer)
+                Dim changed As Boolean = value <> _position
+                _position = value
+                If changed Then DataTable.RaiseEvent_("CurrentChanged", New TableEventArgs(Me))
+            End Set
+        End Property
+
+        Public ReadOnly Property Current As Row
+            Get
+                Dim p As Integer = Position
+                If p < 0 Then Return Nothing
+                Return New Row(Me, DataTable.Wrap(View(p).Row), p)
+            End Get
+        End Property
+
+        ''' <summary>The value of the current cell (current row, ColSel).</summary>
+        Public Property Value As Object
+            Get
+                Return Current(Cols(ColSel).Name)
+            End Get
+            Set(ByVal v As Object)
+                Current(Cols(ColSel).Name) = v
+            End Set
+        End Property
+
+        ''' <summary>A cell of a visible row; the third argument, kept for the code's calls, changes nothing here.</summary>
+        Default Public Property Item(ByVal index As Integer, ByVal col As String, Optional ByVal original As Boolean = False) As Object
+            Get
+                Return Rows(index)(col)
+            End Get
+            Set(ByVal value As Object)
+                Rows(index)(col) = value
+            End Set
+        End Property
+
+        Public Function AddNew() As Row
+            Dim r As DataRow = DataTable.AddNew()
+            If r Is Nothing Then Return Nothing
+            For i As Integer = 0 To View.Count - 1
+                If View(i).Row Is r.Base Then Position = i
+            Next
+            Return Current
+        End Function
+
+        Public Function Compute(ByVal expression As String, Optional ByVal filter As String = "") As Object
+            Dim f As String = If(filter, "")
+            If View.RowFilter <> "" Then f = If(f = "", View.RowFilter, "(" & View.RowFilter & ") and (" & f & ")")
+            Dim v As Object = DataTable.Base.Compute(expression, f)
+            Return If(v Is DBNull.Value, Nothing, v)
+        End Function
+
+        ''' <summary>The number of header rows: the most parts a visible column's caption has, split by "_".</summary>
+        Public ReadOnly Property HeaderRows As Integer
+            Get
+                Dim n As Integer = 1
+                For Each c As Col In Cols
+                    If c.Visible Then n = Math.Max(n, If(c.Caption, c.Name).Split("_"c).Length)
+                Next
+                Return n
+            End Get
+        End Property
+
+        Public Sub AutoSizeCols(Optional ByVal extra As Integer = 0)
+        End Sub
+
+        ''' <summary>Writes the visible columns' captions (split by "_" into header rows) to a sheet at (row, col).</summary>
+        Public Sub CreateSheetHeader(ByVal sheet As XLS.Sheet, ByVal row As Integer, ByVal col As Integer, Optional ByVal merge As Boolean = True)
+            Dim n As Integer = HeaderRows
+            Dim c As Integer = col
+            For Each column As Col In Cols
+                If Not column.Visible Then Continue For
+                Dim parts() As String = If(column.Caption, column.Name).Split("_"c)
+                For i As Integer = 0 To n - 1
+                    sheet(row + i, c).Value = parts(Math.Min(i, parts.Length - 1))
+                Next
+                c += 1
+            Next
+        End Sub
+
+        ''' <summary>Writes the visible columns and rows to an .xls file, in a sheet of that name.</summary>
+        Public Sub SaveExcel(ByVal file As String, ByVal sheetName As String, Optional ByVal flags As Object = Nothing)
+            Dim book As New XLS.Book()
+            Dim sheet As XLS.Sheet = book.Sheets(0)
+            sheet.Name = sheetName
+            CreateSheetHeader(sheet, 0, 0)
+            Dim r As Integer = HeaderRows
+            Dim visible = Cols.Where(Function(c) c.Visible).ToList()
+            For Each row As Row In Rows
+                For i As Integer = 0 To visible.Count - 1
+                    sheet(r, i).Value = row(visible(i).Name)
+                Next
+                r += 1
+            Next
+            book.Save(file)
+        End Sub
+
+        Public Function GetCheckedRows() As List(Of Row)
+            Return Rows.Where(Function(r) r.Checked).ToList()
+        End Function
+
+        Public Sub ClearCheckedRows()
+            CheckedRows.Clear()
+        End Sub
+
+        Public Sub [Select](ByVal row As Integer, ByVal col As Object)
+            Position = row
+            ColSel = If(TypeOf col Is String, Cols.IndexOf(CStr(col)), CInt(col))
+        End Sub
+
+        Public Sub Focus()
+        End Sub
+
+        Public Sub StopRedraw()
+        End Sub
+
+        Public Sub ResumeRedraw()
+        End Sub
+
+        ''' <summary>Shows the listed columns ("A|80|B|60" …, or "A,B") in that order with those widths, hides the others.</summary>
+        Public Sub SetColVisibleWidth(ByVal spec As String)
+            Dim parts() As String = spec.Split(New Char() {"|"c, ","c})
+            For Each c As Col In Cols
+                c.Visible = False
+            Next
+            Dim i As Integer = 0
+            While i < parts.Length
+                Dim name As String = parts(i)
+                If Cols.Contains(name) Then
+                    Cols(name).Visible = True
+                    If i + 1 < parts.Length AndAlso IsNumeric(parts(i + 1)) Then
+                        Cols(name).Width = CInt(parts(i + 1))
+                        i += 1
+                    End If
+                End If
+                i += 1
+            End While
+        End Sub
+
+        Public Function FindRow(ByVal filter As String) As Integer
+            Dim found = DataTable.Base.Select(filter)
+            If found.Length = 0 Then Return -1
+            For i As Integer = 0 To View.Count - 1
+                If View(i).Row Is found(0) Then Return i
+            Next
+            Return -1
+        End Function
+    End Class
+
+    Public Class Row
+        Public ReadOnly Property Table As Table
+        Public ReadOnly Property DataRow As DataRow
+        Public ReadOnly Property Index As Integer
+        Public Property Height As Integer
+        Public Property PageBreak As Boolean
+        Public Sub New(ByVal t As Table, ByVal r As DataRow, ByVal index As Integer)
+            Table = t
+            DataRow = r
+            Me.Index = index
+        End Sub
+        Default Public Property Item(ByVal col As String) As Object
+            Get
+                Return DataRow(col)
+            End Get
+            Set(ByVal value As Object)
+                DataRow(col) = value
+            End Set
+        End Property
+        Public Property Checked As Boolean
+            Get
+                Return Table.CheckedRows.Contains(DataRow.Base)
+            End Get
+            Set(ByVal value As Boolean)
+                If value Then Table.CheckedRows.Add(DataRow.Base) Else Table.CheckedRows.Remove(DataRow.Base)
+            End Set
+        End Property
+        Public Property Locked As Boolean
+            Get
+                Return DataRow.Locked
+            End Get
+            Set(ByVal value As Boolean)
+                DataRow.Locked = value
+            End Set
+        End Property
+        Public Function IsNull(ByVal col As String) As Boolean
+            Return DataRow.IsNull(col)
+        End Function
+        Public Sub Delete()
+            DataRow.Delete()
+        End Sub
+        Public Sub Save()
+            DataRow.Save()
+        End Sub
+    End Class
+
+    Public Class Col
+        Public ReadOnly Property Table As Table
+        Public ReadOnly Property Name As String
+        Public Property Visible As Boolean = True
+        Public Property Width As Integer = 80
+        Public Property ComboList As String
+        Public Property AllowDirectType As Boolean = True
+        Public Property AllowEdit As Boolean = True
+        Public Sub New(ByVal t As Table, ByVal name As String)
+            Table = t
+            Me.Name = name
+        End Sub
+        Public ReadOnly Property DataCol As DataCol
+            Get
+                Return Table.DataTable.DataCols(Name)
+            End Get
+        End Property
+        Public Property Caption As String
+            Get
+                Return DataCol.Caption
+            End Get
+            Set(ByVal value As String)
+                DataCol.Caption = value
+            End Set
+        End Property
+        Public ReadOnly Property Index As Integer
+            Get
+                Return Table.Cols.IndexOf(Name)
+            End Get
+        End Property
+        Public ReadOnly Property IsNumeric As Boolean
+            Get
+                Return DataCol.IsNumeric
+            End Get
+        End Property
+        Public ReadOnly Property IsDate As Boolean
+            Get
+                Return DataCol.IsDate
+            End Get
+        End Property
+        Public ReadOnly Property IsString As Boolean
+            Get
+                Return DataCol.IsString
+            End Get
+        End Property
+        Public ReadOnly Property IsBoolean As Boolean
+            Get
+                Return DataCol.IsBoolean
+            End Get
+        End Property
+    End Class
+
+    ''' <summary>The grid's columns: the data table's columns, each with its grid settings.</summary>
+    Public Class ColCollection
+        Implements IEnumerable(Of Col)
+        Private ReadOnly table As Table
+        Private ReadOnly cache As New Dictionary(Of String, Col)(StringComparer.OrdinalIgnoreCase)
+        Public Sub New(ByVal t As Table)
+            table = t
+        End Sub
+        Private Function All() As List(Of Col)
+            Return (From c As DataCol In table.DataTable.DataCols Select Item(c.Name)).ToList()
+        End Function
+        Default Public ReadOnly Property Item(ByVal name As String) As Col
+            Get
+                If Not cache.ContainsKey(name) Then
+                    If Not table.DataTable.DataCols.Contains(name) Then Throw New ArgumentException("列 " & name & " 不存在于表 " & table.Name)
+                    cache(name) = New Col(table, table.DataTable.DataCols(name).Name)
+                End If
+                Return cache(name)
+            End Get
+        End Property
+        Default Public ReadOnly Property Item(ByVal index As Integer) As Col
+            Get
+                Return Item(table.DataTable.DataCols(index).Name)
+            End Get
+        End Property
+        Public Function Contains(ByVal name As String) As Boolean
+            Return table.DataTable.DataCols.Contains(name)
+        End Function
+        Public Function IndexOf(ByVal name As String) As Integer
+            For i As Integer = 0 To table.DataTable.DataCols.Count - 1
+                If String.Equals(table.DataTable.DataCols(i).Name, name, StringComparison.OrdinalIgnoreCase) Then Return i
+            Next
+            Return -1
+        End Function
+        Public ReadOnly Property Count As Integer
+            Get
+                Return table.DataTable.DataCols.Count
+            End Get
+        End Property
+        Public Function GetEnumerator() As IEnumerator(Of Col) Implements IEnumerable(Of Col).GetEnumerator
+            Return All().GetEnumerator()
+        End Function
+        Private Function GetEnumerator1() As IEnumerator Implements IEnumerable.GetEnumerator
+            Return All().GetEnumerator()
+        End Function
+    End Class
+
+    Public Class TablesCollection
+        Implements IEnumerable(Of Table)
+        Public Function GetEnumerator() As IEnumerator(Of Table) Implements IEnumerable(Of Table).GetEnumerator
+            Return DataTables.Select(Function(t) t.Table).GetEnumerator()
+        End Function
+        Private Function GetEnumerator1() As IEnumerator Implements IEnumerable.GetEnumerator
+            Return GetEnumerator()
+        End Function
+        Default Public ReadOnly Property Item(ByVal name As String) As Table
+            Get
+                Return DataTables(name).Table
+            End Get
+        End Property
+        Public Function Contains(ByVal name As String) As Boolean
+            Return DataTables.Contains(name)
+        End Function
+    End Class
+
+End Namespace
