@@ -153,6 +153,42 @@ Namespace Foxtable.WinForm
         Public Property PrintWidth As Integer
         Public Property PrintHeight As Integer
 
+        Public Sub SaveImage(ByVal file As String, Optional ByVal format As System.Drawing.Imaging.ImageFormat = Nothing)
+            GetImage().Save(FileSystem.Map(file), If(format Is Nothing OrElse format.Equals(System.Drawing.Imaging.ImageFormat.Wmf), System.Drawing.Imaging.ImageFormat.Png, format))
+        End Sub
+
+        Public Sub CopyImage()
+            SWF.Clipboard.SetImage(GetImage())
+        End Sub
+
+        ''' <summary>Printing is not rebuilt: the request is recorded.</summary>
+        Public Sub Print(Optional ByVal preview As Boolean = False, Optional ByVal showDialog As Boolean = False)
+            Syscmd.Log.Add("Chart.Print")
+        End Sub
+
+        ''' <summary>The series and point under a point of the chart image, as GetImage lays the bars.</summary>
+        Public Function CoordToDataIndex(ByVal x As Integer, ByVal y As Integer, ByRef series As Integer, ByRef index As Integer) As Boolean
+            Return HitBar(SeriesList, 0, x, series, index)
+        End Function
+
+        Public Function CoordToDataIndex2(ByVal x As Integer, ByVal y As Integer, ByRef series As Integer, ByRef index As Integer) As Boolean
+            Return HitBar(SeriesList2, SeriesList.Sum(Function(s) s.Length), x, series, index)
+        End Function
+
+        Private Function HitBar(ByVal list As SeriesCollection, ByVal offset As Integer, ByVal x As Integer, ByRef series As Integer, ByRef index As Integer) As Boolean
+            Dim n As Integer = Math.Max(SeriesList.Concat(SeriesList2).Sum(Function(s) s.Length), 1)
+            Dim k As Integer = CInt(Math.Floor((x - 10) / ((Math.Max(Width, 200) - 20) / n))) - offset
+            For si As Integer = 0 To list.Count - 1
+                If k >= 0 AndAlso k < list(si).Length Then
+                    series = si
+                    index = k
+                    Return True
+                End If
+                k -= list(si).Length
+            Next
+            Return False
+        End Function
+
         ''' <summary>The series drawn as bars, one colour a series.</summary>
         Public Function GetImage() As Image
             Dim w As Integer = Math.Max(Width, 200)

@@ -90,10 +90,31 @@ Namespace Foxtable
         End Sub
     End Class
 
-    ''' <summary>The global functions: Execute("Name", args…) calls UserCode.A&lt;NAME&gt; of the global-code parts.</summary>
+    ''' <summary>The global functions: Execute("Name", args…) calls UserCode.A&lt;NAME&gt; of the global-code parts,
+    ''' or a function added at run time (Add, then Complie).</summary>
     Public Class FunctionsCollection
+        Private ReadOnly added As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
+        Private ReadOnly compiled As New Dictionary(Of String, System.Reflection.MethodInfo)(StringComparer.OrdinalIgnoreCase)
+
+        ''' <summary>Adds a function from its code (the body of a function taking Args()).</summary>
+        Public Sub Add(ByVal name As String, ByVal code As String)
+            added(name) = code
+        End Sub
+
+        Public Sub Remove(ByVal name As String)
+            added.Remove(name)
+            compiled.Remove(name)
+        End Sub
+
+        ''' <summary>Compiles the functions added, together, with the Visual Basic compiler.</summary>
+        Public Sub Complie()
+            For Each kv In ScriptCompiler.Compile(added)
+                compiled(kv.Key) = kv.Value
+            Next
+        End Sub
+
         Public Function Execute(ByVal name As String, ByVal ParamArray args() As Object) As Object
-            Dim m As System.Reflection.MethodInfo = Find(name)
+            Dim m As System.Reflection.MethodInfo = If(compiled.ContainsKey(name), compiled(name), Find(name))
             If m Is Nothing Then
                 Console.Error.WriteLine("Functions.Execute: the function " & name & " is missing")
                 Return Nothing

@@ -53,11 +53,38 @@ Namespace Foxtable
         Public Property LoadTop As Integer
         Public Property LoadOrder As String = ""
 
-        ''' <summary>Loads the rows of the outer table that LoadFilter (and LoadTop) select.</summary>
+        ''' <summary>The grid styles: only the colours the code sets are held.</summary>
+        Public ReadOnly Property SysStyles As New StyleCollection
+        Public Property LoadPage As Integer
+        ''' <summary>For a table loaded a page at a time (LoadTop rows a page): the number of pages less one.</summary>
+        Public ReadOnly Property TotalPages As Integer
+            Get
+                If SourceName = "" OrElse LoadTop <= 0 Then Return 0
+                Dim n As Integer = CInt(SqlLayer.Query(SourceName, "select count(*) from [" & SourceTable & "]" & If(LoadFilter <> "", " where " & LoadFilter, "")).Rows(0)(0))
+                Return Math.Max(0, (n - 1) \ LoadTop)
+            End Get
+        End Property
+
+        Public ReadOnly Property HasChanges As Boolean
+            Get
+                Return Base.GetChanges() IsNot Nothing
+            End Get
+        End Property
+
+        Public Sub BuildHeader()
+        End Sub
+
+        ''' <summary>The distinct values of a column among the rows a filter finds.</summary>
+        Public Function GetUniqueValues(ByVal filter As String, ByVal col As String) As List(Of String)
+            Return GetComboListString(col, filter).Split(New Char() {"|"c}, StringSplitOptions.RemoveEmptyEntries).ToList()
+        End Function
+
+        ''' <summary>Loads the rows of the outer table that LoadFilter (and LoadTop, LoadPage) select.</summary>
         Public Sub Load(Optional ByVal async As Boolean = False)
             If SourceName = "" Then Return
-            Dim sql As String = "select " & If(LoadTop > 0, "top " & LoadTop & " ", "") & "* from [" & SourceTable & "]" &
-                If(LoadFilter <> "", " where " & LoadFilter, "") & If(LoadOrder <> "", " order by " & LoadOrder, "")
+            Dim sql As String = "select * from [" & SourceTable & "]" &
+                If(LoadFilter <> "", " where " & LoadFilter, "") & If(LoadOrder <> "", " order by " & LoadOrder, "") &
+                If(LoadTop > 0, " limit " & LoadTop & " offset " & (LoadTop * LoadPage), "")
             Fill(SqlLayer.Query(SourceName, sql))
         End Sub
 
@@ -138,6 +165,15 @@ Namespace Foxtable
                 Return (From r As System.Data.DataRow In Base.Rows Where r.RowState <> System.Data.DataRowState.Deleted Select Wrap(r)).ToList()
             End Get
         End Property
+
+        ''' <summary>Adds rows (the host's count argument; the last one added is returned).</summary>
+        Public Function AddNew(ByVal count As Integer) As DataRow
+            Dim r As DataRow = Nothing
+            For i As Integer = 1 To count
+                r = AddNew()
+            Next
+            Return r
+        End Function
 
         Public Function AddNew() As DataRow
             Dim r As System.Data.DataRow = Base.NewRow()
@@ -250,6 +286,9 @@ Namespace Foxtable
         ''' <summary>How the host extends the column (cached values, pictures); held only.</summary>
         Public Property ExtendType As ExtendTypeEnum
         Public Property DateTimeFormat As DateTimeFormatEnum
+        Public Sub SetDateTimeFormat(ByVal f As DateTimeFormatEnum, Optional ByVal custom As String = "")
+            DateTimeFormat = f
+        End Sub
         ''' <summary>For a picture column: whether its files are on an FTP site, the site, or the local folder.</summary>
         Public Property Remote As Boolean
         Public ReadOnly Property FTPClient As New FTPClient
@@ -295,6 +334,7 @@ Namespace Foxtable
         无
         数据缓存
         Img
+        CheckedListBox
     End Enum
 
     Public Class DataColCollection
@@ -377,6 +417,16 @@ Namespace Foxtable
             Return Base.IsNull(col)
         End Function
 
+        Public ReadOnly Property RowState As DataRowState
+            Get
+                Return CType(Base.RowState, DataRowState)
+            End Get
+        End Property
+
+        Public Sub RejectChanges()
+            Base.RejectChanges()
+        End Sub
+
         ''' <summary>A locked row refuses edits in the grid.</summary>
         Public Property Locked As Boolean
 
@@ -389,6 +439,29 @@ Namespace Foxtable
             DataTable.SaveRow(Base)
             Base.AcceptChanges()
         End Sub
+    End Class
+
+    Public Enum DataRowState
+        Detached = 1
+        Unchanged = 2
+        Added = 4
+        Deleted = 8
+        Modified = 16
+    End Enum
+
+    Public Class GridStyle
+        Public Property BackColor As System.Drawing.Color
+        Public Property ForeColor As System.Drawing.Color
+    End Class
+
+    Public Class StyleCollection
+        Private ReadOnly items As New Dictionary(Of String, GridStyle)
+        Default Public ReadOnly Property Item(ByVal name As String) As GridStyle
+            Get
+                If Not items.ContainsKey(name) Then items(name) = New GridStyle
+                Return items(name)
+            End Get
+        End Property
     End Class
 
     Public Class DataTablesCollection

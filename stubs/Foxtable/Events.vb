@@ -26,17 +26,14 @@ Namespace Foxtable
         End Sub
     End Class
 
-    ''' <summary>A key pressed in a grid.</summary>
+    ''' <summary>A key pressed in a grid: the key event with its table.</summary>
     Public Class KeyEventArgs
-        Inherits EventArgs
+        Inherits System.Windows.Forms.KeyEventArgs
         Public ReadOnly Property Table As Table
-        Public ReadOnly Property KeyCode As Keys
-        Public ReadOnly Property Control As Boolean
         Public Property Cancel As Boolean
         Public Sub New(ByVal t As Table, ByVal key As Keys)
+            MyBase.New(key)
             Table = t
-            KeyCode = key And Keys.KeyCode
-            Control = (key And Keys.Control) = Keys.Control
         End Sub
     End Class
 
@@ -101,14 +98,15 @@ Namespace Foxtable
         End Sub
     End Class
 
+    ''' <summary>A key pressed in a form's control: a key event (KeyCode, Control) with its form and control.</summary>
     Public Class ControlKeyEventArgs
-        Inherits ControlEventArgs
-        Public ReadOnly Property KeyCode As Keys
-        Public ReadOnly Property Control As Boolean
+        Inherits KeyEventArgs
+        Public ReadOnly Property Form As WinForm.Form
+        Public ReadOnly Property Sender As Object
         Public Sub New(ByVal f As WinForm.Form, ByVal sender As Object, ByVal key As Keys)
-            MyBase.New(f, sender)
-            KeyCode = key And Keys.KeyCode
-            Control = (key And Keys.Control) = Keys.Control
+            MyBase.New(Nothing, key)
+            Form = f
+            Me.Sender = sender
         End Sub
     End Class
 

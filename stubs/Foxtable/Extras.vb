@@ -45,6 +45,20 @@ Namespace Foxtable
         Public Property Account As String
         Public Property Password As String
         Public Property Port As Integer = 21
+        Public Property TimeOut As Integer
+        ''' <summary>The host's FTP manager window is not rebuilt: the request is recorded.</summary>
+        Public Sub OpenManager()
+            Syscmd.Log.Add("FTPClient.OpenManager")
+        End Sub
+    End Class
+
+    ''' <summary>A program or document to start (help file, mail link).</summary>
+    Public Class Process
+        Public Property File As String
+        Public Property Arguments As String
+        Public Sub Start()
+            Diagnostics.Process.Start(New Diagnostics.ProcessStartInfo(FileSystem.Map(File), Arguments) With {.UseShellExecute = True})
+        End Sub
     End Class
 
 End Namespace
@@ -79,5 +93,15 @@ Namespace Foxtable
             Next
         End Sub
     End Module
+
+End Namespace
+
+Namespace Foxtable
+
+    ''' <summary>What a tree node shows: its name and text.</summary>
+    Public MustInherit Class CustomTreeNodeProperty
+        Public MustOverride Property Name As String
+        Public MustOverride Property Text As String
+    End Class
 
 End Namespace

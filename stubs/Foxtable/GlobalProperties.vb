@@ -55,6 +55,35 @@ Namespace Foxtable
             Return SqlLayer.Query(name, "select name from sqlite_master where type='table' order by name").Rows.Cast(Of System.Data.DataRow)().Select(Function(r) CStr(r(0))).ToList()
         End Function
 
+        ''' <summary>A project variable, as Vars.Var reads it.</summary>
+        Public Property Var(ByVal name As String) As Object
+            Get
+                Return Vars.Var(name)
+            End Get
+            Set(ByVal value As Object)
+                Vars.Var(name) = value
+            End Set
+        End Property
+
+        ''' <summary>The host's user: the one the project logged in (Vars "User").</summary>
+        Public ReadOnly Property User As New HostUser
+
+        Public Function EncryptText(ByVal text As String, ByVal key1 As String, ByVal key2 As String) As String
+            Return EncryptFunction.EncryptText(text, key1, key2)
+        End Function
+
+        Public Function DecryptText(ByVal text As String, ByVal key1 As String, ByVal key2 As String) As String
+            Return EncryptFunction.DecryptText(text, key1, key2)
+        End Function
+
+        ''' <summary>An image from a file (a path relative to the project folder or absolute).</summary>
+        Public Function GetImage(ByVal file As String) As System.Drawing.Image
+            Dim f As String = FileSystem.Map(file)
+            If Not Path.IsPathRooted(f) Then f = Path.Combine(FileSystem.Map(ProjectPath), f)
+            If Not System.IO.File.Exists(f) Then Return Nothing
+            Return System.Drawing.Image.FromFile(f)
+        End Function
+
         ''' <summary>The host shows no splash form here: nothing to close.</summary>
         Public Sub CloseSplashForm()
         End Sub
@@ -139,6 +168,10 @@ Namespace Foxtable
         Public Function ReadAllText(ByVal file As String, ByVal encoding As System.Text.Encoding) As String
             Return System.IO.File.ReadAllText(Map(file), encoding)
         End Function
+
+        Public Sub WriteAllText(ByVal file As String, ByVal text As String)
+            WriteAllText(file, text, False)
+        End Sub
 
         Public Sub WriteAllText(ByVal file As String, ByVal text As String, ByVal append As Boolean)
             If append Then
@@ -238,6 +271,14 @@ Namespace Foxtable
         Public Shared Sub SaveConfigValue(ByVal name As String, ByVal value As Object)
             Items(name) = value
         End Sub
+    End Class
+
+    Public Class HostUser
+        Public ReadOnly Property Name As String
+            Get
+                Return If(Vars.Contains("User"), CStr(Vars("User") & ""), "")
+            End Get
+        End Property
     End Class
 
     Public Class BeforeOpenProjectEventArgs

@@ -16,6 +16,10 @@ Namespace Foxtable
         Public Property AllowEdit As Boolean = True
         Public Property ApplyFilter As Boolean = True
         Public Property ApplySort As Boolean = True
+        ''' <summary>Whether the grid offers a new row at its end: held.</summary>
+        Public Property AutoAddNew As Boolean
+        Public Sub BuildHeader()
+        End Sub
         Public ReadOnly Property PrintInfo As New PrintInfo
         Public Property TreeVisible As Boolean
         ''' <summary>The selected range: rows TopRow..BottomRow, columns LeftCol..RightCol (the current cell when nothing more is selected).</summary>
@@ -308,6 +312,14 @@ Namespace Foxtable
             End While
         End Sub
 
+        ''' <summary>The position of a data row among the visible rows, -1 when it is not shown.</summary>
+        Public Function FindRow(ByVal r As DataRow) As Integer
+            For i As Integer = 0 To View.Count - 1
+                If View(i).Row Is r.Base Then Return i
+            Next
+            Return -1
+        End Function
+
         Public Function FindRow(ByVal filter As String) As Integer
             Dim found = DataTable.Base.Select(filter)
             If found.Length = 0 Then Return -1
@@ -362,6 +374,14 @@ Namespace Foxtable
         Public Sub Save()
             DataRow.Save()
         End Sub
+        ''' <summary>A new row of the table holding this row's values (the key left out).</summary>
+        Public Function Clone() As Row
+            Dim r As Row = Table.AddNew()
+            For Each c As System.Data.DataColumn In DataRow.Base.Table.Columns
+                If c.ColumnName <> "_Identify" AndAlso c.Expression = "" Then r.DataRow.Base(c) = DataRow.Base(c)
+            Next
+            Return r
+        End Function
     End Class
 
     Public Class Col
@@ -372,6 +392,14 @@ Namespace Foxtable
         Public Property ComboList As String
         Public Property AllowDirectType As Boolean = True
         Public Property AllowEdit As Boolean = True
+        Public Property PrintWidth As Integer
+        ''' <summary>Closes the cell's drop-down window: nothing is open here.</summary>
+        Public Sub CloseWindow()
+        End Sub
+        ''' <summary>Moves the column to a position among the data table's columns.</summary>
+        Public Sub Move(ByVal index As Integer)
+            DataCol.Base.SetOrdinal(Math.Min(index, Table.DataTable.Base.Columns.Count - 1))
+        End Sub
         Public Sub New(ByVal t As Table, ByVal name As String)
             Table = t
             Me.Name = name

@@ -616,13 +616,17 @@ Namespace Foxtable.WinForm
         Public Property Visible As Boolean = True
     End Class
 
+    Public Class TabPage
+        Inherits Page
+    End Class
+
     Public Class TabControl
         Inherits Control
-        Public ReadOnly Property TabPages As New List(Of Page)
+        Public ReadOnly Property TabPages As New List(Of TabPage)
         Public Sub New(ByVal name As String, ByVal form As Form)
             MyBase.New(name, form, New SWF.Label With {.Text = name, .AutoSize = True})
             For i As Integer = 0 To 7
-                TabPages.Add(New Page With {.Name = "TabPage" & (i + 1)})
+                TabPages.Add(New TabPage With {.Name = "TabPage" & (i + 1)})
             Next
         End Sub
         Public Property SelectedIndex As Integer
@@ -679,6 +683,7 @@ Namespace Foxtable.WinForm
 
     ''' <summary>A node of a tree view, over a System.Windows.Forms node; its Name is its own text unless set.</summary>
     Public Class TreeNode
+        Inherits CustomTreeNodeProperty
         Public ReadOnly Base As SWF.TreeNode
         Public Sub New(ByVal node As SWF.TreeNode)
             Base = node
@@ -690,7 +695,7 @@ Namespace Foxtable.WinForm
             node.Tag = w
             Return w
         End Function
-        Public Property Name As String
+        Public Overrides Property Name As String
             Get
                 Return If(Base.Name = "", Base.Text, Base.Name)
             End Get
@@ -698,7 +703,7 @@ Namespace Foxtable.WinForm
                 Base.Name = v
             End Set
         End Property
-        Public Property Text As String
+        Public Overrides Property Text As String
             Get
                 Return Base.Text
             End Get
