@@ -63,7 +63,7 @@ End Namespace
 
 Namespace Foxtable.WinForm
 
-    Public Class ChartSeries
+    Partial Public Class ChartSeries
         Public Property Text As String
         Public Property DataLabelText As String
         Public Property DataLabelCompass As LabelCompassEnum
@@ -72,34 +72,38 @@ Namespace Foxtable.WinForm
         Public Property MarkShape As MarkShapeEnum
         Public Property Color As Color
         Public Property LineWidth As Integer = 1
-        Private xs As New List(Of Object)
-        Private ys As New List(Of Object)
+        ''' <summary>The points' X and Y values (X(i), Y(i)), or the data fields they are bound to (X.DataField).</summary>
+        Public ReadOnly Property X As New SeriesValues
+        Public ReadOnly Property Y As New SeriesValues
         ''' <summary>The number of points; setting it sizes X and Y.</summary>
         Public Property Length As Integer
             Get
-                Return ys.Count
+                Return Y.Values.Count
             End Get
             Set(ByVal v As Integer)
-                While ys.Count < v : ys.Add(Nothing) : xs.Add(Nothing) : End While
-                If ys.Count > v Then ys.RemoveRange(v, ys.Count - v) : xs.RemoveRange(v, xs.Count - v)
+                X.Resize(v)
+                Y.Resize(v)
             End Set
         End Property
-        Public Property X(ByVal i As Integer) As Object
+    End Class
+
+    Public Class SeriesValues
+        Public ReadOnly Values As New List(Of Object)
+        Public Property DataField As String
+        Default Public Property Item(ByVal i As Integer) As Object
             Get
-                Return xs(i)
+                Return Values(i)
             End Get
             Set(ByVal v As Object)
-                xs(i) = v
+                Values(i) = v
             End Set
         End Property
-        Public Property Y(ByVal i As Integer) As Object
-            Get
-                Return ys(i)
-            End Get
-            Set(ByVal v As Object)
-                ys(i) = v
-            End Set
-        End Property
+        Friend Sub Resize(ByVal n As Integer)
+            While Values.Count < n
+                Values.Add(Nothing)
+            End While
+            If Values.Count > n Then Values.RemoveRange(n, Values.Count - n)
+        End Sub
     End Class
 
     Public Class SeriesCollection
@@ -129,7 +133,7 @@ Namespace Foxtable.WinForm
         End Sub
     End Class
 
-    Public Class Chart
+    Partial Public Class Chart
         Inherits Control
         Public Sub New(ByVal name As String, ByVal form As Form)
             MyBase.New(name, form, New SWF.PictureBox With {.Width = 400, .Height = 260, .BorderStyle = SWF.BorderStyle.FixedSingle})
@@ -145,6 +149,7 @@ Namespace Foxtable.WinForm
         Public Property DataFilter As String
         Public Property VisualEffect As Object
         Public Property Stacked As Boolean
+        Public Property Stacked2 As Boolean
         Public Property InVerted As Boolean
         Public Property LegendVisible As Boolean
         Public Property LegendCompass As CompassEnum

@@ -38,7 +38,7 @@ Namespace Foxtable
         End Sub
     End Class
 
-    Public Class DataTable
+    Partial Public Class DataTable
         Public ReadOnly Base As System.Data.DataTable
         Public ReadOnly Property Name As String
         ''' <summary>The part that serves this table's events ("" for none).</summary>
@@ -315,6 +315,13 @@ Namespace Foxtable
         ''' <summary>Raises DataColChanged for a row as if its value had just been set.</summary>
         Public Sub RaiseDataColChanged(ByVal r As DataRow)
             DataTable.RaiseEvent_("DataColChanged", New DataColEventArgs(DataTable, r, Me, r(Name)))
+        End Sub
+
+        ''' <summary>Raises DataColChanged for every row.</summary>
+        Public Sub RaiseDataColChanged()
+            For Each r As DataRow In DataTable.DataRows
+                RaiseDataColChanged(r)
+            Next
         End Sub
     End Class
 

@@ -84,32 +84,58 @@ Namespace Foxtable
             Return System.Drawing.Image.FromFile(f)
         End Function
 
+        ''' <summary>The host's input box: asks for a value of the variable's type; False on cancel or a value of another type.</summary>
+        Public Function InputValue(ByRef value As Object, ByVal title As String, ByVal prompt As String) As Boolean
+            Dim text As String = AskText(title, prompt, If(value Is Nothing, "", CStr(value)))
+            If text Is Nothing Then Return False
+            Try
+                value = If(value Is Nothing, text, Convert.ChangeType(text, value.GetType()))
+            Catch ex As FormatException
+                Return False
+            End Try
+            Return True
+        End Function
+
+        Public Function InputValue(ByRef value As Integer, ByVal title As String, ByVal prompt As String) As Boolean
+            Dim o As Object = value
+            If Not InputValue(o, title, prompt) Then Return False
+            value = CInt(o)
+            Return True
+        End Function
+
+        ''' <summary>A plain dialog with a text box: what the user typed, Nothing on cancel.</summary>
+        Public Function AskText(ByVal title As String, ByVal prompt As String, ByVal current As String) As String
+            Using f As New Form(), l As New Label(), t As New TextBox(), ok As New Button(), cancel As New Button()
+                f.Text = title
+                f.Width = 480
+                f.Height = 150
+                l.Text = prompt
+                l.SetBounds(10, 8, 440, 20)
+                t.Name = "Value"
+                t.Text = current
+                t.SetBounds(10, 32, 440, 24)
+                ok.Text = "确定"
+                ok.DialogResult = DialogResult.OK
+                ok.SetBounds(280, 70, 80, 26)
+                cancel.Text = "取消"
+                cancel.DialogResult = DialogResult.Cancel
+                cancel.SetBounds(370, 70, 80, 26)
+                f.Controls.AddRange(New Control() {l, t, ok, cancel})
+                f.AcceptButton = ok
+                f.CancelButton = cancel
+                f.StartPosition = FormStartPosition.CenterScreen
+                If f.ShowDialog() <> DialogResult.OK Then Return Nothing
+                Return t.Text.Trim()
+            End Using
+        End Function
+
         ''' <summary>The host shows no splash form here: nothing to close.</summary>
         Public Sub CloseSplashForm()
         End Sub
 
         ''' <summary>The host's connection dialog: what the user typed, "" on cancel.</summary>
         Public Function EditConnectionString(ByVal current As String) As String
-            Using f As New Form(), t As New TextBox(), ok As New Button(), cancel As New Button()
-                f.Text = "连接字符串"
-                f.Width = 480
-                f.Height = 130
-                t.Name = "ConnectionString"
-                t.Text = current
-                t.SetBounds(10, 10, 440, 24)
-                ok.Text = "确定"
-                ok.DialogResult = DialogResult.OK
-                ok.SetBounds(280, 50, 80, 26)
-                cancel.Text = "取消"
-                cancel.DialogResult = DialogResult.Cancel
-                cancel.SetBounds(370, 50, 80, 26)
-                f.Controls.AddRange(New Control() {t, ok, cancel})
-                f.AcceptButton = ok
-                f.CancelButton = cancel
-                f.StartPosition = FormStartPosition.CenterScreen
-                If f.ShowDialog() <> DialogResult.OK Then Return ""
-                Return t.Text.Trim()
-            End Using
+            Return If(AskText("连接字符串", "数据源 (SQLite): Data Source=文件", current), "")
         End Function
 
     End Module
@@ -273,7 +299,9 @@ Namespace Foxtable
         End Sub
     End Class
 
+    ''' <summary>The host's user: an ordinary user (Type 2) of the host; the name is the project's user.</summary>
     Public Class HostUser
+        Public Property Type As Integer = 2
         Public ReadOnly Property Name As String
             Get
                 Return If(Vars.Contains("User"), CStr(Vars("User") & ""), "")

@@ -2,7 +2,7 @@
 ' filter of a DataView, the current cell, checked rows and column settings.
 Namespace Foxtable
 
-    Public Class Table
+    Partial Public Class Table
         Public ReadOnly Property DataTable As DataTable
         Public ReadOnly View As System.Data.DataView
         Public ReadOnly Property Cols As ColCollection
@@ -286,7 +286,38 @@ Namespace Foxtable
         Public Sub Focus()
         End Sub
 
+        ''' <summary>Shows the table in a grid control: edits and keys there raise the table's events.</summary>
+        Friend Sub Bind(ByVal g As System.Windows.Forms.DataGridView)
+            g.DataSource = View
+            AddHandler g.CurrentCellChanged, Sub(s, e)
+                                                 If g.CurrentCell Is Nothing Then Return
+                                                 ColSel = Cols.IndexOf(g.Columns(g.CurrentCell.ColumnIndex).DataPropertyName)
+                                                 Position = g.CurrentCell.RowIndex
+                                             End Sub
+            AddHandler g.KeyDown, Sub(s, e)
+                                      Dim a As New KeyEventArgs(Me, e.KeyData)
+                                      DataTable.RaiseEvent_("KeyDown", a)
+                                      If a.Cancel Then e.Handled = True
+                                  End Sub
+            AddHandler g.CellDoubleClick, Sub(s, e) DataTable.RaiseEvent_("DoubleClick", New RowColEventArgs(Me, If(e.RowIndex >= 0, Rows(e.RowIndex), Nothing), If(e.ColumnIndex >= 0, Cols(g.Columns(e.ColumnIndex).DataPropertyName), Nothing)))
+            AddHandler g.CellBeginEdit, Sub(s, e)
+                                            Dim a As New RowColEventArgs(Me, Rows(e.RowIndex), Cols(g.Columns(e.ColumnIndex).DataPropertyName))
+                                            DataTable.RaiseEvent_("PrepareEdit", a)
+                                            e.Cancel = a.Cancel OrElse Not AllowEdit OrElse Not a.Col.AllowEdit
+                                        End Sub
+            AddHandler g.CellValidating, Sub(s, e)
+                                             If Not g.IsCurrentCellInEditMode Then Return
+                                             Dim a As New ValidateEditEventArgs(Me, Rows(e.RowIndex), Cols(g.Columns(e.ColumnIndex).DataPropertyName), CStr(e.FormattedValue))
+                                             DataTable.RaiseEvent_("ValidateEdit", a)
+                                             e.Cancel = a.Cancel
+                                         End Sub
+            AddHandler g.CellEndEdit, Sub(s, e) DataTable.RaiseEvent_("AfterEdit", New RowColEventArgs(Me, Rows(e.RowIndex), Cols(g.Columns(e.ColumnIndex).DataPropertyName)))
+        End Sub
+
         Public Sub StopRedraw()
+        End Sub
+
+        Public Sub Redraw()
         End Sub
 
         Public Sub ResumeRedraw()
@@ -330,7 +361,7 @@ Namespace Foxtable
         End Function
     End Class
 
-    Public Class Row
+    Partial Public Class Row
         Public ReadOnly Property Table As Table
         Public ReadOnly Property DataRow As DataRow
         Public ReadOnly Property Index As Integer

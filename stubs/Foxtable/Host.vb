@@ -14,6 +14,8 @@ Namespace Foxtable
         Public Shared Settings As IniFile
         Public Shared IsOpen As Boolean
         Public Shared MainWindow As MainForm
+        ''' <summary>The parts' events raised, in order (handler names).</summary>
+        Public Shared ReadOnly Raised As New List(Of String)
 
         <STAThread>
         Public Shared Sub Main(ByVal args() As String)
@@ -44,6 +46,9 @@ Namespace Foxtable
             Raise("ProjectEvents", "Initialize")
             IsOpen = True
             Raise("ProjectEvents", "AfterOpenProject")
+            For Each name As String In Settings.List("Project", "AutoOpen")
+                GlobalProperties.Forms(name).Open()
+            Next
             Return True
         End Function
 
@@ -94,6 +99,7 @@ Namespace Foxtable
             If t Is Nothing Then Return False
             Dim m As MethodInfo = t.GetMethod(method, BindingFlags.Public Or BindingFlags.Static Or BindingFlags.IgnoreCase)
             If m Is Nothing Then Return False
+            Raised.Add(method)
             Try
                 m.Invoke(Nothing, If(m.GetParameters().Length = 0, Nothing, args))
             Catch ex As TargetInvocationException

@@ -183,7 +183,7 @@ Namespace Foxtable.WinForm
 
         ''' <summary>Makes the control of a kind that a form definition names.</summary>
         Friend Shared Function Create(ByVal kind As String, ByVal name As String, ByVal form As Form) As Control
-            Dim t As Type = GetType(Control).Assembly.GetType("Foxtable.WinForm." & kind, False, True)
+            Dim t As Type = GetType(Control).Assembly.GetType("Foxtable.WinForm." & If(kind = "Table", "TableGrid", kind), False, True)
             If t Is Nothing Then Throw New ArgumentException("控件类型 " & kind & " 不存在")
             Return CType(Activator.CreateInstance(t, name, form), Control)
         End Function
@@ -670,6 +670,82 @@ Namespace Foxtable.WinForm
                 p.Value = Math.Max(0, Math.Min(CInt(v), p.Maximum))
             End Set
         End Property
+    End Class
+
+    ''' <summary>A grid (kind "Table"): shows the data table "form_name" and raises that table's grid events into its part.</summary>
+    Public Class TableGrid
+        Inherits Control
+        Public Sub New(ByVal name As String, ByVal form As Form)
+            MyBase.New(name, form, New SWF.DataGridView With {.Width = 700, .Height = 260, .AutoGenerateColumns = True, .AllowUserToAddRows = False})
+            Dim tableName As String = form.Name & "_" & name
+            If Not DataTables.Contains(tableName) Then DataTables.Add(New DataTable(tableName))
+            Grid.Bind(CType(BaseControl, SWF.DataGridView))
+        End Sub
+        ''' <summary>The grid's own table (Tables("form_name")).</summary>
+        Public ReadOnly Property Grid As Foxtable.Table
+            Get
+                Return Tables(Form.Name & "_" & Name)
+            End Get
+        End Property
+        Public ReadOnly Property Table As Foxtable.Table
+            Get
+                Return Grid
+            End Get
+        End Property
+    End Class
+
+    ''' <summary>A colour box: its Color (and Value) is the colour chosen.</summary>
+    Public Class ColorComboBox
+        Inherits Control
+        Private _color As System.Drawing.Color = System.Drawing.Color.Black
+        Public Sub New(ByVal name As String, ByVal form As Form)
+            MyBase.New(name, form, New SWF.Label With {.Width = 60, .Height = 20, .BackColor = System.Drawing.Color.Black})
+        End Sub
+        Public Property Color As System.Drawing.Color
+            Get
+                Return _color
+            End Get
+            Set(ByVal v As System.Drawing.Color)
+                _color = v
+                BaseControl.BackColor = v
+                Raise("ValueChanged", New ControlEventArgs(Form, Me))
+            End Set
+        End Property
+        Public Overrides Property Value As Object
+            Get
+                Return Color
+            End Get
+            Set(ByVal v As Object)
+                Color = CType(v, System.Drawing.Color)
+            End Set
+        End Property
+    End Class
+
+    Public Class ColorLabel
+        Inherits Label
+        Public Sub New(ByVal name As String, ByVal form As Form)
+            MyBase.New(name, form)
+        End Sub
+    End Class
+
+    ''' <summary>A bar of topic links; a link's click raises TopicLinkClick.</summary>
+    Public Class TopicBar
+        Inherits Control
+        Public Sub New(ByVal name As String, ByVal form As Form)
+            MyBase.New(name, form, New SWF.Label With {.Text = name, .AutoSize = True})
+        End Sub
+        Public Sub ClickLink(ByVal link As Object)
+            Raise("TopicLinkClick", New TopicLinkEventArgs(Form, Me, link))
+        End Sub
+    End Class
+
+    ''' <summary>Shows the picture file that a "table.column" binding names for the current row.</summary>
+    Public Class PictureViewer
+        Inherits PictureBox
+        Public Sub New(ByVal name As String, ByVal form As Form)
+            MyBase.New(name, form)
+        End Sub
+        Public Property BindingField As String
     End Class
 
     ''' <summary>A web page box: holds the address it is pointed at.</summary>

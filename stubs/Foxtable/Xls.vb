@@ -442,6 +442,9 @@ Namespace Foxtable.XLS
         Public Property PrintTitleRows As String
         Public Property FitToPagesWide As Integer
         Public Property FitToPagesTall As Integer
+        Public Property MarginHeader As Double
+        Public Property MarginFooter As Double
+        Public Property CenterHorizontal As Boolean
         Public Property Zoom As Integer
     End Class
 
