@@ -37,13 +37,30 @@ Namespace Foxtable
         ''' The third argument names the group's column (by default the field's own name).</summary>
         Public Sub AddDef(ByVal field As String, Optional ByVal dateGroup As DateGroupEnum = DateGroupEnum.None, Optional ByVal name As String = "")
             Dim n As String = If(String.IsNullOrEmpty(name), PlainName(field), name)
-            Items.Add(New GroupDef With {.Field = field, .DateGroup = dateGroup, .Name = n, .Caption = n})
+            ' A name given twice (two parts of one date) takes the part's name: 日期, 日期月.
+            If dateGroup <> DateGroupEnum.None AndAlso Items.Any(Function(g) String.Equals(g.Name, n, StringComparison.OrdinalIgnoreCase)) Then
+                n &= Choose(dateGroup, "年", "季", "月", "周", "日").ToString()
+            End If
+            n = Unique(n, Items.Select(Function(g) g.Name))
+            Items.Add(New GroupDef With {.Field = field, .DateGroup = dateGroup, .Name = n, .Caption = If(String.IsNullOrEmpty(name), n, name)})
         End Sub
 
         ''' <summary>Groups by the value of an expression, in a column of that name.</summary>
         Public Sub AddExp(ByVal name As String, ByVal expression As String)
-            Items.Add(New GroupDef With {.Expression = expression, .Name = name, .Caption = name})
+            Items.Add(New GroupDef With {.Expression = expression, .Name = Unique(name, Items.Select(Function(g) g.Name)), .Caption = name})
         End Sub
+
+        ''' <summary>A column name not yet taken: the name, else the name followed by 2, 3 …</summary>
+        Friend Shared Function Unique(ByVal name As String, ByVal taken As IEnumerable(Of String)) As String
+            Dim used As New HashSet(Of String)(taken, StringComparer.OrdinalIgnoreCase)
+            Dim n As String = name
+            Dim k As Integer = 2
+            While used.Contains(n)
+                n = name & k
+                k += 1
+            End While
+            Return n
+        End Function
 
         ''' <summary>"{YS_广告数据}.区域" gives 区域.</summary>
         Friend Shared Function PlainName(ByVal field As String) As String
@@ -68,21 +85,25 @@ Namespace Foxtable
         ''' <summary>The sum of a field, in a column of the name given (by default the field's).</summary>
         Public Sub AddDef(ByVal field As String, Optional ByVal name As String = "")
             Dim n As String = If(String.IsNullOrEmpty(name), GroupDefCollection.PlainName(field), name)
-            Items.Add(New TotalDef With {.Expression = field, .Name = n, .Caption = n, .Aggregate = AggregateEnum.Sum})
+            Items.Add(New TotalDef With {.Expression = field, .Name = Unique(n), .Caption = n, .Aggregate = AggregateEnum.Sum})
         End Sub
 
         ''' <summary>A field aggregated, in a column of the field's name, with a caption.</summary>
         Public Sub AddDef(ByVal field As String, ByVal aggregate As AggregateEnum, Optional ByVal caption As String = "")
             Dim n As String = GroupDefCollection.PlainName(field)
-            Items.Add(New TotalDef With {.Expression = field, .Name = n, .Caption = If(String.IsNullOrEmpty(caption), n, caption), .Aggregate = aggregate})
+            Items.Add(New TotalDef With {.Expression = field, .Name = Unique(n), .Caption = If(String.IsNullOrEmpty(caption), n, caption), .Aggregate = aggregate})
         End Sub
 
         ''' <summary>An expression of each row (e.g. "面积/整版面积"), aggregated, in a column of that name.</summary>
         Public Sub AddExp(ByVal name As String, ByVal expression As String, Optional ByVal caption As String = "", Optional ByVal aggregate As AggregateEnum = AggregateEnum.Sum)
-            Items.Add(New TotalDef With {.Expression = expression, .Name = name, .Caption = If(String.IsNullOrEmpty(caption), name, caption), .Aggregate = aggregate})
+            Items.Add(New TotalDef With {.Expression = expression, .Name = Unique(name), .Caption = If(String.IsNullOrEmpty(caption), name, caption), .Aggregate = aggregate})
         End Sub
 
-        ''' <summary>The code's third argument False is held by nothing here: the expression is summed.</summary>
+        Private Function Unique(ByVal name As String) As String
+            Return GroupDefCollection.Unique(name, Items.Select(Function(t) t.Name))
+        End Function
+
+        ''' <summary>As above; the third argument (False wherever the code passes it) changes nothing here: the expression is summed.</summary>
         Public Sub AddExp(ByVal name As String, ByVal expression As String, ByVal flag As Boolean)
             AddExp(name, expression)
         End Sub
@@ -765,7 +786,7 @@ Namespace Foxtable
         End Function
 
         ''' <summary>The chart: a pie of the points, or the first series list as bars (stacked when Stacked)
-        ''' and the second as lines on their own scale, the X values written under the bars.</summary>
+        ''' and the second as lines with points on their own scale, the X values written under the bars.</summary>
         Public Function GetImage() As System.Drawing.Image
             FillSeries()
             Dim w As Integer = If(PrintWidth > 0, PrintWidth * 4, 640)
@@ -799,8 +820,10 @@ Namespace Foxtable
                     Dim ys = SeriesList.Where(Function(s) k < s.Length).Select(Function(s) Value(s.Y(k)))
                     tops.Add(If(Stacked, ys.Where(Function(v) v > 0).Sum(), ys.DefaultIfEmpty(0).Max()))
                 Next
-                Dim max1 As Double = Math.Max(tops.DefaultIfEmpty(0).Max(), 1)
-                Dim max2 As Double = Math.Max(SeriesList2.SelectMany(Function(s) s.Y.Values.Select(Function(v) Value(v))).DefaultIfEmpty(0).Max(), 1)
+                Dim max1 As Double = tops.DefaultIfEmpty(0).Max()
+                Dim max2 As Double = SeriesList2.SelectMany(Function(s) s.Y.Values.Select(Function(v) Value(v))).DefaultIfEmpty(0).Max()
+                If max1 <= 0 Then max1 = 1
+                If max2 <= 0 Then max2 = 1
                 g.DrawLine(System.Drawing.Pens.Gray, left, top + plotH, left + plotW, top + plotH)
                 For i As Integer = 0 To n - 1
                     Dim x0 As Single = left + i * cw
@@ -831,7 +854,7 @@ Namespace Foxtable
                     Dim s As WinForm.ChartSeries = SeriesList2(si)
                     Dim pts = Enumerable.Range(0, s.Length).Select(Function(i) New System.Drawing.PointF(left + (i + 0.5F) * cw, CSng(top + plotH - plotH * Math.Max(Value(s.Y(i)), 0) / max2))).ToArray()
                     Using p As New System.Drawing.Pen(colors((SeriesList.Count + si) Mod colors.Length), 2)
-                        If pts.Length > 1 AndAlso ChartType2 <> ChartTypeEnum.XYPlot Then g.DrawLines(p, pts)
+                        If pts.Length > 1 Then g.DrawLines(p, pts)
                         For Each pt In pts
                             g.DrawEllipse(p, pt.X - 3, pt.Y - 3, 6, 6)
                         Next

@@ -90,6 +90,7 @@ Namespace Foxtable.WinForm
     Public Class SeriesValues
         Public ReadOnly Values As New List(Of Object)
         Public Property DataField As String
+        Public Property DataType As Type
         Default Public Property Item(ByVal i As Integer) As Object
             Get
                 Return Values(i)

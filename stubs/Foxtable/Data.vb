@@ -160,11 +160,19 @@ Namespace Foxtable
             Return w
         End Function
 
-        Public ReadOnly Property DataRows As List(Of DataRow)
+        Public ReadOnly Property DataRows As DataRowList
             Get
-                Return (From r As System.Data.DataRow In Base.Rows Where r.RowState <> System.Data.DataRowState.Deleted Select Wrap(r)).ToList()
+                Dim l As New DataRowList(Me)
+                l.AddRange(From r As System.Data.DataRow In Base.Rows Where r.RowState <> System.Data.DataRowState.Deleted Select Wrap(r))
+                Return l
             End Get
         End Property
+
+        ''' <summary>A user style of the grid (name, colours): held.</summary>
+        Public Sub AddUserStyle(ByVal name As String, ByVal backColor As System.Drawing.Color, Optional ByVal foreColor As System.Drawing.Color = Nothing)
+            SysStyles(name).BackColor = backColor
+            SysStyles(name).ForeColor = foreColor
+        End Sub
 
         ''' <summary>Adds rows (the host's count argument; the last one added is returned).</summary>
         Public Function AddNew(ByVal count As Integer) As DataRow
@@ -331,6 +339,8 @@ Namespace Foxtable
         Average
         Max
         Min
+        Avg
+        CumulativeSum
         Std
         StdPop
         Var
@@ -354,6 +364,15 @@ Namespace Foxtable
         Public Sub Add(ByVal name As String, ByVal type As Type)
             table.Base.Columns.Add(name, type)
             cols.Add(New DataCol(table, name))
+        End Sub
+        ''' <summary>A column computed by an expression (the DataColumn expression syntax).</summary>
+        Public Sub Add(ByVal name As String, ByVal type As Type, ByVal expression As String)
+            table.Base.Columns.Add(name, type, expression)
+            cols.Add(New DataCol(table, name))
+        End Sub
+        Public Sub Remove(ByVal name As String)
+            cols.RemoveAll(Function(c) String.Equals(c.Name, name, StringComparison.OrdinalIgnoreCase))
+            table.Base.Columns.Remove(name)
         End Sub
         Friend Sub Clear()
             cols.Clear()
@@ -445,6 +464,23 @@ Namespace Foxtable
             If Base.RowState = System.Data.DataRowState.Detached Then Return
             DataTable.SaveRow(Base)
             Base.AcceptChanges()
+        End Sub
+    End Class
+
+    ''' <summary>The rows of a data table; Clear(True) deletes them all from the table.</summary>
+    Public Class DataRowList
+        Inherits List(Of DataRow)
+        Private ReadOnly table As DataTable
+        Public Sub New(ByVal t As DataTable)
+            table = t
+        End Sub
+        Public Overloads Sub Clear(ByVal deleteRows As Boolean)
+            If deleteRows Then
+                For Each r As DataRow In Me
+                    r.Delete()
+                Next
+            End If
+            MyBase.Clear()
         End Sub
     End Class
 

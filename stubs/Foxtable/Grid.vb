@@ -209,6 +209,15 @@ Namespace Foxtable
             End Set
         End Property
 
+        ''' <summary>Adds rows (the last one added is returned).</summary>
+        Public Function AddNew(ByVal count As Integer) As Row
+            Dim r As Row = Nothing
+            For i As Integer = 1 To count
+                r = AddNew()
+            Next
+            Return r
+        End Function
+
         Public Function AddNew() As Row
             Dim r As DataRow = DataTable.AddNew()
             If r Is Nothing Then Return Nothing
@@ -317,8 +326,8 @@ Namespace Foxtable
         Public Sub StopRedraw()
         End Sub
 
-        Public Sub Redraw()
-        End Sub
+        ''' <summary>Whether the grid redraws as it changes: held.</summary>
+        Public Property Redraw As Boolean = True
 
         Public Sub ResumeRedraw()
         End Sub
@@ -503,6 +512,11 @@ Namespace Foxtable
         Public Function Contains(ByVal name As String) As Boolean
             Return table.DataTable.DataCols.Contains(name)
         End Function
+        ''' <summary>Removes the column from the grid and its data table.</summary>
+        Public Sub Remove(ByVal name As String)
+            cache.Remove(name)
+            table.DataTable.DataCols.Remove(name)
+        End Sub
         Public Function IndexOf(ByVal name As String) As Integer
             For i As Integer = 0 To table.DataTable.DataCols.Count - 1
                 If String.Equals(table.DataTable.DataCols(i).Name, name, StringComparison.OrdinalIgnoreCase) Then Return i

@@ -125,6 +125,10 @@ Namespace Foxtable
             s = Regex.Replace(s, "#(\d{4})[-/](\d{1,2})[-/](\d{1,2})#", Function(m) "'" & IsoDate(m.Value.Trim("#"c)) & "'")
             s = Regex.Replace(s, "'(\d{4}[-/]\d{1,2}[-/]\d{1,2}(?: \d{1,2}:\d{2}(?::\d{2})?)?)'", Function(m) "'" & IsoDate(m.Groups(1).Value) & "'")
             s = Regex.Replace(s, "\bGetDate\(\)", "datetime('now','localtime')", RegexOptions.IgnoreCase)
+            ' + beside a text literal joins text.
+            s = Regex.Replace(s, "\+(?=\s*')|(?<=')\s*\+", "||")
+            s = Regex.Replace(s, "\b(Year|Month|Day)\(", Function(m) "DATEPART('" & m.Groups(1).Value.ToLower() & "',", RegexOptions.IgnoreCase)
+            s = Regex.Replace(s, "\bStr\(", "CONVERT('varchar',", RegexOptions.IgnoreCase)
             s = Regex.Replace(s, "\bIsNull\(", "ifnull(", RegexOptions.IgnoreCase)
             s = Regex.Replace(s, "\bLen\(", "length(", RegexOptions.IgnoreCase)
             s = Regex.Replace(s, "\bDatePart\(\s*(\w+)\s*,", Function(m) "DATEPART('" & m.Groups(1).Value.ToLower() & "',", RegexOptions.IgnoreCase)

@@ -10,8 +10,18 @@ Namespace Foxtable.WinForm
     Public Class Form
         Public ReadOnly Property Name As String
         Public Property BaseForm As SWF.Form
-        Public ReadOnly Property Controls As New ControlCollection
+        Private ReadOnly _controls As New ControlCollection
         Private ReadOnly formHandlers As New List(Of String)
+        ''' <summary>Whether the controls are made and not yet spent by a closed window.</summary>
+        Private built As Boolean
+
+        ''' <summary>The form's controls; made from the definition when first reached, also while the form is closed.</summary>
+        Public ReadOnly Property Controls As ControlCollection
+            Get
+                If Not built Then MakeControls()
+                Return _controls
+            End Get
+        End Property
         Private _text As String
 
         Public Sub New(ByVal name As String)
@@ -53,6 +63,7 @@ Namespace Foxtable.WinForm
                 BaseForm.Activate()
                 Return
             End If
+            If Not built Then MakeControls()
             Build()
             Raise(formHandlers, "BeforeLoad", New FormEventArgs(Me))
             BaseForm.Show()
@@ -67,28 +78,36 @@ Namespace Foxtable.WinForm
             If Opened Then BaseForm.Close()
         End Sub
 
-        Private Sub Build()
-            Controls.Clear()
+        ''' <summary>Makes the controls that the form's definition lists, with the handlers bound to them.</summary>
+        Private Sub MakeControls()
+            _controls.Clear()
             formHandlers.Clear()
+            built = True
+            Dim def As String = Path.Combine(FileSystem.Map(ProjectPath), "Forms", Name & ".txt")
+            If Not File.Exists(def) Then Return
+            For Each line As String In File.ReadAllLines(def)
+                If line.Trim() = "" OrElse line.StartsWith("#") Then Continue For
+                Dim p() As String = line.Split(ControlChars.Tab)
+                Dim handlers() As String = If(p.Length > 2, p(2).Split(New Char() {","c}, StringSplitOptions.RemoveEmptyEntries), New String() {})
+                If p(0) = "*" Then
+                    formHandlers.AddRange(handlers.Select(Function(h) h.Trim()))
+                    Continue For
+                End If
+                Dim c As Control = Control.Create(p(1).Trim(), p(0).Trim(), Me)
+                c.Handlers.AddRange(handlers.Select(Function(h) h.Trim()))
+                _controls.Add(c)
+            Next
+        End Sub
+
+        ''' <summary>Makes the window and puts the controls on it; a closed window's controls are made anew at the next open.</summary>
+        Private Sub Build()
             Dim f As New SWF.Form With {.Text = _text, .Width = 760, .Height = 560, .StartPosition = SWF.FormStartPosition.CenterScreen}
             Dim panel As New SWF.FlowLayoutPanel With {.Dock = SWF.DockStyle.Fill, .AutoScroll = True}
             f.Controls.Add(panel)
-            Dim def As String = Path.Combine(FileSystem.Map(ProjectPath), "Forms", Name & ".txt")
-            If File.Exists(def) Then
-                For Each line As String In File.ReadAllLines(def)
-                    If line.Trim() = "" OrElse line.StartsWith("#") Then Continue For
-                    Dim p() As String = line.Split(ControlChars.Tab)
-                    Dim handlers() As String = If(p.Length > 2, p(2).Split(New Char() {","c}, StringSplitOptions.RemoveEmptyEntries), New String() {})
-                    If p(0) = "*" Then
-                        formHandlers.AddRange(handlers.Select(Function(h) h.Trim()))
-                        Continue For
-                    End If
-                    Dim c As Control = Control.Create(p(1).Trim(), p(0).Trim(), Me)
-                    c.Handlers.AddRange(handlers.Select(Function(h) h.Trim()))
-                    Controls.Add(c)
-                    panel.Controls.Add(c.Container)
-                Next
-            End If
+            For Each c As Control In _controls
+                panel.Controls.Add(c.Container)
+            Next
+            AddHandler f.FormClosed, Sub(s, e) built = False
             AddHandler f.FormClosing, Sub(s, e)
                                           Dim a As New FormEventArgs(Me)
                                           Raise(formHandlers, "BeforeClose", a)
