@@ -23,6 +23,16 @@ Public Class TestProject
         Return target
     End Function
 
+    ''' <summary>Runs a statement on the outer database, with its values as parameters @p0, @p1 ….</summary>
+    Public Shared Sub Sql(ByVal statement As String, ByVal ParamArray values() As Object)
+        SqlLayer.Execute("监测数据库", statement, values)
+    End Sub
+
+    ''' <summary>The first value a query on the outer database gives.</summary>
+    Public Shared Function Scalar(ByVal query As String) As Object
+        Return New SQLCommand With {.ConnectionName = "监测数据库", .CommandText = query}.ExecuteScalar()
+    End Function
+
     ''' <summary>Opens a fresh copy, answering the connection check with Yes and the test database.</summary>
     Public Shared Function Open(Optional ByVal name As String = "Project") As String
         Dim folder As String = Copy(name)

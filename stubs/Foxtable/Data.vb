@@ -188,6 +188,7 @@ Namespace Foxtable
             Dim e As New DataRowEventArgs(Me, New DataRow(Me, r))
             RaiseEvent_("BeforeAddDataRow", e)
             If e.Cancel Then Return Nothing
+            RaiseEvent_("DataRowAdding", e)
             Base.Rows.Add(r)
             Return Wrap(r)
         End Function
