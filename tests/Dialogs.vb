@@ -4,7 +4,8 @@ Imports System.Reflection
 Imports System.Windows.Forms
 
 Public Class Dialogs
-    ''' <summary>Answers to give: a button's text ("Yes", "No", "OK", "确定" …), or "=text" to type into the dialog's text box and press OK.</summary>
+    ''' <summary>Answers to give: a button's text ("Yes", "No", "OK", "确定" …), or "=text" to type into the
+    ''' dialog's text box (a file dialog's file name) and press its OK button.</summary>
     Public Shared ReadOnly Answers As New Queue(Of String)
     ''' <summary>The texts of the dialogs answered ("caption|message").</summary>
     Public Shared ReadOnly Seen As New List(Of String)
@@ -29,7 +30,12 @@ Public Class Dialogs
             Seen.Add(f.Text & "|" & If(msg Is Nothing, "", CStr(msg.GetValue(f))))
             Dim answer As String = If(Answers.Count > 0, Answers.Dequeue(), "")
             If answer.StartsWith("=") Then
-                Controls(f).OfType(Of TextBox)().First().Text = answer.Substring(1)
+                Dim box As Control = Controls(f).FirstOrDefault(Function(x) TypeOf x Is TextBox OrElse (TypeOf x Is ComboBox AndAlso CType(x, ComboBox).DropDownStyle = ComboBoxStyle.DropDown))
+                box.Text = answer.Substring(1)
+                If TypeOf f.AcceptButton Is Button Then
+                    CType(f.AcceptButton, Button).PerformClick()
+                    Continue For
+                End If
                 answer = "确定"
             End If
             Dim b As Button = Controls(f).OfType(Of Button)().FirstOrDefault(Function(x) x.Text.Replace("&", "") = answer)

@@ -88,9 +88,7 @@ Namespace Foxtable
         ''' <summary>Whether the grids mark modified cells: held.</summary>
         Public Property MarkModifedCell As Boolean
         Public Sub RaiseSystemEvent(ByVal t As Table, ByVal type As SystemEventTypeEnum)
-            For Each h As String In RibbonMenu.RibbonLoader.HostHandlers
-                If h.StartsWith(type.ToString() & "_") Then Host.Raise("RibbonEvents", h, New TableEventArgs(t))
-            Next
+            RibbonMenu.RibbonLoader.RaiseHost(type.ToString(), New TableEventArgs(t))
         End Sub
     End Module
 

@@ -16,8 +16,18 @@ Namespace Foxtable
         Public Property Connections As New ConnectionsCollection
         Public Property RibbonTabs As New RibbonMenu.ItemCollection
         Public Property ContextMenus As New RibbonMenu.ItemCollection
-        ''' <summary>The table shown in the main window.</summary>
+        ''' <summary>The table shown in the main window; setting it makes it the current table too.</summary>
         Public Property MainTable As Table
+            Get
+                Return _mainTable
+            End Get
+            Set(ByVal value As Table)
+                _mainTable = value
+                CurrentTable = value
+                If Host.MainWindow IsNot Nothing Then Host.MainWindow.ShowTable(value)
+            End Set
+        End Property
+        Private _mainTable As Table
         ''' <summary>The table that has the focus: the main table unless a form's grid has it.</summary>
         Public Property CurrentTable As Table
 
@@ -32,7 +42,7 @@ Namespace Foxtable
             Connections = New ConnectionsCollection
             RibbonTabs = New RibbonMenu.ItemCollection
             ContextMenus = New RibbonMenu.ItemCollection
-            MainTable = Nothing
+            _mainTable = Nothing
             CurrentTable = Nothing
         End Sub
 
@@ -161,13 +171,12 @@ Namespace Foxtable
             End Set
         End Property
 
+        ''' <summary>A variable's value: Nothing for one never set; setting one not declared declares it.</summary>
         Public Property Var(ByVal name As String) As Object
             Get
-                If Not values.ContainsKey(name) Then Throw New ArgumentException("变量 " & name & " 不存在")
-                Return values(name)
+                Return If(values.ContainsKey(name), values(name), Nothing)
             End Get
             Set(ByVal value As Object)
-                If Not values.ContainsKey(name) Then Throw New ArgumentException("变量 " & name & " 不存在")
                 values(name) = value
             End Set
         End Property

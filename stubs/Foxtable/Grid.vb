@@ -192,10 +192,11 @@ Namespace Foxtable
         ''' <summary>The value of the current cell (current row, ColSel).</summary>
         Public Property Value As Object
             Get
+                If Current Is Nothing OrElse ColSel < 0 Then Return Nothing
                 Return Current(Cols(ColSel).Name)
             End Get
             Set(ByVal v As Object)
-                Current(Cols(ColSel).Name) = v
+                If Current IsNot Nothing AndAlso ColSel >= 0 Then Current(Cols(ColSel).Name) = v
             End Set
         End Property
 

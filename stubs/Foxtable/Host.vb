@@ -52,6 +52,11 @@ Namespace Foxtable
             Return True
         End Function
 
+        ''' <summary>The host's idle tick: SystemIdle of the ribbon part.</summary>
+        Public Shared Sub Idle()
+            If IsOpen Then RibbonMenu.RibbonLoader.RaiseHost("SystemIdle")
+        End Sub
+
         ''' <summary>Raises BeforeCloseProject; True when the project let itself be closed.</summary>
         Public Shared Function CloseProject() As Boolean
             If Not IsOpen Then Return True

@@ -1,21 +1,80 @@
-' Stand-in of the host: its main window. Closing it raises BeforeCloseProject, which may cancel.
+' Stand-in of the host: its main window: the ribbon as a plain menu bar, the main table in a
+' grid and a status line. Closing it raises BeforeCloseProject, which may cancel; its idle ticks
+' raise SystemIdle.
 Imports System.Windows.Forms
 
 Namespace Foxtable
 
     Public Class MainForm
         Inherits Form
+        Private grid As New DataGridView With {.Dock = DockStyle.Fill, .AllowUserToAddRows = False}
+        Private ReadOnly status As New StatusStrip
+        Private ReadOnly statusText As New ToolStripStatusLabel
 
         Public Sub New()
             Text = IO.Path.GetFileName(FileSystem.Map(ProjectPath).TrimEnd(IO.Path.DirectorySeparatorChar))
             Width = 1000
             Height = 700
             StartPosition = FormStartPosition.CenterScreen
+            Dim menu As New MenuStrip
+            For Each t As RibbonMenu.RibbonItem In RibbonTabs
+                menu.Items.Add(MenuItem(t))
+            Next
+            status.Items.Add(statusText)
+            Controls.Add(grid)
+            Controls.Add(menu)
+            Controls.Add(status)
+            MainMenuStrip = menu
+            AddHandler Application.Idle, AddressOf OnIdle
+            If MainTable IsNot Nothing Then ShowTable(MainTable)
+        End Sub
+
+        ''' <summary>A menu entry for a ribbon item: tabs and groups open their items; an item's click uses it.</summary>
+        Private Function MenuItem(ByVal item As RibbonMenu.RibbonItem) As ToolStripMenuItem
+            Dim m As New ToolStripMenuItem(item.Text)
+            For Each child As RibbonMenu.RibbonItem In item.Items
+                m.DropDownItems.Add(MenuItem(child))
+            Next
+            AddHandler m.DropDownOpening, Sub(s, e)
+                                              If TypeOf item Is RibbonMenu.Tab Then CType(item, RibbonMenu.Tab).Select()
+                                              For Each sub_ As ToolStripMenuItem In m.DropDownItems.OfType(Of ToolStripMenuItem)()
+                                                  Dim r As RibbonMenu.RibbonItem = CType(sub_.Tag, RibbonMenu.RibbonItem)
+                                                  sub_.Enabled = r.Enabled
+                                                  sub_.Visible = r.Visible
+                                                  If TypeOf r Is RibbonMenu.ToggleButton Then sub_.Checked = CType(r, RibbonMenu.ToggleButton).Pressed
+                                                  If TypeOf r Is RibbonMenu.CheckBox Then sub_.Checked = CType(r, RibbonMenu.CheckBox).Checked
+                                              Next
+                                          End Sub
+            If item.Items.Count = 0 Then AddHandler m.Click, Sub(s, e) item.PerformClick()
+            m.Tag = item
+            Return m
+        End Function
+
+        ''' <summary>Shows a table in a new grid, so that only its events are raised from there.</summary>
+        Public Sub ShowTable(ByVal t As Table)
+            If t Is Nothing Then Return
+            Dim g As New DataGridView With {.Dock = DockStyle.Fill, .AllowUserToAddRows = False}
+            Controls.Remove(grid)
+            grid.Dispose()
+            grid = g
+            Controls.Add(grid)
+            grid.BringToFront()
+            t.Bind(grid)
+        End Sub
+
+        Private Sub OnIdle(ByVal sender As Object, ByVal e As EventArgs)
+            Host.Idle()
+            statusText.Text = RibbonMenu.StatusBar.DefaultMessage & "  " & RibbonMenu.StatusBar.Message3
         End Sub
 
         Protected Overrides Sub OnFormClosing(ByVal e As FormClosingEventArgs)
             If Not Host.CloseProject() Then e.Cancel = True
             MyBase.OnFormClosing(e)
+        End Sub
+
+        Protected Overrides Sub OnFormClosed(ByVal e As FormClosedEventArgs)
+            RemoveHandler Application.Idle, AddressOf OnIdle
+            MyBase.OnFormClosed(e)
         End Sub
     End Class
 

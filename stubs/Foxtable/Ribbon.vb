@@ -28,9 +28,16 @@ Namespace Foxtable.RibbonMenu
             Return New RibbonButtonEventArgs(Me)
         End Function
 
-        ''' <summary>Uses the item as a click would.</summary>
+        ''' <summary>Uses the item as a click would: its own Click, then the host's Click of any ribbon item.</summary>
         Public Overridable Sub PerformClick()
-            If Enabled Then Raise("Click")
+            If Not Enabled Then Return
+            Raise("Click")
+            RaiseHostClick()
+        End Sub
+
+        Protected Sub RaiseHostClick()
+            If TypeOf Me Is ContextCommand Then Return
+            RibbonLoader.RaiseHost("Click", New RibbonEventArgs(Me))
         End Sub
 
         Default Public ReadOnly Property Item(ByVal name As String) As Object
@@ -82,6 +89,13 @@ Namespace Foxtable.RibbonMenu
     Public Class Tab
         Inherits RibbonItem
         Public Property Selected As Boolean
+        ''' <summary>Selects the tab as a click on it would, raising SelectTab.</summary>
+        Public Sub [Select]()
+            For Each t As Tab In GlobalProperties.RibbonTabs
+                t.Selected = t Is Me
+            Next
+            Raise("SelectTab")
+        End Sub
         Public ReadOnly Property Groups As ItemCollection
             Get
                 Return Items
@@ -143,6 +157,7 @@ Namespace Foxtable.RibbonMenu
             If Not Enabled Then Return
             Pressed = Not Pressed
             Raise("Click")
+            RaiseHostClick()
         End Sub
     End Class
 
@@ -166,6 +181,7 @@ Namespace Foxtable.RibbonMenu
             If Not Enabled Then Return
             Checked = Not Checked
             Raise("Click")
+            RaiseHostClick()
         End Sub
     End Class
 
@@ -227,6 +243,7 @@ Namespace Foxtable.RibbonMenu
                 Dim path As String = p(0).Trim()
                 Dim kind As String = p(1).Trim()
                 If kind = "Host" Then
+                    HostHandlers.Clear()
                     HostHandlers.AddRange(p(3).Split(","c).Select(Function(h) h.Trim()))
                     Continue For
                 End If
@@ -248,6 +265,13 @@ Namespace Foxtable.RibbonMenu
 
         ''' <summary>The ribbon part's handlers of the host itself (SystemIdle_…, AfterSelRangeChange_…).</summary>
         Public Shared ReadOnly HostHandlers As New List(Of String)
+
+        ''' <summary>Raises the host's own handler for an event (SystemIdle, Click …) in the ribbon part.</summary>
+        Public Shared Sub RaiseHost(ByVal eventName As String, ByVal ParamArray args() As Object)
+            For Each h As String In HostHandlers
+                If h.StartsWith(eventName & "_", StringComparison.OrdinalIgnoreCase) Then Host.Raise("RibbonEvents", h, args)
+            Next
+        End Sub
     End Class
 
 End Namespace
