@@ -14,6 +14,11 @@ Namespace Foxtable
         ''' <summary>The forms asked to open, in that order.</summary>
         Public ReadOnly Property OpenLog As New List(Of String)
 
+        ''' <summary>The forms open now, in the order they opened.</summary>
+        Public Function OpenForms() As List(Of WinForm.Form)
+            Return OpenLog.Distinct().Select(Function(n) items(n)).Where(Function(f) f.Opened).ToList()
+        End Function
+
         Friend Sub CloseAll()
             For Each f As WinForm.Form In items.Values.ToList()
                 If f.Opened Then f.BaseForm.Dispose()

@@ -45,10 +45,10 @@ Namespace Foxtable
             DataModel.LoadOuterTables()
             Raise("ProjectEvents", "Initialize")
             IsOpen = True
-            Raise("ProjectEvents", "AfterOpenProject")
             For Each name As String In Settings.List("Project", "AutoOpen")
                 GlobalProperties.Forms(name).Open()
             Next
+            Raise("ProjectEvents", "AfterOpenProject")
             Return True
         End Function
 

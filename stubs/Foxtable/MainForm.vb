@@ -67,6 +67,15 @@ Namespace Foxtable
             statusText.Text = RibbonMenu.StatusBar.DefaultMessage & "  " & RibbonMenu.StatusBar.Message3
         End Sub
 
+        ''' <summary>The project's forms opened with the project stay above the main window.</summary>
+        Protected Overrides Sub OnShown(ByVal e As EventArgs)
+            MyBase.OnShown(e)
+            For Each f As WinForm.Form In Forms.OpenForms()
+                f.BaseForm.Owner = Me
+                f.BaseForm.BringToFront()
+            Next
+        End Sub
+
         Protected Overrides Sub OnFormClosing(ByVal e As FormClosingEventArgs)
             If Not Host.CloseProject() Then e.Cancel = True
             MyBase.OnFormClosing(e)

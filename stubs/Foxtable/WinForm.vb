@@ -1,6 +1,7 @@
 ' Stand-in of the host: the project's forms and their controls (WinForm.*), each wrapping a
 ' System.Windows.Forms control. A form is built from its definition Forms/<name>.txt in the
-' project folder: one line a control, "name <TAB> kind <TAB> handlers", the form itself named "*".
+' project folder: one line a control, "name <TAB> kind <TAB> handlers [<TAB> caption]", the form
+' itself named "*".
 ' A handler "Event_id" is raised into the part that Project.ini names as FormEvents.
 Imports System.IO
 Imports SWF = System.Windows.Forms
@@ -95,6 +96,7 @@ Namespace Foxtable.WinForm
                 End If
                 Dim c As Control = Control.Create(p(1).Trim(), p(0).Trim(), Me)
                 c.Handlers.AddRange(handlers.Select(Function(h) h.Trim()))
+                If p.Length > 3 AndAlso p(3).Trim() <> "" Then c.BaseControl.Text = p(3).Trim()
                 _controls.Add(c)
             Next
         End Sub
