@@ -41,4 +41,20 @@ Public Class LoginTests
         Assert.Equal(0L, LogCount("进入系统"))
     End Sub
 
+    <Fact>
+    Public Sub TheMainWindowListsRegionsAndMediaPricedOnTheDate()
+        TestProject.Open()
+        TestProject.Sql("insert into 采集_价格体系 (区域, 媒体名称, 价格体系, 起, 止) values (@p0, @p1, @p2, @p3, @p4), (@p5, @p6, @p7, @p8, @p9)",
+                        "广州", "羊城晚报", "2010版", #1/1/2010#, #12/31/2010#, "深圳", "深圳特区报", "2011版", #1/1/2011#, #12/31/2011#)
+        LoginTests.LogIn()
+        Dim main As WinForm.Form = GlobalProperties.Forms("主窗口")
+        main.Controls("DateTimePicker1").Value = #3/2/2010#
+        Assert.Equal("星期二", main.Controls("TextBox1").Value)
+        Assert.Equal("广州", main.Controls("ComboBox1").ComboList)
+        Assert.Equal(#3/2/2010#, main.Controls("DateTimePicker2").Value)
+        main.Controls("ComboBox1").Value = "广州"
+        Assert.Equal("广州", GlobalProperties.Vars("Dq"))
+        Assert.Equal("羊城晚报", main.Controls("ComboBox2").ComboList)
+    End Sub
+
 End Class

@@ -29,6 +29,9 @@ Namespace Foxtable
         ''' <summary>Opens a project folder in the host's order of events; False when the project cancelled it.</summary>
         Public Shared Function OpenProject(ByVal folder As String) As Boolean
             folder = Path.GetFullPath(folder)
+            ' The code was written for a Chinese system: dates and numbers format as there.
+            Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("zh-CN")
+            Globalization.CultureInfo.DefaultThreadCurrentCulture = Threading.Thread.CurrentThread.CurrentCulture
             GlobalProperties.Reset(folder & Path.DirectorySeparatorChar)
             Settings = New IniFile(Path.Combine(folder, "Project.ini"))
             LoadParts()

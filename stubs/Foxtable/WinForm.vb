@@ -346,10 +346,11 @@ Namespace Foxtable.WinForm
     Public Class TextBox
         Inherits Control
         Public Sub New(ByVal name As String, ByVal form As Form)
-            MyBase.New(name, form, New SWF.TextBox With {.Width = 160})
+            Me.New(name, form, New SWF.TextBox With {.Width = 160})
         End Sub
         Public Sub New(ByVal name As String, ByVal form As Form, ByVal base As SWF.Control)
             MyBase.New(name, form, base)
+            AddHandler base.TextChanged, Sub(s, e) Raise("ValueChanged", New ControlEventArgs(form, Me))
         End Sub
         Public Property MaxLength As Integer
             Get
