@@ -123,7 +123,7 @@ Public Class GlobalFunctionsTests
         Execute("Filter", t, ",")
         Assert.Equal("", t.Filter)
         Execute("Format", t)
-        Assert.Null(t.DataTable.DataRows(1)("面积"))
+        Assert.True(t.DataTable.DataRows(1).IsNull("面积"))
         Assert.Equal("0.00", t.DataTable.DataCols("面积").Format)
     End Sub
 

@@ -93,6 +93,7 @@ Namespace Foxtable
             Me.Part = part
             Base = New System.Data.DataTable(name)
             DataCols = New DataColCollection(Me)
+            AddHandler Base.ColumnChanging, AddressOf OnColumnChanging
             AddHandler Base.ColumnChanged, AddressOf OnColumnChanged
             AddHandler Base.RowChanged, AddressOf OnRowChanged
             AddHandler Base.RowDeleted, AddressOf OnRowDeleted
@@ -136,6 +137,11 @@ Namespace Foxtable
             If String.IsNullOrEmpty(Part) OrElse Not Host.Parts.ContainsKey(Part) Then Return False
             Return Host.Invoke(Host.Parts(Part), method, New Object() {e})
         End Function
+
+        Private Sub OnColumnChanging(ByVal sender As Object, ByVal e As System.Data.DataColumnChangeEventArgs)
+            If e.Row.RowState = System.Data.DataRowState.Detached Then Return
+            RaiseEvent_("DataColChanging", New DataColEventArgs(Me, Wrap(e.Row), DataCols(e.Column.ColumnName), e.ProposedValue))
+        End Sub
 
         Private Sub OnColumnChanged(ByVal sender As Object, ByVal e As System.Data.DataColumnChangeEventArgs)
             If e.Row.RowState = System.Data.DataRowState.Detached Then Return
@@ -414,11 +420,14 @@ Namespace Foxtable
             Base = row
         End Sub
 
-        ''' <summary>A value; Nothing for a null. Setting Nothing stores a null.</summary>
+        ''' <summary>A value; a null reads as 0 in a numeric column, False in a logical one, else Nothing
+        ''' (IsNull tells a null). Setting Nothing stores a null.</summary>
         Default Public Property Item(ByVal col As String) As Object
             Get
                 Dim v As Object = Base(col)
-                Return If(v Is DBNull.Value, Nothing, v)
+                If v IsNot DBNull.Value Then Return v
+                Dim t As Type = Base.Table.Columns(col).DataType
+                Return If(t.IsValueType AndAlso t IsNot GetType(Date), Activator.CreateInstance(t), Nothing)
             End Get
             Set(ByVal value As Object)
                 Base(col) = ToColumn(Base.Table.Columns(col), value)

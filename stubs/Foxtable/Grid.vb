@@ -296,6 +296,31 @@ Namespace Foxtable
         Public Sub Focus()
         End Sub
 
+        ''' <summary>A user's edit of a cell: PrepareEdit, ValidateEdit (either may cancel), the value set
+        ''' (DataColChanging, DataColChanged), AfterEdit. False when the edit was cancelled.</summary>
+        Public Function Edit(ByVal row As Integer, ByVal col As String, ByVal text As String) As Boolean
+            Position = row
+            ColSel = Cols.IndexOf(col)
+            Dim r As Row = Rows(row)
+            Dim c As Col = Cols(col)
+            Dim prepare As New RowColEventArgs(Me, r, c)
+            DataTable.RaiseEvent_("PrepareEdit", prepare)
+            If prepare.Cancel OrElse Not AllowEdit OrElse Not c.AllowEdit OrElse r.Locked Then Return False
+            Dim validate As New ValidateEditEventArgs(Me, r, c, text)
+            DataTable.RaiseEvent_("ValidateEdit", validate)
+            If validate.Cancel Then Return False
+            r(col) = If(validate.Text = "", Nothing, CObj(validate.Text))
+            DataTable.RaiseEvent_("AfterEdit", New RowColEventArgs(Me, r, c))
+            Return True
+        End Function
+
+        ''' <summary>A key pressed in the grid: KeyDown; False when the handler cancelled the key.</summary>
+        Public Function PressKey(ByVal key As System.Windows.Forms.Keys) As Boolean
+            Dim a As New KeyEventArgs(Me, key)
+            DataTable.RaiseEvent_("KeyDown", a)
+            Return Not a.Cancel
+        End Function
+
         ''' <summary>Shows the table in a grid control: edits and keys there raise the table's events.</summary>
         Friend Sub Bind(ByVal g As System.Windows.Forms.DataGridView)
             g.DataSource = View
@@ -304,11 +329,7 @@ Namespace Foxtable
                                                  ColSel = Cols.IndexOf(g.Columns(g.CurrentCell.ColumnIndex).DataPropertyName)
                                                  Position = g.CurrentCell.RowIndex
                                              End Sub
-            AddHandler g.KeyDown, Sub(s, e)
-                                      Dim a As New KeyEventArgs(Me, e.KeyData)
-                                      DataTable.RaiseEvent_("KeyDown", a)
-                                      If a.Cancel Then e.Handled = True
-                                  End Sub
+            AddHandler g.KeyDown, Sub(s, e) e.Handled = Not PressKey(e.KeyData)
             AddHandler g.CellDoubleClick, Sub(s, e) DataTable.RaiseEvent_("DoubleClick", New RowColEventArgs(Me, If(e.RowIndex >= 0, Rows(e.RowIndex), Nothing), If(e.ColumnIndex >= 0, Cols(g.Columns(e.ColumnIndex).DataPropertyName), Nothing)))
             AddHandler g.CellBeginEdit, Sub(s, e)
                                             Dim a As New RowColEventArgs(Me, Rows(e.RowIndex), Cols(g.Columns(e.ColumnIndex).DataPropertyName))
