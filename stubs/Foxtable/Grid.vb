@@ -200,6 +200,15 @@ Namespace Foxtable
             End Set
         End Property
 
+        Default Public Property Item(ByVal index As Integer, ByVal col As Integer) As Object
+            Get
+                Return Item(index, Cols(col).Name)
+            End Get
+            Set(ByVal value As Object)
+                Item(index, Cols(col).Name) = value
+            End Set
+        End Property
+
         ''' <summary>A cell of a visible row; the third argument, kept for the code's calls, changes nothing here.</summary>
         Default Public Property Item(ByVal index As Integer, ByVal col As String, Optional ByVal original As Boolean = False) As Object
             Get
