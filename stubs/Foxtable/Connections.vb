@@ -44,7 +44,8 @@ Namespace Foxtable
             db.Open()
             SqliteFunction.RegisterFunction(GetType(DatePartFunction))
             SqliteFunction.RegisterFunction(GetType(ConvertFunction))
-            Dim schema As String = Path.Combine(FileSystem.Map(ProjectPath), Name & ".sql")
+            Dim schemaName As String = Host.Settings?.Value("Schemas", Name)
+            Dim schema As String = Path.Combine(FileSystem.Map(ProjectPath), If(String.IsNullOrEmpty(schemaName), Name & ".sql", schemaName))
             If isNew AndAlso System.IO.File.Exists(schema) Then
                 Using cmd As New SqliteCommand(System.IO.File.ReadAllText(schema), db)
                     cmd.ExecuteNonQuery()

@@ -41,7 +41,7 @@ Namespace Foxtable
             DataModel.LoadProjectTables()
             RibbonMenu.RibbonLoader.Load(Path.Combine(folder, "Ribbon.txt"), GlobalProperties.RibbonTabs, GlobalProperties.ContextMenus)
             For Each name As String In Settings.List("Project", "OuterDataSources")
-                Dim c As New BeforeConnectOuterDataSourceEventArgs With {.Name = name, .ProjectPath = GlobalProperties.ProjectPath}
+                Dim c As New BeforeConnectOuterDataSourceEventArgs With {.Name = name, .ProjectPath = GlobalProperties.ProjectPath, .ConnectionString = Settings.Value("Connections", name)}
                 Raise("ProjectEvents", "BeforeConnectOuterDataSource", c)
                 GlobalProperties.Connections.Add(name, c.ConnectionString)
             Next
