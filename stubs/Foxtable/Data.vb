@@ -50,7 +50,8 @@ Namespace Foxtable
         Public Property SourceName As String = ""
         Public Property SourceTable As String = ""
         Public Property LoadFilter As String = ""
-        Public Property LoadTop As Integer
+        ''' <summary>The rows a page loads: a number, or "" (or 0) to load them all.</summary>
+        Public Property LoadTop As Object = 0
         Public Property LoadOrder As String = ""
 
         ''' <summary>The grid styles: only the colours the code sets are held.</summary>
@@ -59,9 +60,9 @@ Namespace Foxtable
         ''' <summary>For a table loaded a page at a time (LoadTop rows a page): the number of pages less one.</summary>
         Public ReadOnly Property TotalPages As Integer
             Get
-                If SourceName = "" OrElse LoadTop <= 0 Then Return 0
+                If SourceName = "" OrElse PageRows <= 0 Then Return 0
                 Dim n As Integer = CInt(SqlLayer.Query(SourceName, "select count(*) from [" & SourceTable & "]" & If(LoadFilter <> "", " where " & LoadFilter, "")).Rows(0)(0))
-                Return Math.Max(0, (n - 1) \ LoadTop)
+                Return Math.Max(0, (n - 1) \ PageRows)
             End Get
         End Property
 
@@ -84,9 +85,15 @@ Namespace Foxtable
             If SourceName = "" Then Return
             Dim sql As String = "select * from [" & SourceTable & "]" &
                 If(LoadFilter <> "", " where " & LoadFilter, "") & If(LoadOrder <> "", " order by " & LoadOrder, "") &
-                If(LoadTop > 0, " limit " & LoadTop & " offset " & (LoadTop * LoadPage), "")
+                If(PageRows > 0, " limit " & PageRows & " offset " & (PageRows * LoadPage), "")
             Fill(SqlLayer.Query(SourceName, sql))
         End Sub
+
+        Private ReadOnly Property PageRows As Integer
+            Get
+                Return CInt(Val(Convert.ToString(LoadTop)))
+            End Get
+        End Property
 
         Public Sub New(ByVal name As String, Optional ByVal part As String = "")
             Me.Name = name
@@ -108,6 +115,7 @@ Namespace Foxtable
 
         ''' <summary>Replaces the columns and rows by those of a query result.</summary>
         Public Sub Fill(ByVal t As System.Data.DataTable)
+            If Table IsNot Nothing Then Table.Reset()
             Base.Rows.Clear()
             Base.Columns.Clear()
             DataCols.Clear()
@@ -119,7 +127,6 @@ Namespace Foxtable
                 Base.Rows.Add(r.ItemArray.Select(Function(v) If(TypeOf v Is Long, CObj(CInt(v)), v)).ToArray())
             Next
             Base.AcceptChanges()
-            If Table IsNot Nothing Then Table.Reset()
         End Sub
 
         ''' <summary>The distinct values of a column, "a|b|c", in order.</summary>
@@ -420,13 +427,14 @@ Namespace Foxtable
             Base = row
         End Sub
 
-        ''' <summary>A value; a null reads as 0 in a numeric column, False in a logical one, else Nothing
-        ''' (IsNull tells a null). Setting Nothing stores a null.</summary>
+        ''' <summary>A value; a null reads as 0 in a numeric column, False in a logical one, "" in a text
+        ''' one, else Nothing (IsNull tells a null). Setting Nothing stores a null.</summary>
         Default Public Property Item(ByVal col As String) As Object
             Get
                 Dim v As Object = Base(col)
                 If v IsNot DBNull.Value Then Return v
                 Dim t As Type = Base.Table.Columns(col).DataType
+                If t Is GetType(String) Then Return ""
                 Return If(t.IsValueType AndAlso t IsNot GetType(Date), Activator.CreateInstance(t), Nothing)
             End Get
             Set(ByVal value As Object)

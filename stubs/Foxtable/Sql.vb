@@ -142,6 +142,9 @@ Namespace Foxtable
             ' UPDATE t SET … FROM t WHERE … : the target repeated in FROM is dropped.
             Dim upd As Match = Regex.Match(s, "^\s*update\s+(\[?[^\s\]]+\]?)\s+set\s+(.*?)\s+from\s+\1(\s+where\s+.*)?$", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
             If upd.Success Then s = "UPDATE " & upd.Groups(1).Value & " SET " & upd.Groups(2).Value & upd.Groups(3).Value
+            ' UPDATE t SET … FROM t A, u B WHERE … : the target takes the alias A, the other tables stay in FROM.
+            upd = Regex.Match(s, "^\s*update\s+(\[?[^\s\]]+\]?)\s+set\s+(.*?)\s+from\s+\1\s+(\w+)\s*,\s*(.*)$", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
+            If upd.Success Then s = "UPDATE " & upd.Groups(1).Value & " AS " & upd.Groups(3).Value & " SET " & upd.Groups(2).Value & " FROM " & upd.Groups(4).Value
             Return s
         End Function
 

@@ -1,7 +1,7 @@
 ' Stand-in of the host: the project's forms and their controls (WinForm.*), each wrapping a
 ' System.Windows.Forms control. A form is built from its definition Forms/<name>.txt in the
-' project folder: one line a control, "name <TAB> kind <TAB> handlers [<TAB> caption]", the form
-' itself named "*".
+' project folder: one line a control, "name <TAB> kind <TAB> handlers [<TAB> caption [<TAB> table.column]]",
+' the form itself named "*"; the last field binds a text box to a column (see Entry.vb).
 ' A handler "Event_id" is raised into the part that Project.ini names as FormEvents.
 Imports System.IO
 Imports SWF = System.Windows.Forms
@@ -97,6 +97,7 @@ Namespace Foxtable.WinForm
                 Dim c As Control = Control.Create(p(1).Trim(), p(0).Trim(), Me)
                 c.Handlers.AddRange(handlers.Select(Function(h) h.Trim()))
                 If p.Length > 3 AndAlso p(3).Trim() <> "" Then c.BaseControl.Text = p(3).Trim()
+                If p.Length > 4 AndAlso p(4).Trim() <> "" Then CType(c, TextBox).Bind(p(4).Trim())
                 _controls.Add(c)
             Next
         End Sub
@@ -167,7 +168,7 @@ Namespace Foxtable.WinForm
     End Class
 
     ''' <summary>A control of a form: its name, the wrapped control and the handlers bound to it.</summary>
-    Public Class Control
+    Partial Public Class Control
         Public ReadOnly Property Name As String
         Public ReadOnly Property Form As Form
         Public ReadOnly Property BaseControl As SWF.Control
@@ -343,7 +344,7 @@ Namespace Foxtable.WinForm
     End Class
 
     ''' <summary>A text box; BindingField binds it to "table.column" of a grid's current row.</summary>
-    Public Class TextBox
+    Partial Public Class TextBox
         Inherits Control
         Public Sub New(ByVal name As String, ByVal form As Form)
             Me.New(name, form, New SWF.TextBox With {.Width = 160})
@@ -373,6 +374,7 @@ Namespace Foxtable.WinForm
         Public Property BinDingField2 As String
         Public Property Multiline As Boolean
         Public Sub WriteValue()
+            WriteBound()
         End Sub
     End Class
 
@@ -702,6 +704,7 @@ Namespace Foxtable.WinForm
             Dim tableName As String = form.Name & "_" & name
             If Not DataTables.Contains(tableName) Then DataTables.Add(New DataTable(tableName))
             Grid.Bind(CType(BaseControl, SWF.DataGridView))
+            AddHandler BaseControl.Enter, Sub(s, e) CurrentTable = Grid
         End Sub
         ''' <summary>The grid's own table (Tables("form_name")).</summary>
         Public ReadOnly Property Grid As Foxtable.Table
@@ -895,7 +898,7 @@ Namespace Foxtable.WinForm
     End Class
 
     ''' <summary>A tree view; BuildTree groups a table's rows into levels by columns.</summary>
-    Public Class TreeView
+    Partial Public Class TreeView
         Inherits Control
         Public Sub New(ByVal name As String, ByVal form As Form)
             MyBase.New(name, form, New SWF.TreeView With {.Width = 220, .Height = 260})

@@ -1,0 +1,90 @@
+' Part 026: the forms that enter and edit ad records and page layouts, driven as their user does.
+Imports System.Windows.Forms
+
+Public Class EntryFormsTests
+
+    Private Shared Function F(ByVal name As String) As WinForm.Form
+        Return GlobalProperties.Forms(name)
+    End Function
+
+    Private Shared Function Tb(ByVal name As String) As Table
+        Return GlobalProperties.Tables(name)
+    End Function
+
+    ''' <summary>One medium's maintenance lists and prices, and a brand; logged in, the main window set to 2010-3-2.</summary>
+    Private Shared Sub Seed()
+        TestProject.Open()
+        Dim m As String = "@p0, @p1, "
+        Dim gz() As Object = {"广州", "羊城晚报"}
+        TestProject.Sql("insert into 采集_媒体列表 (区域, 媒体名称, 媒体代码) values (" & m & "@p2)", gz.Concat({"YC"}).ToArray())
+        TestProject.Sql("insert into 采集_价格体系 (区域, 媒体名称, 价格体系, 起, 止) values (" & m & "@p2, @p3, @p4)", gz.Concat({"2010版", #1/1/2010#, #12/31/2010#}).ToArray())
+        TestProject.Sql("insert into 采集_叠类 (区域, 媒体名称, 版面叠次, 叠次名称, 报型) values (" & m & "@p2, @p3, @p4), (" & m & "@p5, @p6, @p4)", gz.Concat({"A叠", "要闻", "对开", "B叠", "经济"}).ToArray())
+        TestProject.Sql("insert into 采集_广告类型 (区域, 媒体名称, 广告类型) values (" & m & "@p2)", gz.Concat({"品牌"}).ToArray())
+        TestProject.Sql("insert into 采集_计价版位 (区域, 媒体名称, 价格体系, 广告类型, 计价版位) values (" & m & "@p2, @p3, @p4)", gz.Concat({"2010版", "品牌", "普通"}).ToArray())
+        TestProject.Sql("insert into 采集_广告颜色 (广告颜色) values (@p0)", "彩色")
+        TestProject.Sql("insert into 采集_规格列表 (区域, 媒体名称, 规格, 高, 宽, 尺寸, 面积) values (" & m & "@p2, 2, 3, @p3, 6)", gz.Concat({"半版", "2×3"}).ToArray())
+        TestProject.Sql("insert into 采集_刊例价格 (区域, 媒体名称, 价格体系, 广告类型, 计价版位, 规格, 尺寸, 适应周期, 彩色) values (" & m & "@p2, @p3, @p4, @p5, @p6, @p7, 1000)",
+                        gz.Concat({"2010版", "品牌", "普通", "半版", "2×3", "星期二"}).ToArray())
+        TestProject.Sql("insert into 采集_行业设置 (区域, 媒体名称, 价格体系, 一级行业, 二级行业, 扣率) values (" & m & "@p2, @p3, @p4, 0.5)", gz.Concat({"2010版", "家电", "空调"}).ToArray())
+        TestProject.Sql("insert into ys_客户资料 (客户类型, 品牌, 一级行业, 二级行业, 广告主) values (@p0, @p1, @p2, @p3, @p4)", "非代理", "美的", "家电", "空调", "美的集团")
+        TestProject.Sql("insert into ys_商品名称 (品牌, 一级行业, 商品名称) values (@p0, @p1, @p2), (@p0, @p1, @p3)", "美的", "家电", "变频空调", "冰箱")
+        LoginTests.LogIn()
+        Dim main As WinForm.Form = F("主窗口")
+        main.Controls("DateTimePicker1").Value = #3/2/2010#
+        main.Controls("ComboBox1").Value = "广州"
+    End Sub
+
+    ''' <summary>The main window's entry state for the medium (a new ad row), and the entry form opened from it.</summary>
+    Private Shared Function OpenEntry() As WinForm.Form
+        F("主窗口").Controls("ComboBox2").Value = "羊城晚报"
+        F("主窗口").Controls("Button_c1555b9f").PerformClick()
+        F("主窗口").Controls("Button1").PerformClick()
+        Return Active(F("录入窗口"))
+    End Function
+
+    ''' <summary>A form brought to the front, as its user would click it.</summary>
+    Private Shared Function Active(ByVal form As WinForm.Form) As WinForm.Form
+        form.BaseForm.Activate()
+        Application.DoEvents()
+        Return form
+    End Function
+
+    ''' <summary>Enters an entry field, types into it and presses Enter to take the one row its pick list keeps.</summary>
+    Private Shared Sub Pick(ByVal form As WinForm.Form, ByVal box As String, Optional ByVal typed As String = "")
+        form.Controls(box).Select()
+        If typed <> "" Then form.Controls(box).Value = typed
+        form.Controls(box).PressKey(Keys.Enter)
+    End Sub
+
+    <Fact>
+    Public Sub ANewAdIsPickedFromTheListsPricedSavedAndLogged()
+        Seed()
+        Dim e As WinForm.Form = OpenEntry()
+        Dim r As Row = Tb("_录入").Current
+        Assert.Equal("星期二", r("计价周期"))
+        Pick(e, "TextBox1", "A")
+        Pick(e, "TextBox7")
+        Pick(e, "TextBox8")
+        Pick(e, "TextBox10")
+        Pick(e, "TextBox11")
+        Pick(e, "TextBox16", "美的")
+        Assert.Equal({"A叠", "要闻", "普通", "2×3", "家电", "美的集团"}, {r("版面叠次"), r("叠次名称"), r("计价版位"), r("尺寸"), r("一级行业"), r("广告主")})
+        Assert.Equal(6.0, r("面积"))
+        Assert.Equal(1000.0, r("刊例费用"))
+        Assert.Equal(500.0, r("推算费用"))
+        Assert.Equal("半版", e.Controls("TextBox11").Value)
+        e.Controls("Button_2ca661f9").PerformClick()
+        Assert.Equal(500.0, TestProject.Scalar("select 推算费用 from ys_广告数据 where 品牌='美的' and 日期='2010-03-02'"))
+        Assert.Equal(2L, LoginTests.LogCount("新增了一条广告监测数据"))
+    End Sub
+
+    <Fact>
+    Public Sub EntryNeedsTheMediumSet()
+        Seed()
+        Dialogs.Reset("OK")
+        F("主窗口").Controls("Button_c1555b9f").PerformClick()
+        Assert.Equal("警告|设置不完整,系统无法进入数据录入维护状态! ", Dialogs.Seen.Single())
+        Assert.Equal(0, Tb("_录入").Count)
+    End Sub
+
+End Class
