@@ -42,8 +42,11 @@ Public Class EntryFormsTests
         Return Active(F("录入窗口"))
     End Function
 
-    ''' <summary>A form brought to the front, as its user would click it.</summary>
+    ''' <summary>A form brought to the front, as its user would click it (shown anew: with no window manager
+    ''' a form left by a closed one takes the focus no other way).</summary>
     Private Shared Function Active(ByVal form As WinForm.Form) As WinForm.Form
+        form.BaseForm.Hide()
+        form.BaseForm.Show()
         form.BaseForm.Activate()
         Application.DoEvents()
         Return form
@@ -76,6 +79,56 @@ Public Class EntryFormsTests
         e.Controls("Button_2ca661f9").PerformClick()
         Assert.Equal(500.0, TestProject.Scalar("select 推算费用 from ys_广告数据 where 品牌='美的' and 日期='2010-03-02'"))
         Assert.Equal(2L, LoginTests.LogCount("新增了一条广告监测数据"))
+    End Sub
+
+    <Fact>
+    Public Sub PickListsAnswerTheirKeysAndADoubleClickEditsTheRow()
+        Seed()
+        Dim e As WinForm.Form = OpenEntry()
+        e.Controls("TextBox1").Select()
+        e.Controls("TextBox1").PressKey(Keys.Control Or Keys.Tab)
+        Dim c As WinForm.Form = Active(F("候选值"))
+        Dim t As Table = Tb("候选值_Table1")
+        Assert.Equal(2, t.Count)
+        t.PressKey(Keys.Up)
+        Assert.Same(c.Controls("TextBox1").BaseControl, c.BaseForm.ActiveControl)
+        c.Controls("TextBox1").PressKey(Keys.Down)
+        t.Position = 1
+        t.PressKey(Keys.Down)
+        Assert.Same(c.Controls("Button1").BaseControl, c.BaseForm.ActiveControl)
+        t.PressKey(Keys.Space)
+        Assert.True(t.Current.Checked)
+        t.PressKey(Keys.Enter)
+        Assert.False(c.Opened)
+        Assert.Equal("经济", Tb("_录入").Current("叠次名称"))
+        Assert.Equal("B叠", e.Controls("TextBox1").Value)
+        Pick(Active(e), "TextBox16", "美的")
+        e.Controls("TextBox22").Select()
+        e.Controls("TextBox22").PressKey(Keys.Control Or Keys.Tab)
+        Dim t2 As Table = Tb("候选值2_Table1")
+        t2.Position = t2.FindRow("商品名称='冰箱'")
+        t2.PressKey(Keys.Enter)
+        Assert.Equal("冰箱", Tb("_录入").Current("商品名称"))
+        e.Controls("TextBox22").PressKey(Keys.Control Or Keys.Tab)
+        t2.DoubleClickCell(t2.FindRow("商品名称='冰箱'"), "商品名称")
+        F("单值").Controls("TextBox1").Value = "双门冰箱"
+        F("单值").Controls("Button_d15d6192").PerformClick()
+        F("候选值2").Close()
+        Assert.Equal(1L, TestProject.Scalar("select count(*) from ys_商品名称 where 商品名称='双门冰箱'"))
+    End Sub
+
+    <Fact>
+    Public Sub ABrandWithAdsIsKeptWhenItsDeletionIsNotConfirmed()
+        Seed()
+        TestProject.Sql("insert into ys_广告数据 (品牌, 广告主, 一级行业, 二级行业, 三级行业) values (@p0, @p1, @p2, @p3, @p4)", "美的", "美的集团", "家电", "空调", "")
+        GlobalProperties.RibbonTabs("Sjlr")("Khzl")("Khzl").PerformClick()
+        F("候选值").Controls("TextBox1").Value = "美的"
+        Dim t As Table = Tb("候选值_Table1")
+        t.PressKey(Keys.Space)
+        Dialogs.Reset("OK", "Cancel")
+        F("候选值").Controls("Button_b42f3b9e").PerformClick()
+        Assert.Equal("信息提示|【美的】在数据库中存在对应的广告记录, 还要继续删除吗? ", Dialogs.Seen(1))
+        Assert.Equal(1, t.Count)
     End Sub
 
     <Fact>

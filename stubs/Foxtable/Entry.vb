@@ -1,8 +1,11 @@
 ' Stand-in of the host: what the entry forms use of it. A text box (or a box derived from one) that its
 ' form definition binds to "table.column" shows that column of the table's current row and writes what
 ' is typed there back into it (WriteValue, or on leaving the box); BindCol is the column bound.
+' A grid filled for editing with all the columns of one table of an outer data source saves its
+' changes back to that table.
 ' The user's own actions, as the tests drive them: a key pressed in a control, a tree node clicked,
 ' a grid cell double-clicked.
+Imports System.Text.RegularExpressions
 Imports SWF = System.Windows.Forms
 
 Namespace Foxtable.WinForm
@@ -95,6 +98,28 @@ Namespace Foxtable.WinForm
 End Namespace
 
 Namespace Foxtable
+
+    Partial Public Class DataTable
+        ''' <summary>Whether the table's outer source was taken from the query that last filled it.</summary>
+        Private sourceFromFill As Boolean
+
+        ''' <summary>After a fill: "select [top n] * from X" for editing makes X of that data source the table the
+        ''' changes are saved to; any other fill drops a source that an earlier fill gave.</summary>
+        Friend Sub TakeSource(ByVal sql As String, ByVal dataSource As String, ByVal [readOnly] As Boolean)
+            Dim m As Match = Regex.Match(sql, "^\s*select\s+(top\s+\d+\s+)?\*\s+from\s+\[?([^\s\]\(]+)\]?", RegexOptions.IgnoreCase)
+            If m.Success AndAlso Not [readOnly] AndAlso dataSource <> "" Then
+                If SourceName = "" OrElse sourceFromFill Then
+                    SourceName = dataSource
+                    SourceTable = m.Groups(2).Value
+                    sourceFromFill = True
+                End If
+            ElseIf sourceFromFill Then
+                SourceName = ""
+                SourceTable = ""
+                sourceFromFill = False
+            End If
+        End Sub
+    End Class
 
     Partial Public Class Table
         ''' <summary>A cell double-clicked: DoubleClick.</summary>

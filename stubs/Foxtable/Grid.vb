@@ -122,6 +122,7 @@ Namespace Foxtable
         ''' <summary>Loads the rows of a query: from a data source ("" for the host's own tables, written {name}).</summary>
         Public Sub Fill(ByVal sql As String, ByVal dataSource As String, Optional ByVal [readOnly] As Boolean = False)
             DataTable.Fill(SqlLayer.Query(dataSource, sql))
+            DataTable.TakeSource(sql, dataSource, [readOnly])
             AllowEdit = Not [readOnly]
         End Sub
 
