@@ -59,18 +59,22 @@ Public Class EntryFormsTests
         form.Controls(box).PressKey(Keys.Enter)
     End Sub
 
+    ''' <summary>An ad entered field by field: each field's pick list narrowed to one row and taken.</summary>
+    Private Shared Sub EnterAd(ByVal e As WinForm.Form)
+        Pick(e, "TextBox1", "A")
+        For Each box In {"TextBox7", "TextBox8", "TextBox10", "TextBox11"}
+            Pick(e, box)
+        Next
+        Pick(e, "TextBox16", "美的")
+    End Sub
+
     <Fact>
     Public Sub ANewAdIsPickedFromTheListsPricedSavedAndLogged()
         Seed()
         Dim e As WinForm.Form = OpenEntry()
         Dim r As Row = Tb("_录入").Current
         Assert.Equal("星期二", r("计价周期"))
-        Pick(e, "TextBox1", "A")
-        Pick(e, "TextBox7")
-        Pick(e, "TextBox8")
-        Pick(e, "TextBox10")
-        Pick(e, "TextBox11")
-        Pick(e, "TextBox16", "美的")
+        EnterAd(e)
         Assert.Equal({"A叠", "要闻", "普通", "2×3", "家电", "美的集团"}, {r("版面叠次"), r("叠次名称"), r("计价版位"), r("尺寸"), r("一级行业"), r("广告主")})
         Assert.Equal(6.0, r("面积"))
         Assert.Equal(1000.0, r("刊例费用"))
@@ -129,6 +133,86 @@ Public Class EntryFormsTests
         F("候选值").Controls("Button_b42f3b9e").PerformClick()
         Assert.Equal("信息提示|【美的】在数据库中存在对应的广告记录, 还要继续删除吗? ", Dialogs.Seen(1))
         Assert.Equal(1, t.Count)
+    End Sub
+
+    <Fact>
+    Public Sub CheckedBrandsAreMovedToAnotherIndustryWithTheirAds()
+        Seed()
+        TestProject.Sql("insert into 采集_行业列表 (一级行业, 二级行业) values (@p0, @p1), (@p0, @p2)", "家电", "空调", "冰箱")
+        TestProject.Sql("insert into ys_广告数据 (日期, 品牌, 广告主, 一级行业, 二级行业) values (@p0, @p1, @p2, @p3, @p4)", #3/2/2010#, "美的", "美的集团", "家电", "空调")
+        GlobalProperties.RibbonTabs("Sjlr")("Ppgl")("Hygl").PerformClick()
+        Dim b As WinForm.Form = F("品牌管理")
+        Dialogs.Reset("OK")
+        b.Controls("Button_942a926d").PerformClick()
+        Assert.Equal("信息提示|请先勾选需要调整的数据记录! ", Dialogs.Seen.Single())
+        b.Controls("TreeView1").ClickNode(b.Controls("TreeView1").Nodes("家电").Nodes("空调"))
+        Tb("品牌管理_Table1").Rows(0).Checked = True
+        Dialogs.Reset("OK", "OK")
+        b.Controls("Button_942a926d").PerformClick()
+        Dim t As Table = Tb("批量调整_Table1")
+        t.Position = t.FindRow("二级行业='冰箱'")
+        F("批量调整").Controls("CheckBox1").Checked = True
+        F("批量调整").Controls("Button_b8a775d9").PerformClick()
+        Assert.Equal("信息提示|批量数据已经调整完毕! ", Dialogs.Seen.Last())
+        Assert.Equal("冰箱", TestProject.Scalar("select 二级行业 from ys_客户资料 where 品牌='美的'"))
+        Assert.Equal("冰箱", TestProject.Scalar("select 二级行业 from ys_广告数据 where 品牌='美的'"))
+    End Sub
+
+    <Fact>
+    Public Sub SpaceAdjustingGivesEachMediumTheAreaOfItsSize()
+        Seed()
+        TestProject.Sql("update 采集_媒体列表 set 报型=@p0, 整版面积=100", "对开")
+        F("分组统计").Open()
+        F("分组统计").Controls("TextBox2").Value = "广州;羊城晚报"
+        F("分组统计").Controls("Button3").PerformClick()
+        Dim t As Table = Tb("占版调整_Table1")
+        Assert.Equal("", t(0, "规格"))
+        Assert.True(t.Edit(0, "规格", "半版"))
+        Assert.Equal(6.0, t(0, "面积"))
+    End Sub
+
+    <Fact>
+    Public Sub AnAdOfTwoAdvertisersIsSplitByRatios()
+        Seed()
+        Dim e As WinForm.Form = OpenEntry()
+        EnterAd(e)
+        e.Controls("CheckedComboBox1").Select()
+        e.Controls("CheckedComboBox1").Value = "美的集团,美的电器"
+        Dialogs.Reset("OK")
+        e.Controls("Button_2ca661f9").Select()
+        e.Controls("Button_2ca661f9").PerformClick()
+        Dim s As WinForm.Form = F("广告拆分")
+        s.Controls("TextBox1").Value = "0.6"
+        Dialogs.Reset("OK", "OK")
+        s.Controls("Button_3f007c40").PerformClick()
+        s.Controls("TextBox1").Value = "0.6|0.4"
+        s.Controls("Button_3f007c40").PerformClick()
+        Assert.Equal({"信息提示|分割比例的数量与广告主数量不相符! ", "信息提示|广告分拆成功! "}, Dialogs.Seen)
+        Dim t As Table = Tb("_录入")
+        Assert.Equal({"美的集团", "美的电器"}, t.Rows.Select(Function(x) x("广告主")))
+        Assert.Equal({1.8, 1.2}, t.Rows.Select(Function(x) Math.Round(CDbl(x("宽")), 5)))
+        Assert.Equal(1.2, CDbl(TestProject.Scalar("select 宽 from ys_广告数据 where 广告主='美的电器'")), 5)
+    End Sub
+
+    <Fact>
+    Public Sub RefreshingPricesRepricesTheAdsOfTheCheckedPriceInTheDates()
+        Seed()
+        TestProject.Sql("insert into ys_广告数据 (区域, 媒体名称, 日期, 广告类型, 计价版位, 规格, 尺寸, 计价周期, 套色, 广告条数, 扣率, 价格系数, 刊例费用) values (@p0, @p1, @p2, @p3, @p4, @p5, @p6, @p7, @p8, 2, 0.5, 1, 1)",
+                        "广州", "羊城晚报", #3/2/2010#, "品牌", "普通", "半版", "2×3", "星期二", "彩色")
+        GlobalProperties.RibbonTabs("Sjlr")("Lrsz")("Jgtx")("Jgtxgl").PerformClick()
+        Dim p As WinForm.Form = F("价格体系管理")
+        p.Controls("TreeView1").ClickNode(p.Controls("TreeView1").Nodes("广州").Nodes("羊城晚报").Nodes("2010版").Nodes("品牌"))
+        Dialogs.Reset("OK")
+        p.Controls("Button_69ee4f35").PerformClick()
+        Assert.Equal("信息提示|请先勾选要刷新的广告价格! ", Dialogs.Seen.Single())
+        Tb("价格体系管理_Table2").Rows(0).Checked = True
+        p.Controls("Button_69ee4f35").PerformClick()
+        Dim r As WinForm.Form = F("刷新价格")
+        Assert.Equal("广州 - 羊城晚报", r.Controls("TextBox1").Value)
+        r.Controls("DateTimePicker1").Value = #3/1/2010#
+        Dialogs.Reset("OK")
+        r.Controls("Button_ef34d37b").PerformClick()
+        Assert.Equal({1000.0, 1000.0}, New SQLCommand With {.ConnectionName = "监测数据库", .CommandText = "select 刊例费用, 推算费用 from ys_广告数据"}.ExecuteReader().DataRows(0).Base.ItemArray.Select(Function(v) CDbl(v)))
     End Sub
 
     <Fact>

@@ -77,11 +77,11 @@ Namespace Foxtable.WinForm
             End If
         End Sub
 
-        ''' <summary>Writes what the user typed into the current row's cell (a number only into a numeric column).</summary>
+        ''' <summary>Writes what the user typed over the current row's cell into it (a number only into a numeric column).</summary>
         Private Sub WriteBound()
             If BoundTable Is Nothing OrElse BoundTable.Current Is Nothing Then Return
             Dim r As Row = BoundTable.Current
-            If r.DataRow.Base Is shownRow AndAlso BaseControl.Text = shownText Then Return
+            If r.DataRow.Base IsNot shownRow OrElse BaseControl.Text = shownText Then Return
             Dim t As String = BaseControl.Text
             If BindCol.IsNumeric AndAlso t <> "" AndAlso Not IsNumeric(t) Then Return
             r(BindCol.Name) = If(t = "", Nothing, CObj(t))
@@ -122,6 +122,16 @@ Namespace Foxtable
     End Class
 
     Partial Public Class Table
+        ''' <summary>The new row of a clone: added as any row, but without BeforeAddDataRow, whose checks are
+        ''' for the rows the user adds (广告拆分 clones a row that those checks refuse to leave).</summary>
+        Friend Function AddClone() As Row
+            Dim r As System.Data.DataRow = DataTable.Base.NewRow()
+            DataTable.RaiseEvent_("DataRowAdding", New DataRowEventArgs(DataTable, New DataRow(DataTable, r)))
+            DataTable.Base.Rows.Add(r)
+            Position = FindRow(DataTable.Wrap(r))
+            Return Current
+        End Function
+
         ''' <summary>A cell double-clicked: DoubleClick.</summary>
         Public Sub DoubleClickCell(ByVal row As Integer, ByVal col As String)
             [Select](row, col)

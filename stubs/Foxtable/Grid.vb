@@ -448,7 +448,7 @@ Namespace Foxtable
         End Sub
         ''' <summary>A new row of the table holding this row's values (the key left out).</summary>
         Public Function Clone() As Row
-            Dim r As Row = Table.AddNew()
+            Dim r As Row = Table.AddClone()
             For Each c As System.Data.DataColumn In DataRow.Base.Table.Columns
                 If c.ColumnName <> "_Identify" AndAlso c.Expression = "" Then r.DataRow.Base(c) = DataRow.Base(c)
             Next
