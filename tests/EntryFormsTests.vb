@@ -216,6 +216,85 @@ Public Class EntryFormsTests
     End Sub
 
     <Fact>
+    Public Sub AdsAreReviewedPageByPageMarkedAndTheirRemarksShown()
+        TestProject.Open()
+        For i As Integer = 1 To 25
+            TestProject.Sql("insert into ys_广告数据 (区域, 日期, 品牌, 备注) values (@p0, @p1, @p2, @p3)", "广州", #3/2/2010#, "品牌" & i, "备注" & i)
+        Next
+        LoginTests.LogIn()
+        GlobalProperties.RibbonTabs("Edit")("Bjsh")("Bjsh").PerformClick()
+        Dim w As WinForm.Form = F("编辑审核主窗口")
+        w.Open()
+        ' The load button first checks the condition through OleDb, which Mono lacks: the condition is given as it gives it.
+        GlobalProperties.DataTables("编辑审核主窗口_Table1").LoadFilter = "区域='广州'"
+        Dim size As Object = w.Controls("NumericComboBox1"), page As Object = w.Controls("NumericComboBox2")
+        size.Select()
+        size.Value = 5
+        Dialogs.Reset("OK")
+        page.Select()
+        Assert.Equal("信息提示|为使数据显示更有意义, 请将数据表的每页加载记录设置在10个以上! ", Dialogs.Seen.Single())
+        size.Value = 10
+        page.Select()
+        page.Value = 2
+        size.Select()
+        Dim t As Table = Tb("编辑审核主窗口_Table1")
+        Assert.Equal("品牌11", t(0, "品牌"))
+        w.Controls("Button_4c98b881").PerformClick()
+        Assert.Equal(5, t.Count)
+        Assert.Equal(3.0, page.Value)
+        t.Rows(0).Checked = True
+        Dialogs.Reset("OK")
+        w.Controls("Button_4256e7be").PerformClick()
+        w.Controls("Button_557c8d22").PerformClick()
+        Assert.StartsWith("备注21" & vbCrLf, F("备注信息").Controls("TextBox1").Value)
+        Assert.Contains("【admin】将 〖ID〗中的", F("备注信息").Controls("TextBox1").Value)
+        w.Controls("Button_7fcd5573").PerformClick()
+        Assert.Equal(1L, TestProject.Scalar("select ID from ys_广告数据 where 品牌='品牌21'"))
+    End Sub
+
+    <Fact>
+    Public Sub APageWorkbookIsImportedAndItsPageDataRebuilt()
+        Dim folder As String = TestProject.Open()
+        TestProject.Sql("insert into 采集_价格体系 (区域, 媒体名称, 价格体系, 起, 止) values (@p0, @p1, @p2, @p3, @p4)", "广州", "羊城晚报", "2010版", #1/1/2010#, #12/31/2010#)
+        TestProject.Sql("insert into 采集_报型 (区域, 媒体名称, 报型, 面积) values (@p0, @p1, @p2, 100)", "广州", "羊城晚报", "对开")
+        Dim book As New XLS.Book()
+        Dim sheet As XLS.Sheet = book.Sheets(0)
+        sheet.Name = "叠版数据"
+        Dim lines() As String = {"版面叠次,叠次名称,报型,版别,版面通称,版面名称,纸质,是否地区版", "A叠,要闻,对开,A1,,要闻版", "A叠,要闻,对开,A2,,要闻版", "A叠,要闻,对开,中缝,,中缝"}
+        For r As Integer = 0 To 3
+            Dim cells() As String = lines(r).Split(","c)
+            For c As Integer = 0 To cells.Length - 1
+                sheet(r, c).Value = cells(c)
+            Next
+        Next
+        book.Save(IO.Path.Combine(folder, "叠版.xls"))
+        LoginTests.LogIn()
+        Dim main As WinForm.Form = F("主窗口")
+        main.Controls("Button_5e627193").PerformClick()
+        Dim i As WinForm.Form = F("导入叠版数据")
+        i.Controls("DateTimePicker1").Value = #3/2/2010#
+        Dialogs.Reset("OK")
+        i.Controls("Button_95a308a6").PerformClick()
+        Assert.Equal("信息提示|请设置完整的导入信息! ", Dialogs.Seen.Single())
+        i.Controls("ComboBox1").Value = "羊城晚报"
+        i.Controls("CheckedComboBox1").Value = i.Controls("CheckedComboBox1").ComboList
+        Dialogs.Reset("=" & IO.Path.Combine(folder, "叠版.xls"))
+        i.Controls("Button_95a308a6").PerformClick()
+        Assert.Equal(300.0, TestProject.Scalar("select sum(面积) from ys_叠版数据 where 区域='广州' and 日期='2010-03-02'"))
+        Assert.Equal("A1|A2|2", String.Join("|", New SQLCommand With {.ConnectionName = "监测数据库", .CommandText = "select 叠头版, 叠尾版, 版数 from ys_版面数据"}.ExecuteReader().DataRows(0).Base.ItemArray))
+        TestProject.Sql("insert into ys_广告数据 (区域, 媒体名称, 日期, 版面叠次, 叠次名称, 版面名称, 版别, 广告条数, 刊例费用) values (@p0, @p1, @p2, @p3, @p4, @p5, @p6, 2, 100)", "广州", "羊城晚报", #3/2/2010#, "A叠", "要闻", "要闻版", "A2")
+        main.Controls("DateTimePicker2").Value = #3/2/2010#
+        main.Controls("ComboBox3").Value = "广州"
+        main.Controls("ComboBox4").Value = "羊城晚报"
+        main.Controls("Button13").PerformClick()
+        Dim d As WinForm.Form = Active(F("叠版数据窗口"))
+        Assert.Equal(3, Tb("叠版数据窗口_Table1").Count)
+        d.Controls("Button1").Select()
+        d.Controls("Button1").PerformClick()
+        Assert.Equal(2, Tb("叠版数据窗口_Table1").Rows.Single(Function(x) x("版别") = "A2")("广告条数"))
+    End Sub
+
+    <Fact>
     Public Sub EntryNeedsTheMediumSet()
         Seed()
         Dialogs.Reset("OK")
