@@ -108,6 +108,7 @@ Namespace Foxtable
 
         ''' <summary>Replaces the columns and rows by those of a query result.</summary>
         Public Sub Fill(ByVal t As System.Data.DataTable)
+            If Table IsNot Nothing Then Table.Reset()
             Base.Rows.Clear()
             Base.Columns.Clear()
             DataCols.Clear()

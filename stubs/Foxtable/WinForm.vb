@@ -673,6 +673,8 @@ Namespace Foxtable.WinForm
         End Sub
         Public Property SplitterDistance As Integer
         Public Property IsSplitterFixed As Boolean
+        Public Property Panel1Collapsed As Boolean
+        Public Property Panel2Collapsed As Boolean
     End Class
 
     Public Class ProgressBar
