@@ -83,7 +83,7 @@ Public Module UserCode
         Dim _Command2 As SQLCommand = New SQLCommand
         _Command2.ConnectionName = "lssj"
         _Command2.CommandText = "select * from [" & Args(5) & "$]"
-        Dim hyTable As DataTable = _Command2.ExecuteReader()
+        Dim hyTable As DataTable = If(Args(5) = "", Nothing, _Command2.ExecuteReader())
         file = GlobalProperties.ProjectPath & "Out\" & IIf(file.ToLower.EndsWith(".xls"), file, file & ".xls")
         conditionsql = GlobalProperties.Functions.Execute("Media", [type]) & " and 日期>='" & Replace(date1, "'", "''") _
                                    & "' and 日期<='" & Replace(date2, "'", "''") & "'"

@@ -16,10 +16,11 @@ Namespace Foxtable
             Me.ConnectionString = connectionString
         End Sub
 
-        ''' <summary>A Jet connection string to an .xls workbook.</summary>
+        ''' <summary>A Jet connection string to an .xls workbook (one to an Access .mdb file is a SQLite file here).</summary>
         Public ReadOnly Property IsJet As Boolean
             Get
-                Return If(ConnectionString, "").IndexOf("Microsoft.Jet", StringComparison.OrdinalIgnoreCase) >= 0 OrElse If(ConnectionString, "").IndexOf("Microsoft.ACE", StringComparison.OrdinalIgnoreCase) >= 0
+                Return (If(ConnectionString, "").IndexOf("Microsoft.Jet", StringComparison.OrdinalIgnoreCase) >= 0 OrElse If(ConnectionString, "").IndexOf("Microsoft.ACE", StringComparison.OrdinalIgnoreCase) >= 0) AndAlso
+                    If(ConnectionString, "").IndexOf(".mdb", StringComparison.OrdinalIgnoreCase) < 0
             End Get
         End Property
 

@@ -123,6 +123,7 @@ Namespace Foxtable
         Public Sub Fill(ByVal sql As String, ByVal dataSource As String, Optional ByVal [readOnly] As Boolean = False)
             DataTable.Fill(SqlLayer.Query(dataSource, sql))
             AllowEdit = Not [readOnly]
+            If Not [readOnly] Then DataTable.SaveTo(dataSource, sql)
         End Sub
 
         Public Sub Fill(ByVal sql As String, ByVal [readOnly] As Boolean)

@@ -29,7 +29,7 @@ Namespace Foxtable
         End Function
     End Class
 
-    Public Class SqlLayer
+    Partial Public Class SqlLayer
 
         ''' <summary>Opens the SQLite connection behind a data source name.</summary>
         Public Shared Function Connect(ByVal name As String, ByVal sql As String) As SqliteConnection
@@ -53,6 +53,7 @@ Namespace Foxtable
         End Function
 
         Public Shared Function Execute(ByVal name As String, ByVal sql As String) As Integer
+            If SelectIntoFromWorkbook(name, sql) Then Return 0
             Using cmd As New SqliteCommand(Rewrite(sql), Connect(name, sql))
                 Return cmd.ExecuteNonQuery()
             End Using
@@ -127,13 +128,14 @@ Namespace Foxtable
             s = Regex.Replace(s, "\bGetDate\(\)", "datetime('now','localtime')", RegexOptions.IgnoreCase)
             ' + beside a text literal joins text.
             s = Regex.Replace(s, "\+(?=\s*')|(?<=')\s*\+", "||")
+            s = Regex.Replace(s, "(?<![\w.'])((?:\w+\.)?[^\W\d]\w*)\s*\+\s*((?:\w+\.)?[^\W\d]\w*)(?![\w.(])", "PLUS($1,$2)")
             s = Regex.Replace(s, "\b(Year|Month|Day)\(", Function(m) "DATEPART('" & m.Groups(1).Value.ToLower() & "',", RegexOptions.IgnoreCase)
             s = Regex.Replace(s, "\bStr\(", "CONVERT('varchar',", RegexOptions.IgnoreCase)
             s = Regex.Replace(s, "\bIsNull\(", "ifnull(", RegexOptions.IgnoreCase)
             s = Regex.Replace(s, "\bLen\(", "length(", RegexOptions.IgnoreCase)
             s = Regex.Replace(s, "\bDatePart\(\s*(\w+)\s*,", Function(m) "DATEPART('" & m.Groups(1).Value.ToLower() & "',", RegexOptions.IgnoreCase)
             s = Regex.Replace(s, "\bDateName\(\s*(\w+)\s*,", Function(m) "DATEPART('" & m.Groups(1).Value.ToLower() & "',", RegexOptions.IgnoreCase)
-            s = Regex.Replace(s, "\bConvert\(\s*(\w+)(?:\(\d+\))?\s*,", Function(m) "CONVERT('" & m.Groups(1).Value.ToLower() & "',", RegexOptions.IgnoreCase)
+            s = Regex.Replace(s, "\bConvert\(\s*(\w+)(?:\(\d+(?:,\d+)?\))?\s*,", Function(m) "CONVERT('" & m.Groups(1).Value.ToLower() & "',", RegexOptions.IgnoreCase)
             ' SELECT TOP n … : … LIMIT n
             Dim top As Match = Regex.Match(s, "^\s*select\s+(distinct\s+)?top\s+(\d+)\s+", RegexOptions.IgnoreCase)
             If top.Success Then

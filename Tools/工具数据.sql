@@ -1,0 +1,106 @@
+-- Schema of the tools program's outer data sources cx, gz, zsj and cnb (SQL Server in the
+-- original, SQLite files here; one schema for the four): the tables and columns that part 014's
+-- SQL and 024's export (Dcsj) use. Every table has the host's row key _Identify.
+-- Types: TEXT, REAL (sizes, areas, amounts, rates: their sums are divided), INTEGER (counts),
+-- DATETIME (dates, kept as ISO text).
+
+-- The ad records: the export (Dcsj), 导出图库, 广日数据's ads and the electronic report (cx).
+CREATE TABLE ys_广告数据 (
+    _Identify   INTEGER PRIMARY KEY AUTOINCREMENT,
+    区域        TEXT,
+    媒体名称    TEXT,
+    日期        DATETIME,
+    星期        TEXT,
+    版面叠次    TEXT,
+    叠次名称    TEXT,
+    报型        TEXT,
+    版面名称    TEXT,
+    版面通称    TEXT,
+    是否地区版  TEXT,
+    纸质        TEXT,
+    版别        TEXT,
+    广告类型    TEXT,
+    计价版位    TEXT,
+    计价周期    TEXT,
+    发布形式    TEXT,
+    品牌        TEXT,
+    一级行业    TEXT,
+    二级行业    TEXT,
+    三级行业    TEXT,
+    广告主      TEXT,
+    商品名称    TEXT,
+    关联信息    TEXT,
+    来源地      TEXT,
+    套色        TEXT,
+    规格        TEXT,
+    高          REAL,
+    宽          REAL,
+    尺寸        TEXT,
+    面积        REAL,
+    刊例费用    REAL,
+    扣率        REAL,
+    价格系数    REAL,
+    广告条数    INTEGER,
+    推算费用    REAL,
+    主题词      TEXT,
+    原稿图片    TEXT
+);
+
+-- The pages of a day's stacks (版面叠次/叠次名称/报型): the export, 广日数据, the special issue.
+CREATE TABLE ys_叠版数据 (
+    _Identify   INTEGER PRIMARY KEY AUTOINCREMENT,
+    区域        TEXT,
+    媒体名称    TEXT,
+    日期        DATETIME,
+    版面叠次    TEXT,
+    叠次名称    TEXT,
+    报型        TEXT,
+    版别        TEXT,
+    版面通称    TEXT,
+    版面名称    TEXT,
+    纸质        TEXT,
+    是否地区版  TEXT,
+    广告条数    INTEGER,
+    面积        REAL
+);
+
+-- Pages per stack: the export, 广日数据, the special issue and the report.
+CREATE TABLE ys_版面数据 (
+    _Identify   INTEGER PRIMARY KEY AUTOINCREMENT,
+    区域        TEXT,
+    媒体名称    TEXT,
+    日期        DATETIME,
+    版面叠次    TEXT,
+    叠次名称    TEXT,
+    报型        TEXT,
+    版数        REAL,
+    叠头版      TEXT,
+    叠尾版      TEXT,
+    面积        REAL
+);
+
+-- Customers (zsj): 品牌检查导入 compares an imported workbook's brands with them and adds the new ones.
+CREATE TABLE ys_客户资料 (
+    _Identify   INTEGER PRIMARY KEY AUTOINCREMENT,
+    客户类型    TEXT,
+    品牌        TEXT,
+    一级行业    TEXT,
+    二级行业    TEXT,
+    广告主      TEXT
+);
+
+-- The monitored media (gz, zsj): 媒体列表's tree of regions and media.
+CREATE TABLE 采集_媒体列表 (
+    _Identify   INTEGER PRIMARY KEY AUTOINCREMENT,
+    区域        TEXT,
+    媒体名称    TEXT
+);
+
+-- The events' pictures (cnb): the 活动 output of the tools window.
+CREATE TABLE 活动 (
+    id          INTEGER PRIMARY KEY AUTOINCREMENT,
+    刊发日期    DATETIME,
+    报社名称    TEXT,
+    区域        TEXT,
+    图片文件    TEXT
+);
