@@ -72,12 +72,8 @@ Public Class ToolsTests
         f.Controls("TextBox1").Value = "广州;广州日报"
         Period(f, #3/1/2010#, #3/31/2010#)
         f.Controls("Button_42529913").PerformClick()
-        Using db As New Mono.Data.Sqlite.SqliteConnection("Data Source=" & Path.Combine(folder, "data.mdb"))
-            db.Open()
-            Using cmd As New Mono.Data.Sqlite.SqliteCommand("select 品牌 || 原稿图片 || 面积 from 广告数据", db)
-                Assert.Equal("碧桂园a.jpg12.0", cmd.ExecuteScalar())
-            End Using
-        End Using
+        Connections.Add("mdb", "Data Source=data.mdb")
+        Assert.Equal("碧桂园a.jpg12.0", SqlLayer.Query("mdb", "select 品牌 || 原稿图片 || 面积 from 广告数据").Rows.Cast(Of System.Data.DataRow).Single()(0))
     End Sub
 
     <Fact>
@@ -128,11 +124,9 @@ Public Class ToolsTests
         Dim folder As String = OpenTools()
         SqlLayer.Execute("zsj", "insert into ys_客户资料 (客户类型, 品牌, 一级行业, 二级行业, 广告主) values ('非代理', @p0, @p1, @p2, @p3)", "碧桂园", "房地产", "住宅", "碧桂园集团")
         Dim book As New XLS.Book()
-        Dim rows()() As String = {New String() {"品牌", "一级行业", "二级行业", "广告主"}, New String() {"碧桂园", "房地产", "住宅", "碧桂园集团"}, New String() {"吉利", "汽车", "轿车", "吉利控股"}}
-        For r As Integer = 0 To 2
-            For c As Integer = 0 To 3
-                book.Sheets(0)(r, c).Value = rows(r)(c)
-            Next
+        Dim cells() As String = "品牌,一级行业,二级行业,广告主,碧桂园,房地产,住宅,碧桂园集团,吉利,汽车,轿车,吉利控股".Split(","c)
+        For i As Integer = 0 To cells.Length - 1
+            book.Sheets(0)(i \ 4, i Mod 4).Value = cells(i)
         Next
         book.Save(Path.Combine(folder, "品牌.xls"))
         Dim f As WinForm.Form = Open("Button_c823c194", "品牌检查导入")
