@@ -41,10 +41,9 @@ Namespace Foxtable
             If db IsNot Nothing Then Return db
             Dim file As String = DataFile()
             Dim isNew As Boolean = Not System.IO.File.Exists(file)
+            SqlLayer.RegisterFunctions()
             db = New SqliteConnection("Data Source=" & file & ";Version=3")
             db.Open()
-            SqliteFunction.RegisterFunction(GetType(DatePartFunction))
-            SqliteFunction.RegisterFunction(GetType(ConvertFunction))
             Dim schemaName As String = Host.Settings?.Value("Schemas", Name)
             Dim schema As String = Path.Combine(FileSystem.Map(ProjectPath), If(String.IsNullOrEmpty(schemaName), Name & ".sql", schemaName))
             If isNew AndAlso System.IO.File.Exists(schema) Then

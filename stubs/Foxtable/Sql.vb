@@ -31,6 +31,17 @@ Namespace Foxtable
 
     Partial Public Class SqlLayer
 
+        ''' <summary>The T-SQL functions SQLite lacks, registered once before any connection opens.</summary>
+        Shared Sub New()
+            SqliteFunction.RegisterFunction(GetType(DatePartFunction))
+            SqliteFunction.RegisterFunction(GetType(ConvertFunction))
+            SqliteFunction.RegisterFunction(GetType(PlusFunction))
+        End Sub
+
+        ''' <summary>Makes sure the functions are registered (running the shared constructor).</summary>
+        Friend Shared Sub RegisterFunctions()
+        End Sub
+
         ''' <summary>Opens the SQLite connection behind a data source name.</summary>
         Public Shared Function Connect(ByVal name As String, ByVal sql As String) As SqliteConnection
             If String.IsNullOrEmpty(name) Then Return HostTables(sql)

@@ -32,9 +32,6 @@ Namespace Foxtable
     End Class
 
     Partial Public Class SqlLayer
-        Shared Sub New()
-            SqliteFunction.RegisterFunction(GetType(PlusFunction))
-        End Sub
 
         ''' <summary>"SELECT cols INTO table FROM OPENROWSET('…', '…;DATABASE=file', [Sheet$])", which SQL
         ''' Server runs by reading the workbook itself: the sheet's columns are laid into a new table.</summary>
