@@ -228,6 +228,8 @@ Namespace Foxtable
         Public Sub Save()
             If SourceName <> "" Then
                 For Each r As System.Data.DataRow In Base.Rows.Cast(Of System.Data.DataRow)().ToList()
+                    ' A value being set (Save called from its DataColChanged) is saved with the row.
+                    If r.HasVersion(System.Data.DataRowVersion.Proposed) Then r.EndEdit()
                     SaveRow(r)
                 Next
             End If
@@ -241,7 +243,12 @@ Namespace Foxtable
                 Case System.Data.DataRowState.Added
                     SqlLayer.Execute(SourceName, "INSERT INTO [" & SourceTable & "] (" & String.Join(",", cols.Select(Function(c) "[" & c.ColumnName & "]")) & ") VALUES (" &
                         String.Join(",", cols.Select(Function(c, i) "@p" & i)) & ")", cols.Select(Function(c) r(c)).Select(Function(v) If(v Is DBNull.Value, Nothing, v)).ToArray())
-                    If Base.Columns.Contains("_Identify") Then r("_Identify") = CInt(SqlLayer.Query(SourceName, "select last_insert_rowid()").Rows(0)(0))
+                    If Base.Columns.Contains("_Identify") Then
+                        ' The host stores the new key without raising the column's events.
+                        RemoveHandler Base.ColumnChanged, AddressOf OnColumnChanged
+                        r("_Identify") = CInt(SqlLayer.Query(SourceName, "select last_insert_rowid()").Rows(0)(0))
+                        AddHandler Base.ColumnChanged, AddressOf OnColumnChanged
+                    End If
                 Case System.Data.DataRowState.Modified
                     Dim values = cols.Select(Function(c) If(r(c) Is DBNull.Value, Nothing, r(c))).ToList()
                     values.Add(r("_Identify"))

@@ -122,6 +122,7 @@ Namespace Foxtable
         ''' <summary>Loads the rows of a query: from a data source ("" for the host's own tables, written {name}).</summary>
         Public Sub Fill(ByVal sql As String, ByVal dataSource As String, Optional ByVal [readOnly] As Boolean = False)
             DataTable.Fill(SqlLayer.Query(dataSource, sql))
+            DataTable.KeepSource(sql, dataSource, [readOnly])
             AllowEdit = Not [readOnly]
         End Sub
 
@@ -303,6 +304,7 @@ Namespace Foxtable
         End Sub
 
         Public Sub Focus()
+            CurrentTable = Me
         End Sub
 
         ''' <summary>A user's edit of a cell: PrepareEdit, ValidateEdit (either may cancel), the value set
