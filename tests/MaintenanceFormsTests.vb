@@ -67,4 +67,38 @@ Public Class MaintenanceFormsTests
         Assert.False(F("刷新价格").Opened)
     End Sub
 
+    <Fact>
+    Public Sub PictureSettingsAreSavedAndReadBackByTheQueryWindowsPictureColumn()
+        Dim folder As String = TestProject.Open()
+        Press("Print/Setup/Picture")
+        Dim form = F("图片设置")
+        form.Controls("CheckBox1").Checked = True
+        form.Controls("TextBox1").Value = "ftp.example.com"
+        form.Controls("TextBox2").Value = "图库"
+        form.Controls("TextBox3").Value = "secret"
+        form.Controls("Button_34d311fc").PerformClick()
+        Assert.False(form.Opened)
+        Assert.True(File.Exists(Path.Combine(folder, "Net", "DefaultJpg.Ini")))
+        Dialogs.Reset("Yes", "=" & TestProject.ConnectionString)
+        Host.OpenProject(folder)
+        F("查询窗口").Open()
+        Dim col As DataCol = GlobalProperties.DataTables("查询窗口_Table1").DataCols("原稿图片")
+        Assert.Equal(ExtendTypeEnum.Img, col.ExtendType)
+        Assert.True(col.Remote)
+        Assert.Equal({"ftp.example.com", "图库", "secret"}, {col.FTPClient.Host, col.FTPClient.Account, col.FTPClient.Password})
+        Press("Print/Setup/Picture")
+        Assert.True(F("图片设置").Controls("CheckBox1").Checked)
+        Assert.Equal("图库", F("图片设置").Controls("TextBox2").Value)
+    End Sub
+
+    <Fact>
+    Public Sub WithNoPictureSettingsSavedThePictureColumnStaysPlain()
+        TestProject.Open()
+        F("查询窗口").Open()
+        Assert.Equal(ExtendTypeEnum.无, GlobalProperties.DataTables("查询窗口_Table1").DataCols("原稿图片").ExtendType)
+        Press("Print/Setup/Picture")
+        Assert.False(F("图片设置").Controls("CheckBox1").Checked)
+        Assert.False(F("图片设置").Controls("TextBox2").Visible)
+    End Sub
+
 End Class

@@ -209,7 +209,7 @@ Partial Public Module UserCode
         If GlobalProperties.FileSys.FileExists(f) = True Then
             Dim s As String
             Try
-                s = EncryptFunction.DecryptText(GlobalProperties.FileSys.ReadAllText(f), "<DECRYPT_KEY>", "<DECRYPT_PASSWORD>")
+                s = EncryptFunction.DecryptText(GlobalProperties.FileSys.ReadAllText(f), "<ENCRYPTION_KEY>", "<ENCRYPTION_SALT>")
 
             Catch ex As Exception
                 s = "False"

@@ -147,7 +147,7 @@ Public Module UserCode
             Try
                 ' Any decrypt or read failure is mapped to "False", so the form keeps its defaults
                 ' instead of raising an error.
-                result = EncryptFunction.DecryptText(FileSys.ReadAllText(path), "ENCRYPTION_KEY", "ENCRYPTION_SALT")
+                result = EncryptFunction.DecryptText(FileSys.ReadAllText(path), "<ENCRYPTION_KEY>", "<ENCRYPTION_SALT>")
             Catch ex As Exception
                 result = "False"
             End Try
