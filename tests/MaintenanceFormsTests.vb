@@ -67,6 +67,46 @@ Public Class MaintenanceFormsTests
         Assert.False(F("刷新价格").Opened)
     End Sub
 
+    ''' <summary>Two brands of 房地产/住宅 listed in 2010, and an ad of the first.</summary>
+    Private Shared Sub SeedBrands()
+        TestProject.Sql("insert into 采集_行业列表 (一级行业, 二级行业, 三级行业) values (@p0, @p1, @p2), (@p3, @p4, @p5)", "房地产", "住宅", "楼盘", "汽车", "轿车", "国产")
+        TestProject.Sql("insert into ys_客户资料 (客户类型, 品牌, 一级行业, 二级行业, 三级行业, 广告主, Date) values (@p0, @p1, @p2, @p3, @p4, @p5, @p6), (@p0, @p7, @p2, @p3, @p4, @p8, @p9)",
+                        "非代理", "甲品牌", "房地产", "住宅", "楼盘", "甲公司", #3/1/2010#, "乙品牌", "乙公司", #5/1/2010#)
+        TestProject.Sql("insert into ys_广告数据 (区域, 媒体名称, 日期, 品牌, 一级行业, 二级行业, 三级行业, 广告主) values (@p0, @p1, @p2, @p3, @p4, @p5, @p6, @p7)",
+                        "广州", "羊城晚报", #3/2/2010#, "甲品牌", "房地产", "住宅", "楼盘", "甲公司")
+    End Sub
+
+    <Fact>
+    Public Sub BrandsOfADateRangeAreAddedAndMergedAndFoundByTheirIndustry()
+        TestProject.Open()
+        SeedBrands()
+        LoginTests.LogIn()
+        Press("Sjlr/Khzl/Khzl")
+        Dim list = F("候选值")
+        list.Controls("Button7").PerformClick()
+        F("品牌日期").Controls("DateTimePicker1").Value = #1/1/2010#
+        F("品牌日期").Controls("DateTimePicker2").Value = #12/31/2010#
+        F("品牌日期").Controls("Button_893698bc").PerformClick()
+        Dim brands As Table = Tb("候选值_Table1")
+        Assert.Equal(2, brands.Count)
+        brands.Position = brands.FindRow("品牌='甲品牌'")
+        list.Controls("CheckBox1").Checked = True
+        Dialogs.Reset("=乙品牌", "OK")
+        list.Controls("Button3").PerformClick()
+        Assert.Equal("乙品牌", TestProject.Scalar("select 品牌 from ys_广告数据"))
+        list.Controls("TextBox1").Value = "丙品牌"
+        Dialogs.Reset("确定")
+        list.Controls("Button_0c3a8e69").PerformClick()
+        list.Close()
+        Assert.Equal("乙品牌,乙品牌,丙品牌", TestProject.Scalar("select group_concat(品牌) from ys_客户资料"))
+        Press("Sjlr/Ppgl/Hygl")
+        Dim tree = F("品牌管理").Controls("TreeView1")
+        tree.Nodes("房地产").Nodes("住宅").Checked = True
+        Assert.True(tree.Nodes("房地产").Checked)
+        F("品牌管理").Controls("Button_7932a6ab").PerformClick()
+        Assert.Equal("乙品牌", Tb("品牌管理_Table1").DataTable.GetComboListString("品牌"))
+    End Sub
+
     <Fact>
     Public Sub PictureSettingsAreSavedAndReadBackByTheQueryWindowsPictureColumn()
         Dim folder As String = TestProject.Open()

@@ -108,6 +108,8 @@ Namespace Foxtable
 
         ''' <summary>Replaces the columns and rows by those of a query result.</summary>
         Public Sub Fill(ByVal t As System.Data.DataTable)
+            ' The view's sort and filter name the old columns: they go first.
+            If Table IsNot Nothing Then Table.Reset()
             Base.Rows.Clear()
             Base.Columns.Clear()
             DataCols.Clear()
@@ -119,7 +121,6 @@ Namespace Foxtable
                 Base.Rows.Add(r.ItemArray.Select(Function(v) If(TypeOf v Is Long, CObj(CInt(v)), v)).ToArray())
             Next
             Base.AcceptChanges()
-            If Table IsNot Nothing Then Table.Reset()
         End Sub
 
         ''' <summary>The distinct values of a column, "a|b|c", in order.</summary>

@@ -27,6 +27,25 @@ End Namespace
 
 Namespace Foxtable.WinForm
 
+    Partial Public Class Form
+        ''' <summary>Whether the form is a modal one (kind Modal on its "*" line): Open returns when it is closed.</summary>
+        Public Property Modal As Boolean
+
+        Private Sub ShowModal()
+            AddHandler BaseForm.Load, Sub(s, e) Raise(formHandlers, "AfterLoad", New FormEventArgs(Me))
+            BaseForm.ShowDialog()
+            BaseForm.Dispose()
+        End Sub
+    End Class
+
+    Partial Public Class TableGrid
+        ''' <summary>Gives the grid the focus: its table becomes the current table.</summary>
+        Public Shadows Sub [Select]()
+            MyBase.Select()
+            Grid.Focus()
+        End Sub
+    End Class
+
     Partial Public Class TreeView
         ''' <summary>The node at a path of names ("a\b\c"), Nothing where there is none.</summary>
         Private Function NodeAt(ByVal path As String) As TreeNode

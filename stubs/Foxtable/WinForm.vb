@@ -8,7 +8,7 @@ Imports SWF = System.Windows.Forms
 
 Namespace Foxtable.WinForm
 
-    Public Class Form
+    Partial Public Class Form
         Public ReadOnly Property Name As String
         Public Property BaseForm As SWF.Form
         Private ReadOnly _controls As New ControlCollection
@@ -67,6 +67,10 @@ Namespace Foxtable.WinForm
             If Not built Then MakeControls()
             Build()
             Raise(formHandlers, "BeforeLoad", New FormEventArgs(Me))
+            If Modal Then
+                ShowModal()
+                Return
+            End If
             BaseForm.Show()
             Raise(formHandlers, "AfterLoad", New FormEventArgs(Me))
         End Sub
@@ -91,6 +95,7 @@ Namespace Foxtable.WinForm
                 Dim p() As String = line.Split(ControlChars.Tab)
                 Dim handlers() As String = If(p.Length > 2, p(2).Split(New Char() {","c}, StringSplitOptions.RemoveEmptyEntries), New String() {})
                 If p(0) = "*" Then
+                    Modal = p(1).Trim() = "Modal"
                     formHandlers.AddRange(handlers.Select(Function(h) h.Trim()))
                     Continue For
                 End If
@@ -695,7 +700,7 @@ Namespace Foxtable.WinForm
     End Class
 
     ''' <summary>A grid (kind "Table"): shows the data table "form_name" and raises that table's grid events into its part.</summary>
-    Public Class TableGrid
+    Partial Public Class TableGrid
         Inherits Control
         Public Sub New(ByVal name As String, ByVal form As Form)
             MyBase.New(name, form, New SWF.DataGridView With {.Width = 700, .Height = 260, .AutoGenerateColumns = True, .AllowUserToAddRows = False})
