@@ -9,6 +9,8 @@ Public Class Dialogs
     Public Shared ReadOnly Answers As New Queue(Of String)
     ''' <summary>The texts of the dialogs answered ("caption|message").</summary>
     Public Shared ReadOnly Seen As New List(Of String)
+    ''' <summary>What a test does on a dialog itself (sets its controls, clicks them): the answer "!" takes the next step.</summary>
+    Public Shared ReadOnly Steps As New Queue(Of Action)
     Private Shared installed As Boolean
 
     Public Shared Sub Reset(ByVal ParamArray answersToGive() As String)
@@ -18,6 +20,7 @@ Public Class Dialogs
         End If
         Answers.Clear()
         Seen.Clear()
+        Steps.Clear()
         For Each a In answersToGive
             Answers.Enqueue(a)
         Next
@@ -29,6 +32,10 @@ Public Class Dialogs
             Dim msg As FieldInfo = f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
             Seen.Add(f.Text & "|" & If(msg Is Nothing, "", CStr(msg.GetValue(f))))
             Dim answer As String = If(Answers.Count > 0, Answers.Dequeue(), "")
+            If answer = "!" Then
+                Steps.Dequeue()()
+                Continue For
+            End If
             If answer.StartsWith("=") Then
                 Dim box As Control = Controls(f).FirstOrDefault(Function(x) TypeOf x Is TextBox OrElse (TypeOf x Is ComboBox AndAlso CType(x, ComboBox).DropDownStyle = ComboBoxStyle.DropDown))
                 box.Text = answer.Substring(1)

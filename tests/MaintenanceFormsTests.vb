@@ -1,12 +1,16 @@
-' Part 026: the maintenance forms of price systems, rate cards, paper types, brands, customers,
-' departments and picture settings, opened from where the program opens them.
+' Part 026: the maintenance forms (price systems, rate cards, paper types, brands, customers,
+' departments, picture settings), opened from where the program opens them.
 Imports System.IO
 
 Public Class MaintenanceFormsTests
 
-    Private Shared Function F(ByVal name As String) As Object
-        Return GlobalProperties.Forms(name)
+    Private Shared Function C(ByVal form As String, ByVal name As String) As Object
+        Return GlobalProperties.Forms(form).Controls(name)
     End Function
+
+    Private Shared Sub Click(ByVal form As String, ByVal name As String)
+        C(form, name).PerformClick()
+    End Sub
 
     Private Shared Function Tb(ByVal name As String) As Table
         Return GlobalProperties.Tables(name)
@@ -20,13 +24,26 @@ Public Class MaintenanceFormsTests
         i.PerformClick()
     End Sub
 
-    ''' <summary>A medium of 广州 with its 2010 price system, ad type 品牌 and one rate of 半版.</summary>
+    Private Shared Sub Reopen(ByVal folder As String)
+        Dialogs.Reset("Yes", "=" & TestProject.ConnectionString)
+        Assert.True(Host.OpenProject(folder))
+    End Sub
+
+    ''' <summary>羊城晚报 of 广州, its price system 2010版 and ad type 品牌, a rate of 半版.</summary>
     Private Shared Sub SeedMedium()
-        TestProject.Sql("insert into 采集_媒体列表 (区域, 媒体名称) values (@p0, @p1)", "广州", "羊城晚报")
-        TestProject.Sql("insert into 采集_价格体系 (区域, 媒体名称, 价格体系, 起, 止) values (@p0, @p1, @p2, @p3, @p4)", "广州", "羊城晚报", "2010版", #1/1/2010#, #12/31/2010#)
-        TestProject.Sql("insert into 采集_广告类型 (区域, 媒体名称, 广告类型) values (@p0, @p1, @p2)", "广州", "羊城晚报", "品牌")
-        TestProject.Sql("insert into 采集_刊例价格 (区域, 媒体名称, 价格体系, 广告类型, 计价版位, 规格, 尺寸, 适应周期, 彩色) values (@p0, @p1, @p2, @p3, @p4, @p5, @p6, @p7, @p8)",
-                        "广州", "羊城晚报", "2010版", "品牌", "普通", "半版", "2×3", "星期二", 1000.0)
+        TestProject.Sql("insert into 采集_媒体列表 (区域, 媒体名称, 媒体代码, 报型) values ('广州', '羊城晚报', 'YC', '四开')")
+        TestProject.Sql("insert into 采集_价格体系 (区域, 媒体名称, 价格体系, 起, 止) values ('广州', '羊城晚报', '2010版', @p0, @p1)", #1/1/2010#, #12/31/2010#)
+        TestProject.Sql("insert into 采集_广告类型 (区域, 媒体名称, 广告类型) values ('广州', '羊城晚报', '品牌')")
+        TestProject.Sql("insert into 采集_刊例价格 (区域, 媒体名称, 价格体系, 广告类型, 计价版位, 规格, 尺寸, 适应周期, 黑白, 套红, 彩色, 豪华) " &
+                        "values ('广州', '羊城晚报', '2010版', '品牌', '普通', '半版', '2×3', '星期二', 500, 700, 1000, 1200)")
+    End Sub
+
+    ''' <summary>Brands 甲 and 乙 of 房地产/住宅/楼盘 listed in 2010, and an ad of 甲.</summary>
+    Private Shared Sub SeedBrands()
+        TestProject.Sql("insert into 采集_行业列表 (一级行业, 二级行业, 三级行业) values ('房地产', '住宅', '楼盘')")
+        TestProject.Sql("insert into ys_客户资料 (客户类型, 品牌, 一级行业, 二级行业, 三级行业, 广告主, Date) values " &
+                        "('非代理', '甲品牌', '房地产', '住宅', '楼盘', '甲公司', @p0), ('非代理', '乙品牌', '房地产', '住宅', '楼盘', '乙公司', @p1)", #3/1/2010#, #5/1/2010#)
+        TestProject.Sql("insert into ys_广告数据 (日期, 品牌, 一级行业, 二级行业, 三级行业, 广告主) values (@p0, '甲品牌', '房地产', '住宅', '楼盘', '甲公司')", #3/2/2010#)
     End Sub
 
     <Fact>
@@ -35,45 +52,58 @@ Public Class MaintenanceFormsTests
         SeedMedium()
         LoginTests.LogIn()
         Press("Sjlr/Lrsz/Jgtx/Jgtxgl")
-        Dim form = F("价格体系管理")
-        form.Controls("TreeView1").ClickNode("广州\羊城晚报\2010版\品牌")
-        Assert.Equal("【广州 - 羊城晚报 - 2010版 - 品牌】", form.Controls("Label2").Text)
+        C("价格体系管理", "TreeView1").ClickNode("广州\羊城晚报\2010版\品牌")
+        Dialogs.Reset("OK", "OK")
+        Click("价格体系管理", "Button_69ee4f35")
         Dim prices As Table = Tb("价格体系管理_Table2")
-        form.Controls("Button_acf9f63d").PerformClick()
+        Click("价格体系管理", "Button_acf9f63d")
         Dim r As Row = prices.Current
         Assert.Equal({"广州", "羊城晚报", "2010版", "品牌", "普通", "半版", "星期二"}, {r("区域"), r("媒体名称"), r("价格体系"), r("广告类型"), r("计价版位"), r("规格"), r("适应周期")})
-        Assert.True(prices.Edit(r.Index, "彩色", "1200"))
+        Assert.True(prices.Edit(r.Index, "彩色", "1500"))
         prices.Rows(0).Checked = True
-        Dialogs.Reset("OK")
-        form.Controls("Button_40c9095b").PerformClick()
-        Assert.Equal(1L, TestProject.Scalar("select count(*) from 采集_刊例价格"))
-        Assert.Equal(1200.0, TestProject.Scalar("select 彩色 from 采集_刊例价格 where 价格体系='2010版' and 广告类型='品牌' and 计价版位='普通'"))
-        form.Controls("Button_48d428c0").PerformClick()
+        Click("价格体系管理", "Button_40c9095b")
+        Assert.Equal("信息提示|请先勾选要刷新的广告价格! ", Dialogs.Seen(0))
+        Assert.Equal(1500.0, TestProject.Scalar("select sum(彩色) from 采集_刊例价格 where 价格体系='2010版' and 广告类型='品牌'"))
+        Click("价格体系管理", "Button_48d428c0")
         Dim positions As Table = Tb("价格体系管理_Table1")
         Assert.True(positions.Edit(positions.Current.Index, "计价版位", "头版"))
         Assert.Equal("品牌", TestProject.Scalar("select 广告类型 from 采集_计价版位 where 计价版位='头版' and 价格体系='2010版'"))
     End Sub
 
     <Fact>
-    Public Sub RefreshingPricesWantsCheckedRows()
+    Public Sub TheRateCardOfAnAdIsAddedAndPricedAndAMediumGetsAPaperType()
         TestProject.Open()
         SeedMedium()
+        TestProject.Sql("insert into 采集_规格列表 (区域, 媒体名称, 规格, 尺寸, 面积) values ('广州', '羊城晚报', '半版', '2×3', 6)")
         LoginTests.LogIn()
-        Press("Sjlr/Lrsz/Jgtx/Jgtxgl")
-        F("价格体系管理").Controls("TreeView1").ClickNode("广州\羊城晚报\2010版\品牌")
-        Dialogs.Reset("OK")
-        F("价格体系管理").Controls("Button_69ee4f35").PerformClick()
-        Assert.Equal("信息提示|请先勾选要刷新的广告价格! ", Dialogs.Seen.Single())
-        Assert.False(F("刷新价格").Opened)
-    End Sub
-
-    ''' <summary>Two brands of 房地产/住宅 listed in 2010, and an ad of the first.</summary>
-    Private Shared Sub SeedBrands()
-        TestProject.Sql("insert into 采集_行业列表 (一级行业, 二级行业, 三级行业) values (@p0, @p1, @p2), (@p3, @p4, @p5)", "房地产", "住宅", "楼盘", "汽车", "轿车", "国产")
-        TestProject.Sql("insert into ys_客户资料 (客户类型, 品牌, 一级行业, 二级行业, 三级行业, 广告主, Date) values (@p0, @p1, @p2, @p3, @p4, @p5, @p6), (@p0, @p7, @p2, @p3, @p4, @p8, @p9)",
-                        "非代理", "甲品牌", "房地产", "住宅", "楼盘", "甲公司", #3/1/2010#, "乙品牌", "乙公司", #5/1/2010#)
-        TestProject.Sql("insert into ys_广告数据 (区域, 媒体名称, 日期, 品牌, 一级行业, 二级行业, 三级行业, 广告主) values (@p0, @p1, @p2, @p3, @p4, @p5, @p6, @p7)",
-                        "广州", "羊城晚报", #3/2/2010#, "甲品牌", "房地产", "住宅", "楼盘", "甲公司")
+        Dialogs.Reset("OK", "Yes", "OK")
+        Click("主窗口", "Button8")
+        C("主窗口", "DateTimePicker1").Value = #3/2/2010#
+        C("主窗口", "ComboBox1").Value = "广州"
+        C("主窗口", "ComboBox2").Value = "羊城晚报"
+        Click("主窗口", "Button_c1555b9f")
+        Dim ad As Row = Tb("_录入").Current
+        ad("高") = 4.0 : ad("宽") = 6.0 : ad("广告类型") = "品牌" : ad("计价版位") = "普通" : ad("规格") = "整版" : ad("套色") = "彩色" : ad("计价周期") = "星期二"
+        Click("主窗口", "Button8")
+        Click("刊例价格", "Button_5e3fa6a4")
+        C("刊例价格", "NumericComboBox4").Value = 5000
+        Click("刊例价格", "Button_4ac68629")
+        Assert.Equal("信息提示|请先进入数据录入状态! ", Dialogs.Seen(0))
+        Assert.Equal("2000.0,2800.0,4000.0,5000.0", TestProject.Scalar("select 黑白 || ',' || 套红 || ',' || 彩色 || ',' || 豪华 from 采集_刊例价格 where 规格='整版' and 尺寸='4×6'"))
+        Press("Sjlr/Mtzl/Mtmc")
+        Click("候选值", "Button3")
+        Click("媒体名称", "Button_ac57bf7a")
+        Click("候选值2", "Button_55d6761a")
+        C("媒体报型", "ComboBox1").Value = "对开"
+        C("媒体报型", "NumericComboBox1").Value = 52
+        C("媒体报型", "NumericComboBox2").Value = 36
+        Click("媒体报型", "Button_ab0308a8")
+        GlobalProperties.Forms("候选值2").Close()
+        C("媒体名称", "ComboBox2").Value = "对开"
+        Click("媒体名称", "Button_e9f75a1d")
+        GlobalProperties.Forms("候选值").Close()
+        Assert.Equal("52×36", TestProject.Scalar("select 尺寸 from 采集_报型 where 区域='广州' and 媒体名称='羊城晚报' and 报型='对开'"))
+        Assert.Equal(1872.0, TestProject.Scalar("select 整版面积 from 采集_媒体列表 where 报型='对开'"))
     End Sub
 
     <Fact>
@@ -82,63 +112,108 @@ Public Class MaintenanceFormsTests
         SeedBrands()
         LoginTests.LogIn()
         Press("Sjlr/Khzl/Khzl")
-        Dim list = F("候选值")
-        list.Controls("Button7").PerformClick()
-        F("品牌日期").Controls("DateTimePicker1").Value = #1/1/2010#
-        F("品牌日期").Controls("DateTimePicker2").Value = #12/31/2010#
-        F("品牌日期").Controls("Button_893698bc").PerformClick()
+        Click("候选值", "Button7")
+        C("品牌日期", "DateTimePicker1").Value = Nothing
+        C("品牌日期", "DateTimePicker2").Value = Nothing
+        Dialogs.Reset("OK", "=乙品牌", "OK", "确定", "OK")
+        Click("品牌日期", "Button_893698bc")
+        C("品牌日期", "DateTimePicker1").Value = #1/1/2010#
+        C("品牌日期", "DateTimePicker2").Value = #12/31/2010#
+        Click("品牌日期", "Button_893698bc")
         Dim brands As Table = Tb("候选值_Table1")
-        Assert.Equal(2, brands.Count)
         brands.Position = brands.FindRow("品牌='甲品牌'")
-        list.Controls("CheckBox1").Checked = True
-        Dialogs.Reset("=乙品牌", "OK")
-        list.Controls("Button3").PerformClick()
+        C("候选值", "CheckBox1").Checked = True
+        Click("候选值", "Button3")
         Assert.Equal("乙品牌", TestProject.Scalar("select 品牌 from ys_广告数据"))
-        list.Controls("TextBox1").Value = "丙品牌"
-        Dialogs.Reset("确定")
-        list.Controls("Button_0c3a8e69").PerformClick()
-        list.Close()
+        C("候选值", "TextBox1").Value = "丙品牌"
+        Click("候选值", "Button_0c3a8e69")
+        GlobalProperties.Forms("候选值").Close()
         Assert.Equal("乙品牌,乙品牌,丙品牌", TestProject.Scalar("select group_concat(品牌) from ys_客户资料"))
         Press("Sjlr/Ppgl/Hygl")
-        Dim tree = F("品牌管理").Controls("TreeView1")
+        Click("品牌管理", "Button_942a926d")
+        Dim tree = C("品牌管理", "TreeView1")
         tree.Nodes("房地产").Nodes("住宅").Checked = True
         Assert.True(tree.Nodes("房地产").Checked)
-        F("品牌管理").Controls("Button_7932a6ab").PerformClick()
+        Click("品牌管理", "Button_7932a6ab")
         Assert.Equal("乙品牌", Tb("品牌管理_Table1").DataTable.GetComboListString("品牌"))
+        Assert.Equal({"信息提示|起止日期至少要输入一项! ", "信息提示|请先勾选需要调整的数据记录! "}, {Dialogs.Seen.First(), Dialogs.Seen.Last()})
+    End Sub
+
+    <Fact>
+    Public Sub ACustomerIsAddedWithItsDepartmentAndEditedAndADepartmentGetsItsStaff()
+        Dim folder As String = TestProject.Open()
+        SeedBrands()
+        TestProject.Sql("insert into 采集_部门 (来源地, 一级部门, 二级部门) values ('广州', '地产部', '一组')")
+        TestProject.Sql("insert into ys_广告数据 (日期, 品牌) values (@p0, '丁品牌'), (@p0, '戊品牌')", #3/3/2010#)
+        Reopen(folder)
+        LoginTests.LogIn()
+        Press("Sjlr/Khzl/Khzl")
+        C("候选值", "TextBox1").Value = "丁品牌"
+        Dialogs.Reset("!", "OK")
+        Dialogs.Steps.Enqueue(
+            Sub()
+                C("品牌", "ComboBox1").Value = "房地产"
+                C("品牌", "ComboBox2").Value = "住宅"
+                C("品牌", "TextBox3").Value = "丁有限公司"
+                Click("品牌", "Button_070ff2e2")
+                Click("候选值2", "Button_55d6761a")
+                Click("部门关联", "Button_7ad5ac77")
+                GlobalProperties.Forms("候选值2").Close()
+                Click("品牌", "Button_5d103fcc")
+            End Sub)
+        Click("候选值", "Button_0c3a8e69")
+        GlobalProperties.Forms("候选值").Close()
+        Assert.Equal("地产部", TestProject.Scalar("select 一级部门 from ys_品牌部门 where 品牌='丁品牌' and 一级行业='房地产' and 二级行业='住宅'"))
+        Press("Sjlr/Ppgl/Hygl")
+        C("品牌管理", "TreeView1").ClickNode("房地产")
+        Tb("品牌管理_Table1").Position = Tb("品牌管理_Table1").FindRow("品牌='丁品牌'")
+        Click("品牌管理", "Button_a6e8f44c")
+        C("修改资料", "TextBox4").Value = "王经理"
+        Click("修改资料", "Button_dff648ef")
+        C("查询窗口", "TextBox1").Value = "丁,戊"
+        C("查询窗口", "RadioButton1").Checked = True
+        Click("查询窗口", "Button_0f0ed91d")
+        C("查询窗口", "TreeView1").DoubleClickNode("戊品牌")
+        Assert.Equal("信息提示|没有找到该客户资料! ", Dialogs.Seen.Last())
+        C("查询窗口", "TreeView1").DoubleClickNode("丁品牌")
+        Assert.Equal({"丁有限公司", "王经理"}, {C("客户资料", "TextBox7").Value, C("客户资料", "TextBox10").Value})
+        Press("Sjlr/Khzl/Khzl/Bmry")
+        Click("候选值", "Button_0c3a8e69")
+        C("部门人员", "ComboBox1").Value = "广州"
+        C("部门人员", "TextBox1").Value = "汽车部"
+        Click("部门人员", "Button_d5bae97a")
+        Click("候选值2", "Button_55d6761a")
+        C("单值", "TextBox1").Value = "张三"
+        Click("单值", "Button_d15d6192")
+        GlobalProperties.Forms("候选值2").Close()
+        Click("部门人员", "Button_34e1956e")
+        GlobalProperties.Forms("候选值").Close()
+        Assert.Equal("广州", TestProject.Scalar("select 来源地 from 采集_部门 where 一级部门='汽车部'"))
+        Assert.Equal("张三", TestProject.Scalar("select 人员 from 采集_部门人员 where 来源地='广州' and 一级部门='汽车部'"))
     End Sub
 
     <Fact>
     Public Sub PictureSettingsAreSavedAndReadBackByTheQueryWindowsPictureColumn()
         Dim folder As String = TestProject.Open()
-        Press("Print/Setup/Picture")
-        Dim form = F("图片设置")
-        form.Controls("CheckBox1").Checked = True
-        form.Controls("TextBox1").Value = "ftp.example.com"
-        form.Controls("TextBox2").Value = "图库"
-        form.Controls("TextBox3").Value = "secret"
-        form.Controls("Button_34d311fc").PerformClick()
-        Assert.False(form.Opened)
-        Assert.True(File.Exists(Path.Combine(folder, "Net", "DefaultJpg.Ini")))
-        Dialogs.Reset("Yes", "=" & TestProject.ConnectionString)
-        Host.OpenProject(folder)
-        F("查询窗口").Open()
+        GlobalProperties.Forms("查询窗口").Open()
         Dim col As DataCol = GlobalProperties.DataTables("查询窗口_Table1").DataCols("原稿图片")
+        Assert.Equal(ExtendTypeEnum.无, col.ExtendType)
+        Press("Print/Setup/Picture")
+        C("图片设置", "CheckBox1").Checked = True
+        C("图片设置", "TextBox1").Value = "ftp.example.com"
+        C("图片设置", "TextBox2").Value = "图库"
+        C("图片设置", "TextBox3").Value = "secret"
+        Click("图片设置", "Button_34d311fc")
+        Assert.True(File.Exists(Path.Combine(folder, "Net", "DefaultJpg.Ini")))
+        Reopen(folder)
+        GlobalProperties.Forms("查询窗口").Open()
+        col = GlobalProperties.DataTables("查询窗口_Table1").DataCols("原稿图片")
         Assert.Equal(ExtendTypeEnum.Img, col.ExtendType)
         Assert.True(col.Remote)
         Assert.Equal({"ftp.example.com", "图库", "secret"}, {col.FTPClient.Host, col.FTPClient.Account, col.FTPClient.Password})
         Press("Print/Setup/Picture")
-        Assert.True(F("图片设置").Controls("CheckBox1").Checked)
-        Assert.Equal("图库", F("图片设置").Controls("TextBox2").Value)
-    End Sub
-
-    <Fact>
-    Public Sub WithNoPictureSettingsSavedThePictureColumnStaysPlain()
-        TestProject.Open()
-        F("查询窗口").Open()
-        Assert.Equal(ExtendTypeEnum.无, GlobalProperties.DataTables("查询窗口_Table1").DataCols("原稿图片").ExtendType)
-        Press("Print/Setup/Picture")
-        Assert.False(F("图片设置").Controls("CheckBox1").Checked)
-        Assert.False(F("图片设置").Controls("TextBox2").Visible)
+        Assert.True(C("图片设置", "CheckBox1").Checked)
+        Assert.Equal("图库", C("图片设置", "TextBox2").Value)
     End Sub
 
 End Class

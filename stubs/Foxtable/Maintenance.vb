@@ -38,6 +38,32 @@ Namespace Foxtable.WinForm
         End Sub
     End Class
 
+    Partial Public Class TextBox
+        Private _bindingField As String
+        Private showing As Boolean
+
+        ''' <summary>Binds the box to "table.column": it shows that column of the table's current row, and
+        ''' a value put in the box is written there.</summary>
+        Public Property BindingField As String
+            Get
+                Return _bindingField
+            End Get
+            Set(ByVal v As String)
+                If _bindingField Is Nothing Then AddHandler BaseControl.TextChanged, Sub(s, e) WriteBound()
+                _bindingField = v
+                Dim r As Row = Tables(v.Split("."c)(0)).Current
+                showing = True
+                Value = If(r Is Nothing, Nothing, r(v.Split("."c)(1)))
+                showing = False
+            End Set
+        End Property
+
+        Private Sub WriteBound()
+            Dim r As Row = Tables(_bindingField.Split("."c)(0)).Current
+            If Not showing AndAlso r IsNot Nothing Then r(_bindingField.Split("."c)(1)) = Value
+        End Sub
+    End Class
+
     Partial Public Class TableGrid
         ''' <summary>Gives the grid the focus: its table becomes the current table.</summary>
         Public Shadows Sub [Select]()

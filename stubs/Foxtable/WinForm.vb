@@ -1,7 +1,7 @@
 ' Stand-in of the host: the project's forms and their controls (WinForm.*), each wrapping a
 ' System.Windows.Forms control. A form is built from its definition Forms/<name>.txt in the
 ' project folder: one line a control, "name <TAB> kind <TAB> handlers [<TAB> caption]", the form
-' itself named "*".
+' itself named "*" (kind Form, or Modal for a form whose Open returns once it is closed).
 ' A handler "Event_id" is raised into the part that Project.ini names as FormEvents.
 Imports System.IO
 Imports SWF = System.Windows.Forms
@@ -348,7 +348,7 @@ Namespace Foxtable.WinForm
     End Class
 
     ''' <summary>A text box; BindingField binds it to "table.column" of a grid's current row.</summary>
-    Public Class TextBox
+    Partial Public Class TextBox
         Inherits Control
         Public Sub New(ByVal name As String, ByVal form As Form)
             Me.New(name, form, New SWF.TextBox With {.Width = 160})
@@ -374,7 +374,6 @@ Namespace Foxtable.WinForm
             End Set
         End Property
         Public Property ReadOnly_ As Boolean
-        Public Property BindingField As String
         Public Property BinDingField2 As String
         Public Property Multiline As Boolean
         Public Sub WriteValue()
