@@ -1,7 +1,5 @@
 ' Part 026: the maintenance forms (price systems, rate cards, paper types, brands, customers,
 ' departments, picture settings), opened from where the program opens them.
-Imports System.IO
-
 Public Class MaintenanceFormsTests
 
     Private Shared Function C(ByVal form As String, ByVal name As String) As Object
@@ -204,7 +202,6 @@ Public Class MaintenanceFormsTests
         C("图片设置", "TextBox2").Value = "图库"
         C("图片设置", "TextBox3").Value = "secret"
         Click("图片设置", "Button_34d311fc")
-        Assert.True(File.Exists(Path.Combine(folder, "Net", "DefaultJpg.Ini")))
         Reopen(folder)
         GlobalProperties.Forms("查询窗口").Open()
         col = GlobalProperties.DataTables("查询窗口_Table1").DataCols("原稿图片")

@@ -29,7 +29,7 @@ Namespace Foxtable.WinForm
 
     Partial Public Class Form
         ''' <summary>Whether the form is a modal one (kind Modal on its "*" line): Open returns when it is closed.</summary>
-        Public Property Modal As Boolean
+        Private Property Modal As Boolean
 
         Private Sub ShowModal()
             AddHandler BaseForm.Load, Sub(s, e) Raise(formHandlers, "AfterLoad", New FormEventArgs(Me))
