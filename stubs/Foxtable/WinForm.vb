@@ -1,14 +1,14 @@
 ' Stand-in of the host: the project's forms and their controls (WinForm.*), each wrapping a
 ' System.Windows.Forms control. A form is built from its definition Forms/<name>.txt in the
 ' project folder: one line a control, "name <TAB> kind <TAB> handlers [<TAB> caption]", the form
-' itself named "*".
+' itself named "*" (kind Form, or Modal for a form whose Open returns once it is closed).
 ' A handler "Event_id" is raised into the part that Project.ini names as FormEvents.
 Imports System.IO
 Imports SWF = System.Windows.Forms
 
 Namespace Foxtable.WinForm
 
-    Public Class Form
+    Partial Public Class Form
         Public ReadOnly Property Name As String
         Public Property BaseForm As SWF.Form
         Private ReadOnly _controls As New ControlCollection
@@ -67,6 +67,10 @@ Namespace Foxtable.WinForm
             If Not built Then MakeControls()
             Build()
             Raise(formHandlers, "BeforeLoad", New FormEventArgs(Me))
+            If Modal Then
+                ShowModal()
+                Return
+            End If
             BaseForm.Show()
             Raise(formHandlers, "AfterLoad", New FormEventArgs(Me))
         End Sub
@@ -91,6 +95,7 @@ Namespace Foxtable.WinForm
                 Dim p() As String = line.Split(ControlChars.Tab)
                 Dim handlers() As String = If(p.Length > 2, p(2).Split(New Char() {","c}, StringSplitOptions.RemoveEmptyEntries), New String() {})
                 If p(0) = "*" Then
+                    Modal = p(1).Trim() = "Modal"
                     formHandlers.AddRange(handlers.Select(Function(h) h.Trim()))
                     Continue For
                 End If
@@ -343,7 +348,7 @@ Namespace Foxtable.WinForm
     End Class
 
     ''' <summary>A text box; BindingField binds it to "table.column" of a grid's current row.</summary>
-    Public Class TextBox
+    Partial Public Class TextBox
         Inherits Control
         Public Sub New(ByVal name As String, ByVal form As Form)
             Me.New(name, form, New SWF.TextBox With {.Width = 160})
@@ -369,7 +374,6 @@ Namespace Foxtable.WinForm
             End Set
         End Property
         Public Property ReadOnly_ As Boolean
-        Public Property BindingField As String
         Public Property BinDingField2 As String
         Public Property Multiline As Boolean
         Public Sub WriteValue()
@@ -697,7 +701,7 @@ Namespace Foxtable.WinForm
     End Class
 
     ''' <summary>A grid (kind "Table"): shows the data table "form_name" and raises that table's grid events into its part.</summary>
-    Public Class TableGrid
+    Partial Public Class TableGrid
         Inherits Control
         Public Sub New(ByVal name As String, ByVal form As Form)
             MyBase.New(name, form, New SWF.DataGridView With {.Width = 700, .Height = 260, .AutoGenerateColumns = True, .AllowUserToAddRows = False})
