@@ -156,8 +156,7 @@ Public Class EntryFormsTests
         Ins("采集_行业列表", "一级行业,二级行业", "家电", "冰箱")
         Ins("ys_广告数据", "日期,品牌,广告主,一级行业,二级行业", #3/2/2010#, "美的", "美的集团", "家电", "空调")
         Rb("Sjlr/Ppgl/Hygl")
-        Dim tv As Object = C("品牌管理", "TreeView1")
-        tv.ClickNode(tv.Nodes("家电").Nodes("空调"))
+        C("品牌管理", "TreeView1").ClickNode("家电\空调")
         Tb("品牌管理_Table1").Rows(0).Checked = True
         Dialogs.Reset("OK", "OK")
         C("品牌管理", "Button_942a926d").PerformClick()
@@ -204,8 +203,7 @@ Public Class EntryFormsTests
         Seed()
         Gz("ys_广告数据", "日期,广告类型,计价版位,规格,尺寸,计价周期,套色,广告条数,扣率,价格系数", #3/2/2010#, "品牌", "普通", "半版", "2×3", "星期二", "彩色", 2, 0.5, 1)
         Rb("Sjlr/Lrsz/Jgtx/Jgtxgl")
-        Dim tv As Object = C("价格体系管理", "TreeView1")
-        tv.ClickNode(tv.Nodes("广州").Nodes("羊城晚报").Nodes("2010版").Nodes("品牌"))
+        C("价格体系管理", "TreeView1").ClickNode("广州\羊城晚报\2010版\品牌")
         Tb("价格体系管理_Table2").Rows(0).Checked = True
         C("价格体系管理", "Button_69ee4f35").PerformClick()
         Dim r As WinForm.Form = F("刷新价格")

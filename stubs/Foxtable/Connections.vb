@@ -16,10 +16,11 @@ Namespace Foxtable
             Me.ConnectionString = connectionString
         End Sub
 
-        ''' <summary>A Jet connection string to an .xls workbook.</summary>
+        ''' <summary>A Jet connection string to an .xls workbook (one to an Access .mdb file is a SQLite file here).</summary>
         Public ReadOnly Property IsJet As Boolean
             Get
-                Return If(ConnectionString, "").IndexOf("Microsoft.Jet", StringComparison.OrdinalIgnoreCase) >= 0 OrElse If(ConnectionString, "").IndexOf("Microsoft.ACE", StringComparison.OrdinalIgnoreCase) >= 0
+                Return (If(ConnectionString, "").IndexOf("Microsoft.Jet", StringComparison.OrdinalIgnoreCase) >= 0 OrElse If(ConnectionString, "").IndexOf("Microsoft.ACE", StringComparison.OrdinalIgnoreCase) >= 0) AndAlso
+                    If(ConnectionString, "").IndexOf(".mdb", StringComparison.OrdinalIgnoreCase) < 0
             End Get
         End Property
 
@@ -40,10 +41,9 @@ Namespace Foxtable
             If db IsNot Nothing Then Return db
             Dim file As String = DataFile()
             Dim isNew As Boolean = Not System.IO.File.Exists(file)
+            SqlLayer.RegisterFunctions()
             db = New SqliteConnection("Data Source=" & file & ";Version=3")
             db.Open()
-            SqliteFunction.RegisterFunction(GetType(DatePartFunction))
-            SqliteFunction.RegisterFunction(GetType(ConvertFunction))
             Dim schemaName As String = Host.Settings?.Value("Schemas", Name)
             Dim schema As String = Path.Combine(FileSystem.Map(ProjectPath), If(String.IsNullOrEmpty(schemaName), Name & ".sql", schemaName))
             If isNew AndAlso System.IO.File.Exists(schema) Then

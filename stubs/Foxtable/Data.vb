@@ -115,6 +115,7 @@ Namespace Foxtable
 
         ''' <summary>Replaces the columns and rows by those of a query result.</summary>
         Public Sub Fill(ByVal t As System.Data.DataTable)
+            ' The view's sort and filter name the old columns: they go first.
             If Table IsNot Nothing Then Table.Reset()
             Base.Rows.Clear()
             Base.Columns.Clear()
@@ -235,6 +236,8 @@ Namespace Foxtable
         Public Sub Save()
             If SourceName <> "" Then
                 For Each r As System.Data.DataRow In Base.Rows.Cast(Of System.Data.DataRow)().ToList()
+                    ' A value being set (Save called from its DataColChanged) is saved with the row.
+                    If r.HasVersion(System.Data.DataRowVersion.Proposed) Then r.EndEdit()
                     SaveRow(r)
                 Next
             End If
@@ -248,7 +251,12 @@ Namespace Foxtable
                 Case System.Data.DataRowState.Added
                     SqlLayer.Execute(SourceName, "INSERT INTO [" & SourceTable & "] (" & String.Join(",", cols.Select(Function(c) "[" & c.ColumnName & "]")) & ") VALUES (" &
                         String.Join(",", cols.Select(Function(c, i) "@p" & i)) & ")", cols.Select(Function(c) r(c)).Select(Function(v) If(v Is DBNull.Value, Nothing, v)).ToArray())
-                    If Base.Columns.Contains("_Identify") Then r("_Identify") = CInt(SqlLayer.Query(SourceName, "select last_insert_rowid()").Rows(0)(0))
+                    If Base.Columns.Contains("_Identify") Then
+                        ' The host stores the new key without raising the column's events.
+                        RemoveHandler Base.ColumnChanged, AddressOf OnColumnChanged
+                        r("_Identify") = CInt(SqlLayer.Query(SourceName, "select last_insert_rowid()").Rows(0)(0))
+                        AddHandler Base.ColumnChanged, AddressOf OnColumnChanged
+                    End If
                 Case System.Data.DataRowState.Modified
                     Dim values = cols.Select(Function(c) If(r(c) Is DBNull.Value, Nothing, r(c))).ToList()
                     values.Add(r("_Identify"))
@@ -428,7 +436,7 @@ Namespace Foxtable
         End Sub
 
         ''' <summary>A value; a null reads as 0 in a numeric column, False in a logical one, "" in a text
-        ''' one, else Nothing (IsNull tells a null). Setting Nothing stores a null.</summary>
+        ''' one, Nothing in a date one (IsNull tells a null). Setting Nothing stores a null.</summary>
         Default Public Property Item(ByVal col As String) As Object
             Get
                 Dim v As Object = Base(col)

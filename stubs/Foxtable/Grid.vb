@@ -122,8 +122,9 @@ Namespace Foxtable
         ''' <summary>Loads the rows of a query: from a data source ("" for the host's own tables, written {name}).</summary>
         Public Sub Fill(ByVal sql As String, ByVal dataSource As String, Optional ByVal [readOnly] As Boolean = False)
             DataTable.Fill(SqlLayer.Query(dataSource, sql))
-            DataTable.TakeSource(sql, dataSource, [readOnly])
+            DataTable.KeepSource(sql, dataSource, [readOnly])
             AllowEdit = Not [readOnly]
+            If Not [readOnly] Then DataTable.SaveTo(dataSource, sql)
         End Sub
 
         Public Sub Fill(ByVal sql As String, ByVal [readOnly] As Boolean)
@@ -304,6 +305,7 @@ Namespace Foxtable
         End Sub
 
         Public Sub Focus()
+            CurrentTable = Me
         End Sub
 
         ''' <summary>A user's edit of a cell: PrepareEdit, ValidateEdit (either may cancel), the value set

@@ -1,14 +1,15 @@
 ' Stand-in of the host: the project's forms and their controls (WinForm.*), each wrapping a
 ' System.Windows.Forms control. A form is built from its definition Forms/<name>.txt in the
 ' project folder: one line a control, "name <TAB> kind <TAB> handlers [<TAB> caption [<TAB> table.column]]",
-' the form itself named "*"; the last field binds a text box to a column (see Entry.vb).
+' the form itself named "*" (kind Form, or Modal for a form whose Open returns once it is closed);
+' the last field binds a text box to a column (see Entry.vb).
 ' A handler "Event_id" is raised into the part that Project.ini names as FormEvents.
 Imports System.IO
 Imports SWF = System.Windows.Forms
 
 Namespace Foxtable.WinForm
 
-    Public Class Form
+    Partial Public Class Form
         Public ReadOnly Property Name As String
         Public Property BaseForm As SWF.Form
         Private ReadOnly _controls As New ControlCollection
@@ -67,6 +68,10 @@ Namespace Foxtable.WinForm
             If Not built Then MakeControls()
             Build()
             Raise(formHandlers, "BeforeLoad", New FormEventArgs(Me))
+            If Modal Then
+                ShowModal()
+                Return
+            End If
             BaseForm.Show()
             Raise(formHandlers, "AfterLoad", New FormEventArgs(Me))
         End Sub
@@ -91,6 +96,7 @@ Namespace Foxtable.WinForm
                 Dim p() As String = line.Split(ControlChars.Tab)
                 Dim handlers() As String = If(p.Length > 2, p(2).Split(New Char() {","c}, StringSplitOptions.RemoveEmptyEntries), New String() {})
                 If p(0) = "*" Then
+                    Modal = p(1).Trim() = "Modal"
                     formHandlers.AddRange(handlers.Select(Function(h) h.Trim()))
                     Continue For
                 End If
@@ -370,11 +376,11 @@ Namespace Foxtable.WinForm
             End Set
         End Property
         Public Property ReadOnly_ As Boolean
-        Public Property BindingField As String
         Public Property BinDingField2 As String
         Public Property Multiline As Boolean
+        ''' <summary>Writes the box's value into the cell it is bound to.</summary>
         Public Sub WriteValue()
-            WriteBound()
+            If BindingField IsNot Nothing Then WriteBound()
         End Sub
     End Class
 
@@ -675,6 +681,8 @@ Namespace Foxtable.WinForm
         End Sub
         Public Property SplitterDistance As Integer
         Public Property IsSplitterFixed As Boolean
+        Public Property Panel1Collapsed As Boolean
+        Public Property Panel2Collapsed As Boolean
     End Class
 
     Public Class ProgressBar
@@ -697,14 +705,13 @@ Namespace Foxtable.WinForm
     End Class
 
     ''' <summary>A grid (kind "Table"): shows the data table "form_name" and raises that table's grid events into its part.</summary>
-    Public Class TableGrid
+    Partial Public Class TableGrid
         Inherits Control
         Public Sub New(ByVal name As String, ByVal form As Form)
             MyBase.New(name, form, New SWF.DataGridView With {.Width = 700, .Height = 260, .AutoGenerateColumns = True, .AllowUserToAddRows = False})
             Dim tableName As String = form.Name & "_" & name
             If Not DataTables.Contains(tableName) Then DataTables.Add(New DataTable(tableName))
             Grid.Bind(CType(BaseControl, SWF.DataGridView))
-            AddHandler BaseControl.Enter, Sub(s, e) CurrentTable = Grid
         End Sub
         ''' <summary>The grid's own table (Tables("form_name")).</summary>
         Public ReadOnly Property Grid As Foxtable.Table
