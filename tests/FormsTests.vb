@@ -77,15 +77,21 @@ Public Class FormsTests
         Dim failures As New List(Of String)
         For Each def As String In Directory.GetFiles(Path.Combine(folder, "Forms"), "*.txt")
             Dim name As String = Path.GetFileNameWithoutExtension(def)
-            Dim handlers As String = File.ReadAllLines(def).Where(Function(l) l.StartsWith("*" & vbTab)).Select(Function(l) l.Split(vbTab(0))(2)).FirstOrDefault()
+            Dim formLine() As String = File.ReadAllLines(def).Where(Function(l) l.StartsWith("*" & vbTab)).Select(Function(l) l.Split(vbTab(0))).FirstOrDefault()
+            Dim handlers As String = If(formLine Is Nothing, "", formLine(2))
             Dim afterLoad As String = If(handlers, "").Split(","c).FirstOrDefault(Function(h) h.StartsWith("AfterLoad_"))
             GlobalProperties.Forms(name).Close()
             Host.Raised.Clear()
             Dialogs.Reset()
+            If formLine IsNot Nothing AndAlso formLine(1) = "Modal" Then
+                ' A modal form is closed once it shows, as a user would close it.
+                Dialogs.Reset("!")
+                Dialogs.Steps.Enqueue(Sub() GlobalProperties.Forms(name).BaseForm.Close())
+            End If
             Try
                 Prepare(name)
                 GlobalProperties.Forms(name).Open()
-                If Not GlobalProperties.Forms(name).Opened Then failures.Add(name & ": not open")
+                If Not GlobalProperties.Forms(name).Opened AndAlso formLine(1) <> "Modal" Then failures.Add(name & ": not open")
                 If afterLoad IsNot Nothing AndAlso Not Host.Raised.Contains(afterLoad) Then failures.Add(name & ": " & afterLoad & " not run")
             Catch ex As Exception
                 failures.Add(name & ": " & ex.ToString().Split(vbLf(0)).FirstOrDefault(Function(l) l.Contains(".vb:")) & ex.Message)
