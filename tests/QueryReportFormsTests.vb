@@ -1,0 +1,138 @@
+' Part 026: the query, statistics, chart and print-setting forms, opened from where the program opens them.
+Imports System.IO
+
+Public Class QueryReportFormsTests
+
+    Private Shared Function Item(ByVal path As String) As RibbonMenu.RibbonItem
+        Dim p() As String = path.Split("/"c)
+        Dim i As RibbonMenu.RibbonItem = GlobalProperties.RibbonTabs(p(0))
+        For Each name In p.Skip(1)
+            i = i(name)
+        Next
+        Return i
+    End Function
+
+    ''' <summary>Four ads: two of 羊城晚报 (房地产, 2010 and 2011), one of 广州日报 (汽车), one of 深圳特区报.</summary>
+    Private Shared Sub SeedAds()
+        TestProject.Sql("insert into ys_广告数据 (区域, 媒体名称, 日期, 一级行业, 品牌, 广告主, 推算费用, 刊例费用, 面积, 广告条数) values " &
+                        "(@p0, @p1, @p2, @p3, 'A', 'a', 100, 200, 2, 1), (@p0, @p1, @p4, @p3, 'A', 'a', 150, 300, 3, 1), " &
+                        "(@p0, @p5, @p6, @p7, 'B', 'b', 80, 90, 1, 1), (@p8, @p9, @p2, @p3, 'C', 'c', 50, 60, 1, 1)",
+                        "广州", "羊城晚报", #3/2/2010#, "房地产", #2/1/2011#, "广州日报", #3/3/2010#, "汽车", "深圳", "深圳特区报")
+    End Sub
+
+    Private Shared Function Open(ByVal form As String) As WinForm.Form
+        Dim f As WinForm.Form = GlobalProperties.Forms(form)
+        f.Open()
+        Return f
+    End Function
+
+    ''' <summary>Clicks a button the way a mouse does: it takes the focus first.</summary>
+    Private Shared Sub Press(ByVal f As WinForm.Form, ByVal button As String)
+        Dim b As WinForm.Button = f.Controls(button)
+        b.Focus()
+        b.PerformClick()
+    End Sub
+
+    <Fact>
+    Public Sub GroupStatistics()
+        TestProject.Open()
+        LoginTests.LogIn()
+        SeedAds()
+        Item("Cxtj/Tj/Tjfx").PerformClick()
+        Dim o As WinForm.Form = Open("输出")
+        Dim tv As WinForm.TreeView = o.Controls("TreeView1")
+        tv.SelectedNode = tv.Nodes("fz")
+        o.Controls("Button_5c454b4f").PerformClick()
+        Dim f As WinForm.Form = GlobalProperties.Forms("分组统计")
+        Assert.True(f.Opened)
+        Dim g As Table = GlobalProperties.Tables("分组统计_Table1")
+        Dim r As Row = g.AddNew() : r("A") = "日期" : r("B") = "年" : r("C") = "年"
+        r = g.AddNew() : r("A") = "媒体名称" : r("B") = "媒体" : r("C") = ""
+        r = GlobalProperties.Tables("分组统计_Table2").AddNew() : r("A") = "推算费用" : r("B") = "推算额" : r("C") = "合计"
+        f.Controls("CheckBox2").Checked = True
+        Press(f, "Button1")
+        Dim t As Table = GlobalProperties.Tables("输出_Table1")
+        Console.WriteLine(String.Join(",", t.Cols.Select(Function(c) c.Name)))
+        For Each x In t.Rows
+            Console.WriteLine(String.Join(",", t.Cols.Select(Function(c) CStr(x(c.Name)))))
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub PagesAreQueriedByRegionMediumAndDateAndCustomersByIndustry()
+        TestProject.Open()
+        LoginTests.LogIn()
+        SeedAds()
+        TestProject.Sql("update ys_广告数据 set 版面叠次='A', 叠次名称='要闻', 报型='对开'")
+        TestProject.Sql("insert into ys_版面数据 (区域, 媒体名称, 日期, 版面叠次, 叠次名称, 报型, 版数, 面积) values " &
+                        "(@p0, @p1, @p2, 'A', '要闻', '对开', 8, 40), (@p0, @p1, @p3, 'A', '要闻', '对开', 8, 40), (@p0, @p4, @p2, 'A', '要闻', '对开', 4, 20)",
+                        "广州", "羊城晚报", #3/2/2010#, #2/1/2011#, "广州日报")
+        TestProject.Sql("insert into ys_叠版数据 (区域, 媒体名称, 日期, 版面叠次, 叠次名称, 报型) values (@p0, @p1, @p2, 'A', '要闻', '对开')", "广州", "羊城晚报", #3/2/2010#)
+        Item("Cxtj/Cx/Dbcx").PerformClick()
+        Dim q As WinForm.Form = Open("查询窗口")
+        Dialogs.Reset("OK")
+        q.Controls("Button_afe9a846").PerformClick()
+        Assert.Equal("警告|请先设置查询条件! ", Dialogs.Seen.Single())
+        q.Controls("DateTimePicker3").Value = #1/1/2010#
+        q.Controls("DateTimePicker4").Value = #12/31/2010#
+        q.Controls("CheckedComboBox5").Value = "广州"
+        q.Controls("CheckedComboBox6").Value = "羊城晚报"
+        q.Controls("Button_afe9a846").PerformClick()
+        Dim t As Table = GlobalProperties.Tables("查询窗口_Table2")
+        Assert.Equal(1, t.Rows.Count)
+        Assert.Equal(0.05, CDbl(t.Rows(0)("面积_广告占版率")))
+        Assert.Equal(1, GlobalProperties.Tables("查询窗口_Table3").Rows.Count)
+        ' The customer query: the brands of an industry, then the ads of the brand picked.
+        Item("Cxtj/Cx/Khcx").PerformClick()
+        q.Controls("CheckedComboBox1").Value = "房地产"
+        q.Controls("RadioButton1").Checked = True
+        q.Controls("Button_0f0ed91d").PerformClick()
+        Dim tv As WinForm.TreeView = q.Controls("TreeView1")
+        Assert.Equal({"A", "C"}, tv.Nodes.Select(Function(n) n.Text).OrderBy(Function(x) x))
+        tv.Nodes("A").Checked = True
+        q.Controls("Button_2f6ecb5f").PerformClick()
+        t = GlobalProperties.Tables("查询窗口_Table4")
+        Assert.Equal(2, t.Rows.Count)
+        Assert.All(t.Rows, Sub(r) Assert.Equal("A", r("品牌")))
+    End Sub
+
+    <Fact>
+    Public Sub PageHeaderFooterAndTitleSettingsAreWrittenAndReadBack()
+        Dim folder As String = TestProject.Open()
+        LoginTests.LogIn()
+        Item("Print/Setup/Page").PerformClick()
+        Dim f As WinForm.Form = GlobalProperties.Forms("打印设置_页面")
+        Assert.Equal("A4", f.Controls("ComboBox1").Value)
+        f.Controls("ComboBox1").Value = "A3"
+        f.Controls("RadioButton2").Checked = True
+        f.Controls("NumericComboBox3").Value = 20
+        f.Controls("Button_7fb18f8b").PerformClick()
+        Item("Print/Setup/HeaderFooter").PerformClick()
+        f = GlobalProperties.Forms("打印设置_页眉页脚")
+        f.Controls("TextBox2").Value = "广告监测"
+        f.Controls("CheckBox1").Checked = False
+        f.Controls("Button_0d696a4a").PerformClick()
+        Item("Print/Setup/Title").PerformClick()
+        f = GlobalProperties.Forms("打印设置_标题")
+        f.Controls("TextBox1").Value = "媒体广告统计"
+        f.Controls("NumericComboBox1").Value = 5
+        f.Controls("Button_c4e182f4").PerformClick()
+        Dim lines() As String = File.ReadAllText(Path.Combine(folder, "Net", "PageSetup.Txt")).Split(vbCr(0))
+        Console.WriteLine(String.Join("|", lines))
+        Assert.Equal("纸张=8", lines(0))
+        Assert.Equal(vbLf & "高度=420", lines(2))
+        Assert.Equal(vbLf & "主标题=媒体广告统计", lines(8))
+        Assert.Equal(vbLf & "页眉标题中=广告监测", lines(20))
+        Item("Print/Setup/Page").PerformClick()
+        f = GlobalProperties.Forms("打印设置_页面")
+        Assert.Equal("A3", f.Controls("ComboBox1").Value)
+        Assert.True(f.Controls("RadioButton2").Checked)
+        Assert.Equal(20.0, f.Controls("NumericComboBox3").Value)
+        Item("Print/Setup/HeaderFooter").PerformClick()
+        Assert.Equal("广告监测", GlobalProperties.Forms("打印设置_页眉页脚").Controls("TextBox2").Value)
+        Assert.False(GlobalProperties.Forms("打印设置_页眉页脚").Controls("CheckBox1").Checked)
+        Item("Print/Setup/Title").PerformClick()
+        Assert.Equal(5.0, GlobalProperties.Forms("打印设置_标题").Controls("NumericComboBox1").Value)
+    End Sub
+
+End Class
