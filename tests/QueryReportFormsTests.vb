@@ -96,6 +96,42 @@ Public Class QueryReportFormsTests
         Assert.All(t.Rows, Sub(r) Assert.Equal("A", r("品牌")))
     End Sub
 
+    ''' <summary>Double-clicks a control the way a mouse does.</summary>
+    Private Shared Sub DoubleClick(ByVal c As System.Windows.Forms.Control)
+        GetType(System.Windows.Forms.Control).GetMethod("OnDoubleClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(c, {EventArgs.Empty})
+    End Sub
+
+    <Fact>
+    Public Sub AColumnViewIsSavedByNameAndApplied()
+        Dim folder As String = TestProject.Open()
+        LoginTests.LogIn()
+        Item("Cxtj/Cx/Ggcx").PerformClick()
+        Open("查询窗口").Controls("Button_2860c723").PerformClick()
+        Dim m As WinForm.Form = GlobalProperties.Forms("交流管理窗口")
+        m.Controls("Button_0d2c3233").PerformClick()
+        Dim v As WinForm.Form = GlobalProperties.Forms("视图")
+        Dim t As Table = GlobalProperties.Tables("视图_Table1")
+        Assert.Contains(t.Rows, Function(r) r("字段名称") = "品牌")
+        v.Controls("TextBox1").Value = "品牌视图"
+        v.Controls("Button_cb16d974").PerformClick()
+        Dialogs.Reset("OK")
+        v.Controls("Button_8acac327").PerformClick()
+        Assert.Equal("信息提示|视图中的显示列必须有 1 个或以上! ", Dialogs.Seen.Single())
+        For Each r In t.Rows.Where(Function(x) x("字段名称") = "品牌" OrElse x("字段名称") = "媒体名称")
+            r("显示") = True
+        Next
+        v.Controls("Button_8acac327").PerformClick()
+        Assert.False(v.Opened)
+        Assert.True(File.Exists(Path.Combine(folder, "Net", "GgcxList.Txt")))
+        Dim list As WinForm.ListBox = m.Controls("ListBox1")
+        Assert.Equal("品牌视图", list.ComboList)
+        list.SelectedIndex = 0
+        DoubleClick(list.BaseControl)
+        Assert.False(m.Opened)
+        Dim q As Table = GlobalProperties.Tables("查询窗口_Table1")
+        Assert.Equal({"媒体名称", "品牌"}, q.Cols.Where(Function(c) c.Visible).Select(Function(c) c.Name))
+    End Sub
+
     <Fact>
     Public Sub PageHeaderFooterAndTitleSettingsAreWrittenAndReadBack()
         Dim folder As String = TestProject.Open()

@@ -538,13 +538,14 @@ Namespace Foxtable.WinForm
                 Return CType(BaseControl, SWF.ListBox)
             End Get
         End Property
+        ''' <summary>The items, "a|b|c"; a list read from a file, one item a line (MailList's "\ra\rb"), gives its lines.</summary>
         Public Property ComboList As String
             Get
                 Return String.Join("|", Box.Items.Cast(Of Object)().Select(Function(x) CStr(x)))
             End Get
             Set(ByVal v As String)
                 Box.Items.Clear()
-                If Not String.IsNullOrEmpty(v) Then Box.Items.AddRange(v.Split("|"c))
+                If Not String.IsNullOrEmpty(v) Then Box.Items.AddRange(v.TrimStart(ControlChars.Cr).Split("|"c, ControlChars.Cr))
             End Set
         End Property
         Public ReadOnly Property Items As SWF.ListBox.ObjectCollection
