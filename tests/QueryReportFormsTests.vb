@@ -33,8 +33,17 @@ Public Class QueryReportFormsTests
         b.PerformClick()
     End Sub
 
+    ''' <summary>Adds rows "A;B;C" to a grid of a statistics form.</summary>
+    Private Shared Sub AddItems(ByVal table As String, ByVal ParamArray items() As String)
+        For Each i In items
+            Dim p() As String = i.Split(";"c)
+            Dim r As Row = GlobalProperties.Tables(table).AddNew()
+            r("A") = p(0) : r("B") = p(1) : r("C") = p(2)
+        Next
+    End Sub
+
     <Fact>
-    Public Sub GroupStatistics()
+    Public Sub GroupStatisticsWithTheYearOnYearGrowthAndCrossStatisticsWithTotals()
         TestProject.Open()
         LoginTests.LogIn()
         SeedAds()
@@ -44,18 +53,34 @@ Public Class QueryReportFormsTests
         tv.SelectedNode = tv.Nodes("fz")
         o.Controls("Button_5c454b4f").PerformClick()
         Dim f As WinForm.Form = GlobalProperties.Forms("分组统计")
-        Assert.True(f.Opened)
-        Dim g As Table = GlobalProperties.Tables("分组统计_Table1")
-        Dim r As Row = g.AddNew() : r("A") = "日期" : r("B") = "年" : r("C") = "年"
-        r = g.AddNew() : r("A") = "媒体名称" : r("B") = "媒体" : r("C") = ""
-        r = GlobalProperties.Tables("分组统计_Table2").AddNew() : r("A") = "推算费用" : r("B") = "推算额" : r("C") = "合计"
+        Dialogs.Reset("OK")
+        Press(f, "Button1")
+        Assert.Equal("信息提示|请先设置正确的统计项目! ", Dialogs.Seen.Single())
+        AddItems("分组统计_Table1", "日期;年;年", "媒体名称;媒体;")
+        AddItems("分组统计_Table2", "推算费用;推算额;合计")
         f.Controls("CheckBox2").Checked = True
         Press(f, "Button1")
         Dim t As Table = GlobalProperties.Tables("输出_Table1")
-        Console.WriteLine(String.Join(",", t.Cols.Select(Function(c) c.Name)))
-        For Each x In t.Rows
-            Console.WriteLine(String.Join(",", t.Cols.Select(Function(c) CStr(x(c.Name)))))
-        Next
+        Assert.Equal(4, t.Rows.Count)
+        Dim r As Row = t.Rows.Single(Function(x) x("媒体") = "羊城晚报" AndAlso x("年") = 2011)
+        Assert.Equal(0.5, CDbl(r("推算费用stp")), 6)
+        Assert.Equal("【自定义分组统计结果】", o.Controls("Label16").Text)
+        tv.SelectedNode = tv.Nodes("jc")
+        o.Controls("Button_5c454b4f").PerformClick()
+        f = GlobalProperties.Forms("交叉统计")
+        AddItems("交叉统计_Table1", "媒体名称;媒体;")
+        AddItems("交叉统计_Table2", "媒体名称;媒体;")
+        AddItems("交叉统计_Table3", "推算费用;推算额;累计值")
+        Dialogs.Reset("OK")
+        Press(f, "Button1")
+        Assert.Equal("信息提示|水平分组和垂直分组中不允许有相同的项目字段! ", Dialogs.Seen.Single())
+        GlobalProperties.Tables("交叉统计_Table2")(0, "A") = "日期"
+        GlobalProperties.Tables("交叉统计_Table2")(0, "C") = "年"
+        f.Controls("CheckBox1").Checked = True
+        f.Controls("CheckBox2").Checked = True
+        Press(f, "Button1")
+        Assert.Equal(250.0, CDbl(t.Rows.Single(Function(x) x("媒体") = "羊城晚报")("合计")))
+        Assert.Equal({230.0, 150.0, 380.0}, {"V1", "V2", "合计"}.Select(Function(c) CDbl(t.Rows.Single(Function(x) x("媒体") = "合计")(c))))
     End Sub
 
     <Fact>
@@ -130,6 +155,30 @@ Public Class QueryReportFormsTests
         Assert.False(m.Opened)
         Dim q As Table = GlobalProperties.Tables("查询窗口_Table1")
         Assert.Equal({"媒体名称", "品牌"}, q.Cols.Where(Function(c) c.Visible).Select(Function(c) c.Name))
+    End Sub
+
+    <Fact>
+    Public Sub ACustomReportScriptFillsTheOutputTable()
+        TestProject.Open()
+        LoginTests.LogIn()
+        SeedAds()
+        Item("Cxtj/Tj/Dzbb").PerformClick()
+        Dim f As WinForm.Form = GlobalProperties.Forms("定制报表")
+        f.Controls("DateTimePicker1").Value = #12/1/2010#
+        f.Controls("DateTimePicker2").Value = #1/31/2011#
+        f.Controls("RadioButton1").Checked = True
+        f.Controls("TextBox2").Value = "房地产"
+        Dialogs.Reset("OK")
+        f.Controls("Button_7dab4558").PerformClick()
+        Assert.Equal("信息提示|数据起止日期必须在同一年度! ", Dialogs.Seen.Single())
+        f.Controls("DateTimePicker1").Value = #1/1/2010#
+        f.Controls("DateTimePicker2").Value = #12/31/2010#
+        Assert.Equal("1-12月", f.Controls("TextBox1").Value)
+        f.Controls("Button_7dab4558").PerformClick()
+        Dim t As Table = GlobalProperties.Tables("输出_Table1")
+        Assert.Equal({"羊城晚报", "深圳特区报"}, t.Rows.Select(Function(r) CStr(r("媒体名称"))))
+        Assert.Equal(100.0, CDbl(t.Rows(0)("推算费用")))
+        Assert.Equal("【1-12月媒体广告统计】", GlobalProperties.Forms("输出").Controls("Label16").Text)
     End Sub
 
     <Fact>
