@@ -181,6 +181,94 @@ Public Class QueryReportFormsTests
         Assert.Equal("【1-12月媒体广告统计】", GlobalProperties.Forms("输出").Controls("Label16").Text)
     End Sub
 
+    Private Shared Sub Invoke(ByVal c As Object, ByVal method As String, ByVal e As EventArgs)
+        c.GetType().GetMethod(method, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(c, {e})
+    End Sub
+
+    ''' <summary>Double-clicks a node of a tree the way a mouse does.</summary>
+    Private Shared Sub DoubleClick(ByVal n As WinForm.TreeNode)
+        Invoke(n.Base.TreeView, "OnNodeMouseDoubleClick", New System.Windows.Forms.TreeNodeMouseClickEventArgs(n.Base, System.Windows.Forms.MouseButtons.Left, 2, 0, 0))
+    End Sub
+
+    <Fact>
+    Public Sub CustomerFlowStatisticsAndTheCustomerDetailOfAMedium()
+        TestProject.Open()
+        LoginTests.LogIn()
+        SeedAds()
+        TestProject.Sql("insert into ys_广告数据 (区域, 媒体名称, 日期, 一级行业, 品牌, 广告主, 推算费用, 刊例费用, 面积, 广告条数) values (@p0, @p1, @p2, @p3, 'A', 'a', 70, 90, 1, 1)", "广州", "广州日报", #5/1/2010#, "房地产")
+        TestProject.Sql("update ys_广告数据 set 广告类型='普通'")
+        TestProject.Sql("insert into 采集_媒体列表 (区域, 媒体名称, 整版面积) values (@p0, @p1, 40), (@p0, @p2, 40)", "广州", "羊城晚报", "广州日报")
+        TestProject.Sql("insert into 采集_广告类型 (区域, 媒体名称, 广告类型) values (@p0, @p1, '普通')", "广州", "羊城晚报")
+        Item("Cxtj/Tj/Tjfx").PerformClick()
+        Dim o As WinForm.Form = Open("输出")
+        Dim kh As WinForm.TreeNode = CType(o.Controls("TreeView1"), WinForm.TreeView).Nodes("kh")
+        DoubleClick(kh.Nodes("kh0"))
+        Dim f As WinForm.Form = GlobalProperties.Forms("统计设置")
+        Dialogs.Reset("OK")
+        f.Controls("Button_9fee89f0").PerformClick()
+        Assert.Equal("信息提示|统计范围及分析区间为必须设置项目! ", Dialogs.Seen.Single())
+        f.Controls("ComboBox1").Value = "广州"
+        f.Controls("CheckedComboBox1").Value = "普通"
+        f.Controls("DateTimePicker1").Value = #1/1/2010#
+        f.Controls("DateTimePicker2").Value = #12/31/2010#
+        f.Controls("RadioButton1").Checked = True
+        f.Controls("Button_9fee89f0").PerformClick()
+        DoubleClick(kh.Nodes("kh1"))
+        Dim t As Table = GlobalProperties.Tables("输出_Table1")
+        Dim i As Integer = t.FindRow("媒体名称='羊城晚报' and 行业类别='小计'")
+        Assert.Equal({1, 1, 0, 1}, {"客户总量_客户数", "重叠客户_客户数_值", "独家客户_客户数_值", "缺少客户_客户数"}.Select(Function(c) CInt(t.Rows(i)(c))))
+        t.Position = i
+        Invoke(o.Controls("Table1").BaseControl, "OnCellDoubleClick", New System.Windows.Forms.DataGridViewCellEventArgs(0, i))
+        Assert.Equal("【广州 - 羊城晚报】     查询行业: 小计", GlobalProperties.Forms("客户明细").Text)
+        Assert.Equal("A", GlobalProperties.Tables("客户明细_Table1").Rows.Single()("客户"))
+        Assert.Equal("B", GlobalProperties.Tables("客户明细_Table3").Rows.Single()("客户"))
+        Assert.Equal("A", GlobalProperties.Tables("客户明细_Table5").Rows.Single()("客户"))
+        Assert.Equal(0, GlobalProperties.Tables("客户明细_Table7").Rows.Count)
+    End Sub
+
+    <Fact>
+    Public Sub AChartOfTheOutputChangesTypeAndSeriesAndIsSaved()
+        Dim folder As String = TestProject.Open()
+        LoginTests.LogIn()
+        SeedAds()
+        Item("Cxtj/Tj/Tjfx").PerformClick()
+        Dim o As WinForm.Form = Open("输出")
+        Dim tv As WinForm.TreeView = o.Controls("TreeView1")
+        tv.SelectedNode = tv.Nodes("fz")
+        o.Controls("Button_5c454b4f").PerformClick()
+        AddItems("分组统计_Table1", "媒体名称;媒体;")
+        AddItems("分组统计_Table2", "推算费用;推算额;合计", "面积;面积;合计")
+        Press(GlobalProperties.Forms("分组统计"), "Button1")
+        Item("Cxtj/Tj/Tbsz").PerformClick()
+        Dialogs.Reset("OK")
+        Press(GlobalProperties.Forms("图表设置"), "Button8")
+        Assert.Equal("信息提示|数据系列中的数值轴(Y)必须设置! ", Dialogs.Seen.Single())
+        o.Controls("TabControl1").SelectedIndex = 1
+        o.Controls("RadioButton1").Checked = True
+        o.Controls("ComboBox1").Value = "(0)媒体"
+        o.Controls("CheckedComboBox1").Value = "(1)推算额,(2)面积"
+        Dim ch As WinForm.Chart = o.Controls("Chart1")
+        Dim t As Table = GlobalProperties.Tables("输出_Table1")
+        Assert.Equal(ChartTypeEnum.Column, ch.ChartType)
+        Assert.Equal({"(1)推算额", "(2)面积"}, ch.SeriesList.Select(Function(x) x.Text))
+        Assert.Equal(t.Rows.Select(Function(r) CDbl(r("面积"))), ch.SeriesList(1).Y.Values.Select(Function(v) CDbl(v)))
+        o.Controls("RadioButton2").Checked = True
+        Assert.Equal(ChartTypeEnum.Line, ch.ChartType)
+        o.Controls("CheckBox5").Checked = True
+        o.Controls("ComboBox2").Value = "下边"
+        Assert.Equal(CompassEnum.South, ch.LegendCompass)
+        Invoke(ch.BaseControl, "OnMouseDown", New System.Windows.Forms.MouseEventArgs(System.Windows.Forms.MouseButtons.Left, 1, 20, 100, 0))
+        Dim g As WinForm.Form = GlobalProperties.Forms("图系")
+        Assert.Equal("图系【(1)推算额】设置窗口", g.Text)
+        g.Controls("TextBox_db3e6059").Value = "推算额(元)"
+        Assert.Equal("推算额(元)", ch.SeriesList(0).Text)
+        Dim file As String = Path.Combine(folder, "图表.wmf")
+        Dialogs.Reset("=" & file)
+        o.Controls("Button_6e0a2cfb").PerformClick()
+        Assert.True(IO.File.Exists(file))
+        Assert.Equal("推算额(元)", CType(o.Controls("Chart2"), WinForm.Chart).SeriesList(0).Text)
+    End Sub
+
     <Fact>
     Public Sub PageHeaderFooterAndTitleSettingsAreWrittenAndReadBack()
         Dim folder As String = TestProject.Open()
@@ -203,7 +291,6 @@ Public Class QueryReportFormsTests
         f.Controls("NumericComboBox1").Value = 5
         f.Controls("Button_c4e182f4").PerformClick()
         Dim lines() As String = File.ReadAllText(Path.Combine(folder, "Net", "PageSetup.Txt")).Split(vbCr(0))
-        Console.WriteLine(String.Join("|", lines))
         Assert.Equal("纸张=8", lines(0))
         Assert.Equal(vbLf & "高度=420", lines(2))
         Assert.Equal(vbLf & "主标题=媒体广告统计", lines(8))

@@ -134,7 +134,14 @@ Namespace Foxtable
             _position = 0
             View.RowFilter = ""
             View.Sort = ""
+            ' A grid does not take the new columns of a refilled table by itself: it is bound afresh.
+            grids.RemoveAll(Function(g) g.IsDisposed)
+            For Each g In grids
+                g.DataSource = Nothing
+                g.DataSource = View
+            Next
         End Sub
+        Private ReadOnly grids As New List(Of System.Windows.Forms.DataGridView)
 
         Public ReadOnly Property Rows As List(Of Row)
             Get
@@ -333,6 +340,7 @@ Namespace Foxtable
         ''' <summary>Shows the table in a grid control: edits and keys there raise the table's events.</summary>
         Friend Sub Bind(ByVal g As System.Windows.Forms.DataGridView)
             g.DataSource = View
+            grids.Add(g)
             AddHandler g.CurrentCellChanged, Sub(s, e)
                                                  If g.CurrentCell Is Nothing Then Return
                                                  ColSel = Cols.IndexOf(g.Columns(g.CurrentCell.ColumnIndex).DataPropertyName)

@@ -29,7 +29,7 @@ Namespace Foxtable
         End Function
     End Class
 
-    Public Class SqlLayer
+    Partial Public Class SqlLayer
 
         ''' <summary>Opens the SQLite connection behind a data source name.</summary>
         Public Shared Function Connect(ByVal name As String, ByVal sql As String) As SqliteConnection
@@ -119,7 +119,7 @@ Namespace Foxtable
 
         ''' <summary>Rewrites the T-SQL forms of the given SQL for SQLite.</summary>
         Public Shared Function Rewrite(ByVal sql As String) As String
-            Dim s As String = sql
+            Dim s As String = Rollup(sql)
             s = Regex.Replace(s, "\{([^}]+)\}", "[$1]")
             ' #2010-1-1# and date strings: ISO text, as the database keeps dates.
             s = Regex.Replace(s, "#(\d{4})[-/](\d{1,2})[-/](\d{1,2})#", Function(m) "'" & IsoDate(m.Value.Trim("#"c)) & "'")

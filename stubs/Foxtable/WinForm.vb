@@ -652,7 +652,18 @@ Namespace Foxtable.WinForm
                 TabPages.Add(New TabPage With {.Name = "TabPage" & (i + 1)})
             Next
         End Sub
+        Private _selectedIndex As Integer
+        ''' <summary>The page shown; turning to another page raises SelectedIndexChanged.</summary>
         Public Property SelectedIndex As Integer
+            Get
+                Return _selectedIndex
+            End Get
+            Set(ByVal v As Integer)
+                If v = _selectedIndex Then Return
+                _selectedIndex = v
+                Raise("SelectedIndexChanged", New ControlEventArgs(Form, Me))
+            End Set
+        End Property
     End Class
 
     Public Class NavBar
@@ -667,7 +678,7 @@ Namespace Foxtable.WinForm
         Public Property SelectedIndex As Integer
     End Class
 
-    Public Class SplitContainer
+    Partial Public Class SplitContainer
         Inherits Control
         Public Sub New(ByVal name As String, ByVal form As Form)
             MyBase.New(name, form, New SWF.Panel With {.Width = 10, .Height = 10})
