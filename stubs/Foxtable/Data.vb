@@ -121,6 +121,7 @@ Namespace Foxtable
                 Base.Rows.Add(r.ItemArray.Select(Function(v) If(TypeOf v Is Long, CObj(CInt(v)), v)).ToArray())
             Next
             Base.AcceptChanges()
+            If Table IsNot Nothing Then Table.Rebind()
         End Sub
 
         ''' <summary>The distinct values of a column, "a|b|c", in order.</summary>

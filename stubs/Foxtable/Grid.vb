@@ -138,6 +138,16 @@ Namespace Foxtable
             View.Sort = ""
         End Sub
 
+        ''' <summary>A grid does not take the new columns of a refilled table by itself: it is bound afresh.</summary>
+        Friend Sub Rebind()
+            grids.RemoveAll(Function(g) g.IsDisposed)
+            For Each g In grids
+                g.DataSource = Nothing
+                g.DataSource = View
+            Next
+        End Sub
+        Private ReadOnly grids As New List(Of System.Windows.Forms.DataGridView)
+
         Public ReadOnly Property Rows As List(Of Row)
             Get
                 Dim l As New List(Of Row)
@@ -336,6 +346,7 @@ Namespace Foxtable
         ''' <summary>Shows the table in a grid control: edits and keys there raise the table's events.</summary>
         Friend Sub Bind(ByVal g As System.Windows.Forms.DataGridView)
             g.DataSource = View
+            grids.Add(g)
             AddHandler g.CurrentCellChanged, Sub(s, e)
                                                  If g.CurrentCell Is Nothing Then Return
                                                  ColSel = Cols.IndexOf(g.Columns(g.CurrentCell.ColumnIndex).DataPropertyName)

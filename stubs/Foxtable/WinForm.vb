@@ -542,13 +542,14 @@ Namespace Foxtable.WinForm
                 Return CType(BaseControl, SWF.ListBox)
             End Get
         End Property
+        ''' <summary>The items, "a|b|c"; a list read from a file, one item a line (MailList's "\ra\rb"), gives its lines.</summary>
         Public Property ComboList As String
             Get
                 Return String.Join("|", Box.Items.Cast(Of Object)().Select(Function(x) CStr(x)))
             End Get
             Set(ByVal v As String)
                 Box.Items.Clear()
-                If Not String.IsNullOrEmpty(v) Then Box.Items.AddRange(v.Split("|"c))
+                If Not String.IsNullOrEmpty(v) Then Box.Items.AddRange(v.TrimStart(ControlChars.Cr).Split("|"c, ControlChars.Cr))
             End Set
         End Property
         Public ReadOnly Property Items As SWF.ListBox.ObjectCollection
@@ -655,7 +656,18 @@ Namespace Foxtable.WinForm
                 TabPages.Add(New TabPage With {.Name = "TabPage" & (i + 1)})
             Next
         End Sub
+        Private _selectedIndex As Integer
+        ''' <summary>The page shown; turning to another page raises SelectedIndexChanged.</summary>
         Public Property SelectedIndex As Integer
+            Get
+                Return _selectedIndex
+            End Get
+            Set(ByVal v As Integer)
+                If v = _selectedIndex Then Return
+                _selectedIndex = v
+                Raise("SelectedIndexChanged", New ControlEventArgs(Form, Me))
+            End Set
+        End Property
     End Class
 
     Public Class NavBar
@@ -670,7 +682,7 @@ Namespace Foxtable.WinForm
         Public Property SelectedIndex As Integer
     End Class
 
-    Public Class SplitContainer
+    Partial Public Class SplitContainer
         Inherits Control
         Public Sub New(ByVal name As String, ByVal form As Form)
             MyBase.New(name, form, New SWF.Panel With {.Width = 10, .Height = 10})
