@@ -5,8 +5,8 @@ Imports System.IO
 
 Namespace Foxtable
 
-    Public Class DataModel
-        ''' <summary>Builds the host's own tables from Tables.ini: [name], Columns=A,B:Double,…, Rows=n, Part=NNN_part.</summary>
+    Partial Public Class DataModel
+        ''' <summary>Builds the host's own tables from Tables.ini: [name], Columns=A,B:Double,…, Rows=n, Data=file, Part=NNN_part.</summary>
         Friend Shared Sub LoadProjectTables()
             Dim ini As New IniFile(Path.Combine(FileSystem.Map(ProjectPath), "Tables.ini"))
             For Each name As String In ini.Sections
@@ -19,6 +19,7 @@ Namespace Foxtable
                 For i As Integer = 1 To n
                     dt.Base.Rows.Add(dt.Base.NewRow())
                 Next
+                LoadRows(dt, ini.Value(name, "Data"))
                 dt.Base.AcceptChanges()
                 Dim src() As String = ini.Value(name, "Source").Split(":"c)
                 If src.Length = 2 Then

@@ -895,7 +895,7 @@ Namespace Foxtable.WinForm
     End Class
 
     ''' <summary>A tree view; BuildTree groups a table's rows into levels by columns.</summary>
-    Public Class TreeView
+    Partial Public Class TreeView
         Inherits Control
         Public Sub New(ByVal name As String, ByVal form As Form)
             MyBase.New(name, form, New SWF.TreeView With {.Width = 220, .Height = 260})

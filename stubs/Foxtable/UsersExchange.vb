@@ -1,0 +1,44 @@
+' Stand-in of the host: the rows it kept for its own tables, and a grid cell's button.
+Imports System.IO
+
+Namespace Foxtable
+
+    Partial Public Class DataModel
+        ''' <summary>Adds the rows a data file of the project holds (Tables.ini: Data=file): one row a line,
+        ''' the values in column order separated by tabs; lines starting with # are notes.</summary>
+        Friend Shared Sub LoadRows(ByVal dt As DataTable, ByVal file As String)
+            If file = "" Then Return
+            For Each line As String In System.IO.File.ReadAllLines(Path.Combine(FileSystem.Map(ProjectPath), file))
+                If line.Trim() = "" OrElse line.StartsWith("#") Then Continue For
+                Dim r As System.Data.DataRow = dt.Base.NewRow()
+                Dim v() As String = line.Split(ControlChars.Tab)
+                For i As Integer = 0 To Math.Min(v.Length, dt.Base.Columns.Count) - 1
+                    r(i) = DataRow.ToColumn(dt.Base.Columns(i), v(i))
+                Next
+                dt.Base.Rows.Add(r)
+            Next
+        End Sub
+    End Class
+
+    Partial Public Class Table
+        ''' <summary>A click on the button of a cell (a column whose ComboList is "..."): the cell becomes
+        ''' the current one, then CellButtonClick is raised.</summary>
+        Public Sub PressCellButton(ByVal row As Integer, ByVal col As String)
+            Position = row
+            ColSel = Cols.IndexOf(col)
+            DataTable.RaiseEvent_("CellButtonClick", New RowColEventArgs(Me, Rows(row), Cols(col)))
+        End Sub
+    End Class
+
+End Namespace
+
+Namespace Foxtable.WinForm
+
+    Partial Public Class TreeView
+        ''' <summary>BuildTree over a data table given by its name.</summary>
+        Public Sub BuildTree(ByVal tableName As String, ByVal levels As String, Optional ByVal filter As String = "", Optional ByVal sort As String = "")
+            BuildTree(CObj(DataTables(tableName)), levels, filter, sort)
+        End Sub
+    End Class
+
+End Namespace
