@@ -79,4 +79,122 @@ Public Class UsersAndExchangeTests
         Assert.Equal("导出数据", r("操作内容"))
     End Sub
 
+    ''' <summary>Adds an entry through the exchange manager's editor (and a second), edits its name, deletes it; the list file stays encrypted.</summary>
+    Private Shared Sub AddEditDelete(ByVal folder As String, ByVal ribbon As String, ByVal editor As String, ByVal ok As String, ByVal file As String, ByVal ParamArray values() As String)
+        Item(ribbon).PerformClick()
+        Dim m As WinForm.Form = Form("交流管理窗口")
+        Dim list As Object = m.Controls("ListBox1")
+        For Each name In {values(0), "乙"}
+            m.Controls("Button_0d2c3233").PerformClick()
+            For i As Integer = 0 To values.Length - 1
+                Form(editor).Controls("TextBox" & (i + 1)).Value = If(i = 0, name, values(i))
+            Next
+            Form(editor).Controls(ok).PerformClick()
+        Next
+        Assert.Equal(values(0) & "|乙", list.ComboList)
+        Assert.DoesNotContain(values(1), System.IO.File.ReadAllText(Path.Combine(folder, "Net", file)))
+        list.SelectedIndex = 0
+        m.Controls("Button_08c5dc6c").PerformClick()
+        Assert.Equal(values(1), Form(editor).Controls("TextBox2").Value)
+        Form(editor).Controls("TextBox1").Value = values(0) & "2"
+        Form(editor).Controls(ok).PerformClick()
+        Assert.Equal(values(0) & "2|乙", list.ComboList)
+        list.SelectedIndex = 0
+        m.Controls("Button_e3f1de96").PerformClick()
+        Assert.Equal("乙", list.ComboList)
+        m.Close()
+    End Sub
+
+    <Fact>
+    Public Sub MailAccountsRecipientsWebLinksAndFtpSitesAreAddedEditedAndDeleted()
+        Dim folder As String = OpenAsAdministrator()
+        AddEditDelete(folder, "Sys/Tool/Mail/mail", "编辑邮箱帐户", "Button_151bfa2c", "MailList.Txt", "工作邮箱", "127.0.0.1", "25", "jc", "pw", "jc@example.com")
+        AddEditDelete(folder, "Sys/Tool/Mail/ToMail", "编辑收件人", "Button_47749f8a", "ToMailList.Txt", "张三", "zhang@example.com")
+        AddEditDelete(folder, "Sys/Tool/Web", "编辑网址", "Button_670f074d", "WebList.Txt", "监测网", "http://127.0.0.1/")
+        AddEditDelete(folder, "Sys/Tool/Ftp", "编辑Ftp站点", "Button_2ae11b71", "FtpList.Txt", "图库", "127.0.0.1", "jc", "pw", "30")
+    End Sub
+
+    <Fact>
+    Public Sub AnIncompleteEntryIsRefusedByEachEditor()
+        OpenAsAdministrator()
+        For Each editor In {"Mail/mail|编辑邮箱帐户|Button_151bfa2c|邮件", "Mail/ToMail|编辑收件人|Button_47749f8a|邮件", "Web|编辑网址|Button_670f074d|网址", "Ftp|编辑Ftp站点|Button_2ae11b71|Ftp站点"}
+            Dim p() As String = editor.Split("|"c)
+            Item("Sys/Tool/" & p(0)).PerformClick()
+            Form("交流管理窗口").Controls("Button_0d2c3233").PerformClick()
+            Dialogs.Reset("OK")
+            Form(p(1)).Controls(p(2)).PerformClick()
+            Assert.Equal("信息提示|" & p(3) & "信息不完整, 请重新设置! ", Dialogs.Seen.Single())
+            Form(p(1)).Close()
+            Form("交流管理窗口").Close()
+        Next
+    End Sub
+
+    ''' <summary>A user's double click on a control, or the focus leaving it.</summary>
+    Private Shared Sub Raise(ByVal control As Object, ByVal method As String)
+        GetType(System.Windows.Forms.Control).GetMethod(method, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(control.BaseControl, {EventArgs.Empty})
+    End Sub
+
+    ''' <summary>A one-mail SMTP server on this machine: the port it listens on; the task gives what the client sent.</summary>
+    Private Shared Function SmtpServer(ByRef port As Integer) As Threading.Tasks.Task(Of String)
+        Dim listener As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+        listener.Start()
+        port = CType(listener.LocalEndpoint, Net.IPEndPoint).Port
+        Return Threading.Tasks.Task.Run(
+            Function()
+                Dim got As New Text.StringBuilder()
+                Using c = listener.AcceptTcpClient(), r As New StreamReader(c.GetStream()), w As New StreamWriter(c.GetStream()) With {.AutoFlush = True, .NewLine = vbCrLf}
+                    w.WriteLine("220 test")
+                    Dim data As Boolean = False
+                    Dim line As String = r.ReadLine()
+                    While line IsNot Nothing AndAlso Not line.StartsWith("QUIT")
+                        got.AppendLine(line)
+                        If data Then
+                            If line = "." Then data = False : w.WriteLine("250 ok")
+                        ElseIf line.StartsWith("DATA") Then
+                            data = True : w.WriteLine("354 go on")
+                        Else
+                            w.WriteLine("250 ok")
+                        End If
+                        line = r.ReadLine()
+                    End While
+                    If line IsNot Nothing Then w.WriteLine("221 bye")
+                End Using
+                listener.Stop()
+                Return got.ToString()
+            End Function)
+    End Function
+
+    <Fact>
+    Public Sub AReportIsMailedToARecipient()
+        Dim folder As String = OpenAsAdministrator()
+        Dim port As Integer
+        Dim server = SmtpServer(port)
+        Item("Sys/Tool/Mail/ToMail").PerformClick()
+        GlobalProperties.Vars("YN2") = "新增"
+        GlobalProperties.Functions.Execute("MailEdit", "ToMailList.Txt", "张三ㄉzhang@example.com")
+        Form("交流管理窗口").Close()
+        Item("Sys/Tool/Mail/mail").PerformClick()
+        GlobalProperties.Vars("YN2") = "新增"
+        GlobalProperties.Functions.Execute("MailEdit", "MailList.Txt", "工作邮箱ㄉ127.0.0.1ㄉ" & port & "ㄉjcㄉpwㄉjc@example.com")
+        Form("交流管理窗口").Controls("ListBox1").SelectedIndex = 0
+        Raise(Form("交流管理窗口").Controls("ListBox1"), "OnDoubleClick")
+        Dim f As WinForm.Form = Form("邮件发送窗口")
+        Dialogs.Reset("OK")
+        f.Controls("Button_9ab115a4").PerformClick()
+        Assert.Equal("信息提示|收件人信息不完整, 请重新设置! ", Dialogs.Seen.Single())
+        f.Controls("CheckedComboBox1").Value = f.Controls("CheckedComboBox1").Items(1)
+        Raise(f.Controls("CheckedComboBox1"), "OnLeave")
+        Assert.Equal("zhang@example.com", f.Controls("CheckedComboBox1").Value)
+        Dim report As String = Path.Combine(folder, "report.txt")
+        File.WriteAllText(report, "weekly")
+        Dialogs.Reset("=" & report, "OK")
+        f.Controls("Button_66c55141").PerformClick()
+        f.Controls("TextBox1").Value = "周报"
+        f.Controls("Button_9ab115a4").PerformClick()
+        Assert.Equal("信息提示|邮件发送完毕! ", Dialogs.Seen.Last())
+        Assert.True(server.Wait(10000))
+        Assert.Contains("RCPT TO:<zhang@example.com>", server.Result)
+        Assert.Contains("report.txt", server.Result)
+    End Sub
+
 End Class

@@ -225,9 +225,9 @@ Partial Public Module UserCode
             End Select
 
             Fscontent = FileSys.ReadAllText(ProjectPath + "Net\" & Fn)
-            Fscontent = EncryptFunction.DecryptText(Fscontent, "ZJ69", "MQ2605")
+            Fscontent = EncryptFunction.DecryptText(Fscontent, "YOUR_KEY_1", "YOUR_KEY_2")
             Fscontent = Fscontent.Replace(Chr(13) & Functions.Execute("MailStr", e.Form.Controls("ListBox1").SelectedIndex, Fn), "")
-            Fscontent = EncryptFunction.EncryptText(Fscontent, "ZJ69", "MQ2605")
+            Fscontent = EncryptFunction.EncryptText(Fscontent, "YOUR_KEY_1", "YOUR_KEY_2")
             FileSys.WriteAllText(ProjectPath + "Net\" & Fn, Fscontent, False)
 
             e.Form.Controls("ListBox1").Combolist = Functions.Execute("MailList", Fn)

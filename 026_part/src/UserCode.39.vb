@@ -219,7 +219,7 @@ Partial Public Module UserCode
         Dim F2 As String = ""
         If FileSys.FileExists(ProjectPath & "Net\ToMailList.Txt") Then
             F2 = FileSys.ReadAllText(ProjectPath & "Net\ToMailList.Txt")
-            F2 = EncryptFunction.DecryptText(F2, "ZJ69", "MQ2605")
+            F2 = EncryptFunction.DecryptText(F2, "YOUR_KEY_1", "YOUR_KEY_2")
             ' Each line becomes a "|" separated combo item, and "ㄉ" becomes the comma that
             ' Leave_ecb14171 later splits on.
             F2 = F2.Replace(vbCr, "|").Replace("ㄉ", ",")

@@ -117,7 +117,7 @@ Namespace Foxtable
                     m.To.Add(r)
                 Next
                 m.Subject = Title
-                m.Body = Content
+                m.Body = If(Content, "")
                 For Each a In attachments
                     m.Attachments.Add(New System.Net.Mail.Attachment(a))
                 Next

@@ -544,7 +544,8 @@ Namespace Foxtable.WinForm
             End Get
             Set(ByVal v As String)
                 Box.Items.Clear()
-                If Not String.IsNullOrEmpty(v) Then Box.Items.AddRange(v.Split("|"c))
+                ' Items are separated by "|" or by line breaks (the code's lists are built either way).
+                If Not String.IsNullOrEmpty(v) Then Box.Items.AddRange(v.Split(New Char() {"|"c, ControlChars.Cr, ControlChars.Lf}, StringSplitOptions.RemoveEmptyEntries))
             End Set
         End Property
         Public ReadOnly Property Items As SWF.ListBox.ObjectCollection
