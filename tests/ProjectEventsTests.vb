@@ -54,7 +54,7 @@ Public Class ProjectEventsTests
         Syscmd.Log.Clear()
         Dialogs.Reset("Yes")
         Assert.True(Host.CloseProject())
-        Assert.Null(q(0, "I1"))
+        Assert.True(q.Rows(0).IsNull("I1"))
         Assert.Equal({"Project.Compact", "Project.Save"}, Syscmd.Log)
         Assert.Equal(1L, TestProject.Scalar("select count(*) from user_日志 where 操作内容='退出系统'"))
     End Sub

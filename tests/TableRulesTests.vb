@@ -82,7 +82,7 @@ Public Class TableRulesTests
         Assert.Equal("17.5×24", r("尺寸"))
         Assert.Equal("半版", r("规格"))
         t.Edit(0, "宽", "25")
-        Assert.Null(r("规格"))
+        Assert.True(r.IsNull("规格"))
     End Sub
 
     <Fact>

@@ -197,4 +197,46 @@ Public Class UsersAndExchangeTests
         Assert.Contains("report.txt", server.Result)
     End Sub
 
+    <Fact>
+    Public Sub AdDataOfAPeriodIsExportedToAWorkbookAndImportedIntoAnotherDatabase()
+        Dim folder As String = OpenAsAdministrator()
+        TestProject.Sql("insert into 采集_媒体列表 (区域, 媒体名称) values (@p0, @p1), (@p2, @p3)", "广州", "羊城晚报", "深圳", "深圳特区报")
+        For Each t In {"ys_叠版数据", "ys_版面数据", "ys_广告数据"}
+            TestProject.Sql("insert into " & t & " (区域, 媒体名称, 日期, 面积) values (@p0, @p1, @p2, 1), (@p3, @p4, @p5, 2), (@p6, @p7, @p8, 3)",
+                            "广州", "羊城晚报", #3/2/2010#, "深圳", "深圳特区报", #3/3/2010#, "广州", "羊城晚报", #4/1/2010#)
+        Next
+        TestProject.Sql("update ys_广告数据 set 刊例费用 = 100")
+        Item("Sys/Tool/Export").PerformClick()
+        Dim f As WinForm.Form = Form("交流数据导出")
+        Dialogs.Reset("OK")
+        f.Controls("Button_12d2eb00").PerformClick()
+        Assert.Equal("信息提示|数据导出设置不完整! ", Dialogs.Seen.Single())
+        f.Controls("Button_cfa26741").PerformClick()
+        Form("权限列表").Controls("TreeView1").Nodes("广州").Nodes("羊城晚报").Checked = True
+        Form("权限列表").Controls("Button1").PerformClick()
+        f.Controls("DateTimePicker1").Value = #3/1/2010#
+        f.Controls("DateTimePicker2").Value = #3/31/2010#
+        Raise(f.Controls("TextBox2"), "OnEnter")
+        f.Controls("Button_12d2eb00").PerformClick()
+        Dim book As String = Path.Combine(folder, "Out", "20100301-20100331.xls")
+        Assert.True(File.Exists(book))
+
+        TestProject.Open()
+        LoginTests.LogIn()
+        Item("Sys/Tool/Import").PerformClick()
+        f = Form("交流数据导入")
+        Dialogs.Reset("=" & Path.Combine(folder, "行业对照.xls"), "OK")
+        f.Controls("Button_32fb50af").PerformClick()
+        Assert.Equal("信息提示|该Excel文件不符合数据导入格式! ", Dialogs.Seen.Last())
+        Dialogs.Reset("=" & book)
+        f.Controls("Button_32fb50af").PerformClick()
+        Assert.Equal(#3/2/2010#, f.Controls("DateTimePicker1").Value)
+        Assert.True(f.Controls("Button1").Enabled)
+        f.Controls("Button1").PerformClick()
+        For Each t In {"ys_叠版数据", "ys_版面数据", "ys_广告数据"}
+            Assert.Equal(1L, TestProject.Scalar("select count(*) from " & t & " where 媒体名称='羊城晚报' and 日期='2010-03-02' and 面积=1"))
+            Assert.Equal(1L, TestProject.Scalar("select count(*) from " & t))
+        Next
+    End Sub
+
 End Class

@@ -421,13 +421,14 @@ Namespace Foxtable
             Base = row
         End Sub
 
-        ''' <summary>A value; a null reads as 0 in a numeric column, False in a logical one, else Nothing
-        ''' (IsNull tells a null). Setting Nothing stores a null.</summary>
+        ''' <summary>A value; a null reads as 0 in a numeric column, False in a logical one, "" in a text one,
+        ''' else Nothing (IsNull tells a null). Setting Nothing stores a null.</summary>
         Default Public Property Item(ByVal col As String) As Object
             Get
                 Dim v As Object = Base(col)
                 If v IsNot DBNull.Value Then Return v
                 Dim t As Type = Base.Table.Columns(col).DataType
+                If t Is GetType(String) Then Return ""
                 Return If(t.IsValueType AndAlso t IsNot GetType(Date), Activator.CreateInstance(t), Nothing)
             End Get
             Set(ByVal value As Object)

@@ -123,6 +123,7 @@ Namespace Foxtable
         Public Sub Fill(ByVal sql As String, ByVal dataSource As String, Optional ByVal [readOnly] As Boolean = False)
             DataTable.Fill(SqlLayer.Query(dataSource, sql))
             AllowEdit = Not [readOnly]
+            BindSource(sql, dataSource, [readOnly])
         End Sub
 
         Public Sub Fill(ByVal sql As String, ByVal [readOnly] As Boolean)
@@ -523,8 +524,9 @@ Namespace Foxtable
         Public Sub New(ByVal t As Table)
             table = t
         End Sub
+        ''' <summary>The columns listed: the host's own (_Identify, _Locked …) are reached by name only.</summary>
         Private Function All() As List(Of Col)
-            Return (From c As DataCol In table.DataTable.DataCols Select Item(c.Name)).ToList()
+            Return (From c As DataCol In table.DataTable.DataCols Where Not c.Name.StartsWith("_") Select Item(c.Name)).ToList()
         End Function
         Default Public ReadOnly Property Item(ByVal name As String) As Col
             Get

@@ -1,5 +1,7 @@
-' Stand-in of the host: the rows it kept for its own tables, and a grid cell's button.
+' Stand-in of the host: the rows it kept for its own tables, a grid cell's button, the table an
+' editable fill saves to, and a tree built from a table named.
 Imports System.IO
+Imports System.Text.RegularExpressions
 
 Namespace Foxtable
 
@@ -27,6 +29,15 @@ Namespace Foxtable
             Position = row
             ColSel = Cols.IndexOf(col)
             DataTable.RaiseEvent_("CellButtonClick", New RowColEventArgs(Me, Rows(row), Cols(col)))
+        End Sub
+
+        ''' <summary>An editable fill with all the columns of one table of a data source saves its changes back
+        ''' to that table.</summary>
+        Private Sub BindSource(ByVal sql As String, ByVal dataSource As String, ByVal [readOnly] As Boolean)
+            Dim m As Match = Regex.Match(sql, "^\s*select\s+\*\s+from\s+\[?([^\s\]]+)\]?", RegexOptions.IgnoreCase)
+            If [readOnly] OrElse dataSource = "" OrElse Not m.Success Then Return
+            DataTable.SourceName = dataSource
+            DataTable.SourceTable = m.Groups(1).Value
         End Sub
     End Class
 
