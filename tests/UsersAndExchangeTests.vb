@@ -239,4 +239,57 @@ Public Class UsersAndExchangeTests
         Next
     End Sub
 
+    <Fact>
+    Public Sub ChosenAdsAreMergedIntoTheEntryTableAndExported()
+        Dim folder As String = TestProject.Open()
+        TestProject.Sql("insert into ys_广告数据 (区域, 媒体名称, 日期, 品牌, 广告主) values (@p0, @p1, @p2, @p3, @p4), (@p5, @p6, @p7, @p8, @p9)",
+                        "广州", "羊城晚报", #3/2/2010#, "甲牌", "甲公司", "广州", "羊城晚报", #3/3/2010#, "乙牌", "乙公司")
+        TestProject.Sql("insert into 采集_媒体列表 (区域, 媒体名称) values (@p0, @p1)", "广州", "羊城晚报")
+        TestProject.Sql("insert into 采集_价格体系 (区域, 媒体名称, 价格体系, 起, 止) values (@p0, @p1, @p2, @p3, @p4)", "广州", "羊城晚报", "2010版", #1/1/2010#, #12/31/2010#)
+        LoginTests.LogIn()
+        Dim main As WinForm.Form = Form("主窗口")
+        main.Controls("DateTimePicker1").Value = #3/4/2010#
+        main.Controls("ComboBox1").Value = "广州"
+        main.Controls("ComboBox2").Value = "羊城晚报"
+        main.Controls("Button_c1555b9f").PerformClick()
+        main.Controls("Button_cbe5a44f").PerformClick()
+        Dim f As WinForm.Form = Form("数据合并")
+        Dialogs.Reset("OK")
+        f.Controls("Button_86a7803a").PerformClick()
+        Assert.Equal("警告|请先设置合并条件! ", Dialogs.Seen.Single())
+        f.Controls("Button_b8bb9dce").PerformClick()
+        Form("查询条件").Controls("TextBox4").Value = "甲牌"
+        Form("查询条件").Controls("Button_ff698bba").PerformClick()
+        Assert.Equal("(品牌 like '%甲牌%')", f.Controls("TextBox1").Value)
+        ' Button_86a7803a checks the condition through the global function SQL, whose OleDb connection
+        ' Mono does not implement; the rows it would list are listed here by date.
+        Dim found As Table = GlobalProperties.Tables("数据合并_Table1")
+        found.Fill("select 品牌, 广告主 from ys_广告数据 order by 日期", "监测数据库", True)
+        found.Rows(0).Checked = True
+        Dialogs.Reset("OK", "OK")
+        f.Controls("Button_1a1b7425").PerformClick()
+        Dim entry As Table = GlobalProperties.Tables("_录入")
+        Dim merged As Row = entry.Rows.Single(Function(r) r("品牌") = "甲牌")
+        Assert.Equal("甲公司", merged("广告主"))
+        Assert.EndsWith("【admin】合并生成了本条记录", merged("备注"))
+
+        GlobalProperties.CurrentTable = entry
+        GlobalProperties.ContextMenus("Cell")("Dcsj").PerformClick()
+        Dim x As WinForm.Form = Form("导出数据")
+        Dialogs.Reset("OK")
+        x.Controls("Button_520b8ae8").PerformClick()
+        Assert.Equal("信息提示|数据导出设置不完整! ", Dialogs.Seen.Single())
+        x.Controls("TextBox1").Value = "合并"
+        x.Controls("Button_2910f3c4").PerformClick()
+        Dim list As Object = x.Controls("CheckedListBox1")
+        list.Value = CStr(CType(list.Items, IEnumerable).Cast(Of Object)().Single(Function(i) CStr(i).EndsWith(")品牌")))
+        Dim book As String = Path.Combine(folder, "合并.xls")
+        Dialogs.Reset("=" & book)
+        x.Controls("Button_520b8ae8").PerformClick()
+        Dim sheet As System.Data.DataTable = Workbook.ReadSheets(book).Single()
+        Assert.Equal("合并$", sheet.TableName)
+        Assert.Equal("品牌", sheet.Columns.Cast(Of System.Data.DataColumn)().Single().ColumnName)
+        Assert.Equal({"", "甲牌"}, sheet.Rows.Cast(Of System.Data.DataRow)().Select(Function(r) r(0).ToString()))
+    End Sub
+
 End Class
