@@ -53,3 +53,13 @@ Namespace Foxtable.WinForm
     End Class
 
 End Namespace
+
+Namespace Foxtable
+
+    ''' <summary>A link of a topic bar (TopicBar.ClickLink): its name tells which one.</summary>
+    Public Class TopicLink
+        Public Property Name As String
+        Public Property Text As String
+    End Class
+
+End Namespace
