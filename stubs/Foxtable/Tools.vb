@@ -19,18 +19,6 @@ End Namespace
 
 Namespace Foxtable
 
-    Partial Public Class DataTable
-        ''' <summary>After a fill for editing: a query of one whole table ("select * from T [where …]")
-        ''' saves its rows back to that table of the data source.</summary>
-        Friend Sub SaveTo(ByVal source As String, ByVal sql As String)
-            Dim m As Match = Regex.Match(sql, "^\s*select\s+\*\s+from\s+\[?([^\s\]]+)\]?(\s+where\s.*)?$", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
-            If m.Success AndAlso source <> "" Then
-                SourceName = source
-                SourceTable = m.Groups(1).Value
-            End If
-        End Sub
-    End Class
-
     Partial Public Class SqlLayer
 
         ''' <summary>"SELECT cols INTO table FROM OPENROWSET('…', '…;DATABASE=file', [Sheet$])", which SQL
