@@ -32,6 +32,12 @@ Namespace Foxtable
         ''' <summary>A menu entry for a ribbon item: tabs and groups open their items; an item's click uses it.</summary>
         Private Function MenuItem(ByVal item As RibbonMenu.RibbonItem) As ToolStripMenuItem
             Dim m As New ToolStripMenuItem(item.Text)
+            If item.Items.Count > 0 AndAlso item.Handlers.Any(Function(h) h.StartsWith("Click_")) AndAlso Not TypeOf item Is RibbonMenu.Tab Then
+                ' A split button's own command comes first in its list.
+                Dim own As New ToolStripMenuItem(item.Text) With {.Tag = item}
+                AddHandler own.Click, Sub(s, e) item.PerformClick()
+                m.DropDownItems.Add(own)
+            End If
             For Each child As RibbonMenu.RibbonItem In item.Items
                 m.DropDownItems.Add(MenuItem(child))
             Next
