@@ -12,6 +12,9 @@ Public Class TestProject
 
     ''' <summary>A fresh copy of the folder; returns its path.</summary>
     Public Shared Function Copy(Optional ByVal name As String = "Project") As String
+        ' Windows left by the test before are finalized now, while no test touches the display.
+        GC.Collect()
+        GC.WaitForPendingFinalizers()
         Dim target As String = Path.Combine(Path.GetTempPath(), "fx-" & Guid.NewGuid().ToString("N").Substring(0, 8))
         For Each d In Directory.GetDirectories(Path.Combine(Root, name), "*", SearchOption.AllDirectories)
             Directory.CreateDirectory(d.Replace(Path.Combine(Root, name), target))

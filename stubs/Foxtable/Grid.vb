@@ -124,7 +124,6 @@ Namespace Foxtable
             DataTable.Fill(SqlLayer.Query(dataSource, sql))
             DataTable.KeepSource(sql, dataSource, [readOnly])
             AllowEdit = Not [readOnly]
-            If Not [readOnly] Then DataTable.SaveTo(dataSource, sql)
         End Sub
 
         Public Sub Fill(ByVal sql As String, ByVal [readOnly] As Boolean)
@@ -137,6 +136,16 @@ Namespace Foxtable
             View.RowFilter = ""
             View.Sort = ""
         End Sub
+
+        ''' <summary>A grid does not take the new columns of a refilled table by itself: it is bound afresh.</summary>
+        Friend Sub Rebind()
+            grids.RemoveAll(Function(g) g.IsDisposed)
+            For Each g In grids
+                g.DataSource = Nothing
+                g.DataSource = View
+            Next
+        End Sub
+        Private ReadOnly grids As New List(Of System.Windows.Forms.DataGridView)
 
         Public ReadOnly Property Rows As List(Of Row)
             Get
@@ -336,6 +345,7 @@ Namespace Foxtable
         ''' <summary>Shows the table in a grid control: edits and keys there raise the table's events.</summary>
         Friend Sub Bind(ByVal g As System.Windows.Forms.DataGridView)
             g.DataSource = View
+            grids.Add(g)
             AddHandler g.CurrentCellChanged, Sub(s, e)
                                                  If g.CurrentCell Is Nothing Then Return
                                                  ColSel = Cols.IndexOf(g.Columns(g.CurrentCell.ColumnIndex).DataPropertyName)
@@ -526,8 +536,9 @@ Namespace Foxtable
         Public Sub New(ByVal t As Table)
             table = t
         End Sub
+        ''' <summary>The columns listed: the host's own (_Identify, _Locked …) are reached by name only.</summary>
         Private Function All() As List(Of Col)
-            Return (From c As DataCol In table.DataTable.DataCols Select Item(c.Name)).ToList()
+            Return (From c As DataCol In table.DataTable.DataCols Where Not c.Name.StartsWith("_") Select Item(c.Name)).ToList()
         End Function
         Default Public ReadOnly Property Item(ByVal name As String) As Col
             Get
