@@ -3,15 +3,15 @@ Imports System.Windows.Forms
 
 Public Class EntryFormsTests
 
-    Shared Function F(name As String) As WinForm.Form
+    Private Shared Function F(name As String) As WinForm.Form
         Return GlobalProperties.Forms(name)
     End Function
 
-    Shared Function C(form As String, name As String) As Object
+    Private Shared Function C(form As String, name As String) As Object
         Return F(form).Controls(name)
     End Function
 
-    Shared Sub Rb(path As String)
+    Private Shared Sub Rb(path As String)
         Dim i As Object = GlobalProperties.RibbonTabs
         For Each n In path.Split("/"c)
             i = i(n)
@@ -19,25 +19,25 @@ Public Class EntryFormsTests
         i.PerformClick()
     End Sub
 
-    Shared Function Tb(name As String) As Table
+    Private Shared Function Tb(name As String) As Table
         Return GlobalProperties.Tables(name)
     End Function
 
     ' A row into a table of the database; Gz: a row of 广州 羊城晚报.
-    Shared Sub Ins(table As String, cols As String, ParamArray v() As Object)
+    Private Shared Sub Ins(table As String, cols As String, ParamArray v() As Object)
         TestProject.Sql("insert into " & table & " (" & cols & ") values (" & String.Join(",", v.Select(Function(x, i) "@p" & i)) & ")", v)
     End Sub
 
-    Shared Function Row1(query As String) As String
+    Private Shared Function Row1(query As String) As String
         Return String.Join("|", New SQLCommand With {.ConnectionName = "监测数据库", .CommandText = query}.ExecuteReader().DataRows(0).Base.ItemArray)
     End Function
 
-    Shared Sub Gz(table As String, cols As String, ParamArray v() As Object)
+    Private Shared Sub Gz(table As String, cols As String, ParamArray v() As Object)
         Ins(table, "区域,媒体名称," & cols, New Object() {"广州", "羊城晚报"}.Concat(v).ToArray())
     End Sub
 
-    ' One medium's maintenance lists and prices, and a brand; logged in, the main window set to 2010-3-2.
-    Shared Sub Seed()
+    ' A medium's lists and prices, a brand; logged in, the main window on 2010-3-2.
+    Private Shared Sub Seed()
         TestProject.Open()
         Gz("采集_价格体系", "价格体系,起,止", "2010版", #1/1/2010#, #12/31/2010#)
         Gz("采集_媒体列表", "媒体代码", "YC")
@@ -57,15 +57,15 @@ Public Class EntryFormsTests
         C("主窗口", "ComboBox1").Value = "广州"
     End Sub
 
-    Shared Function OpenEntry() As WinForm.Form
+    Private Shared Function OpenEntry() As WinForm.Form
         C("主窗口", "ComboBox2").Value = "羊城晚报"
         C("主窗口", "Button_c1555b9f").PerformClick()
         C("主窗口", "Button1").PerformClick()
         Return Active(F("录入窗口"))
     End Function
 
-    ' A form brought to the front: shown anew, as with no window manager a form left by a closed one takes the focus no other way.
-    Shared Function Active(form As WinForm.Form) As WinForm.Form
+    ' A form brought to the front (shown anew: with no window manager nothing else gives it the focus).
+    Private Shared Function Active(form As WinForm.Form) As WinForm.Form
         form.BaseForm.Hide()
         form.BaseForm.Show()
         form.BaseForm.Activate()
@@ -73,14 +73,14 @@ Public Class EntryFormsTests
         Return form
     End Function
 
-    ' Enters a field, types into it and presses Enter: the one row left in its pick list is taken.
-    Shared Sub Pick(form As WinForm.Form, box As String, Optional typed As String = "", Optional key As Keys = Keys.Enter)
+    ' Enters a field, types, presses a key (Enter takes the one row left in the pick list).
+    Private Shared Sub Pick(form As WinForm.Form, box As String, Optional typed As String = "", Optional key As Keys = Keys.Enter)
         form.Controls(box).Select()
         If typed <> "" Then form.Controls(box).Value = typed
         If key <> Keys.None Then form.Controls(box).PressKey(key)
     End Sub
 
-    Shared Sub EnterAd(e As WinForm.Form)
+    Private Shared Sub EnterAd(e As WinForm.Form)
         Pick(e, "TextBox1", "A")
         For Each box In {"TextBox7", "TextBox8", "TextBox10", "TextBox11"}
             Pick(e, box)
@@ -223,7 +223,7 @@ Public Class EntryFormsTests
         Rb("Edit/Bjsh/Bjsh")
         Dim w As WinForm.Form = F("编辑审核主窗口")
         w.Open()
-        ' The load button first checks the condition through OleDb, which Mono lacks: the condition is given as it gives it.
+        ' The load button checks its condition through OleDb, which Mono lacks: the condition is set as it sets it.
         GlobalProperties.DataTables("编辑审核主窗口_Table1").LoadFilter = "区域='广州'"
         Pick(w, "NumericComboBox1", "5", Keys.None)
         Dialogs.Reset("OK")
