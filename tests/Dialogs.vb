@@ -14,6 +14,9 @@ Public Class Dialogs
     Private Shared installed As Boolean
 
     Public Shared Sub Reset(ByVal ParamArray answersToGive() As String)
+        ' Mono's file dialog keeps the names given before and offers them as the name is typed:
+        ' each test starts with none.
+        IO.File.Delete(IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.Personal), ".mono", "mwf_config"))
         If Not installed Then
             AddHandler Application.Idle, AddressOf OnIdle
             installed = True
