@@ -21,7 +21,7 @@
 --   (005 ADIEBAN), "with rollup" (026 UserCode.25.vb), '%'+计价周期+'%' string concatenation
 --   (026 UserCode.40.vb), "alter table ys_客户资料 add Date smalldatetime" (login, only when Date is
 --   missing — it is present here).
--- Types: TEXT, REAL (amounts, sizes, rates), INTEGER (counts, flags, keys), DATETIME (dates).
+-- Types: TEXT, DOUBLE (amounts, sizes, rates), INTEGER (counts, flags, keys), DATETIME (dates).
 
 -- ============================================================================================
 -- Ad data
@@ -64,15 +64,15 @@ CREATE TABLE ys_广告数据 (
     来源地      TEXT,
     套色        TEXT,
     规格        TEXT,
-    高          REAL,
-    宽          REAL,
+    高          DOUBLE,
+    宽          DOUBLE,
     尺寸        TEXT,
-    面积        REAL,
-    刊例费用    REAL,
-    扣率        REAL,
-    价格系数    REAL,
+    面积        DOUBLE,
+    刊例费用    DOUBLE,
+    扣率        DOUBLE,
+    价格系数    DOUBLE,
     广告条数    INTEGER,
-    推算费用    REAL,
+    推算费用    DOUBLE,
     代理机构    TEXT,
     一级部门    TEXT,
     二级部门    TEXT,
@@ -104,7 +104,7 @@ CREATE TABLE ys_叠版数据 (
     纸质        TEXT,
     是否地区版  TEXT,
     广告条数    INTEGER,
-    面积        REAL
+    面积        DOUBLE
 );
 
 -- Pages per stack, built by 005 ADIEBAN ("insert into ys_版面数据(媒体名称,区域,日期,版面叠次,叠次名称,
@@ -119,10 +119,10 @@ CREATE TABLE ys_版面数据 (
     版面叠次    TEXT,
     叠次名称    TEXT,
     报型        TEXT,
-    版数        REAL,
+    版数        DOUBLE,
     叠头版      TEXT,
     叠尾版      TEXT,
-    面积        REAL
+    面积        DOUBLE
 );
 
 -- Customers (brands/advertisers, 客户类型 '非代理'; agencies, 客户类型 '代理' with 客户全称).
@@ -194,8 +194,8 @@ CREATE TABLE 采集_媒体列表 (
     区域        TEXT,
     媒体名称    TEXT,
     媒体代码    TEXT,
-    异型加收    REAL,
-    整版面积    REAL,
+    异型加收    DOUBLE,
+    整版面积    DOUBLE,
     报型        TEXT
 );
 
@@ -207,10 +207,10 @@ CREATE TABLE 采集_报型 (
     区域        TEXT,
     媒体名称    TEXT,
     报型        TEXT,
-    高          REAL,
-    宽          REAL,
+    高          DOUBLE,
+    宽          DOUBLE,
     尺寸        TEXT,
-    面积        REAL
+    面积        DOUBLE
 );
 
 -- Page-format names. Used by 026 (候选值 报型 list, 媒体报型 form).
@@ -266,10 +266,10 @@ CREATE TABLE 采集_规格列表 (
     区域        TEXT,
     媒体名称    TEXT,
     规格        TEXT,
-    高          REAL,
-    宽          REAL,
+    高          DOUBLE,
+    宽          DOUBLE,
     尺寸        TEXT,
-    面积        REAL
+    面积        DOUBLE
 );
 
 -- Price systems with validity period. Used by 006_part (price lookup by the row's date), 026
@@ -298,10 +298,10 @@ CREATE TABLE 采集_刊例价格 (
     计价版位    TEXT,
     规格        TEXT,
     尺寸        TEXT,
-    黑白        REAL,
-    套红        REAL,
-    彩色        REAL,
-    豪华        REAL,
+    黑白        DOUBLE,
+    套红        DOUBLE,
+    彩色        DOUBLE,
+    豪华        DOUBLE,
     适应周期    TEXT
 );
 
@@ -316,7 +316,7 @@ CREATE TABLE 采集_行业设置 (
     一级行业    TEXT,
     二级行业    TEXT,
     三级行业    TEXT,
-    扣率        REAL,
+    扣率        DOUBLE,
     图片        INTEGER
 );
 

@@ -1,7 +1,7 @@
 -- Schema of the tools program's outer data sources cx, gz, zsj and cnb (SQL Server in the
 -- original, SQLite files here; one schema for the four): the tables and columns that part 014's
 -- SQL and 024's export (Dcsj) use. Every table has the host's row key _Identify.
--- Types: TEXT, REAL (sizes, areas, amounts, rates: their sums are divided), INTEGER (counts),
+-- Types: TEXT, DOUBLE (sizes, areas, amounts, rates: their sums are divided), INTEGER (counts),
 -- DATETIME (dates, kept as ISO text).
 
 -- The ad records: the export (Dcsj), 导出图库, 广日数据's ads and the electronic report (cx).
@@ -33,15 +33,15 @@ CREATE TABLE ys_广告数据 (
     来源地      TEXT,
     套色        TEXT,
     规格        TEXT,
-    高          REAL,
-    宽          REAL,
+    高          DOUBLE,
+    宽          DOUBLE,
     尺寸        TEXT,
-    面积        REAL,
-    刊例费用    REAL,
-    扣率        REAL,
-    价格系数    REAL,
+    面积        DOUBLE,
+    刊例费用    DOUBLE,
+    扣率        DOUBLE,
+    价格系数    DOUBLE,
     广告条数    INTEGER,
-    推算费用    REAL,
+    推算费用    DOUBLE,
     主题词      TEXT,
     原稿图片    TEXT
 );
@@ -61,7 +61,7 @@ CREATE TABLE ys_叠版数据 (
     纸质        TEXT,
     是否地区版  TEXT,
     广告条数    INTEGER,
-    面积        REAL
+    面积        DOUBLE
 );
 
 -- Pages per stack: the export, 广日数据, the special issue and the report.
@@ -73,10 +73,10 @@ CREATE TABLE ys_版面数据 (
     版面叠次    TEXT,
     叠次名称    TEXT,
     报型        TEXT,
-    版数        REAL,
+    版数        DOUBLE,
     叠头版      TEXT,
     叠尾版      TEXT,
-    面积        REAL
+    面积        DOUBLE
 );
 
 -- Customers (zsj): 品牌检查导入 compares an imported workbook's brands with them and adds the new ones.

@@ -124,7 +124,7 @@ Namespace Foxtable
 
         Friend Shared Function SqlType(ByVal t As Type) As String
             If t Is GetType(Date) Then Return "DATETIME"
-            If t Is GetType(Double) OrElse t Is GetType(Decimal) OrElse t Is GetType(Single) Then Return "REAL"
+            If t Is GetType(Double) OrElse t Is GetType(Decimal) OrElse t Is GetType(Single) Then Return "DOUBLE"
             If t Is GetType(Integer) OrElse t Is GetType(Long) OrElse t Is GetType(Short) OrElse t Is GetType(Boolean) Then Return "INTEGER"
             Return "TEXT"
         End Function
