@@ -223,8 +223,8 @@ Public Class EntryFormsTests
         Rb("Edit/Bjsh/Bjsh")
         Dim w As WinForm.Form = F("编辑审核主窗口")
         w.Open()
-        ' The load button checks its condition through OleDb, which Mono lacks: the condition is set as it sets it.
-        GlobalProperties.DataTables("编辑审核主窗口_Table1").LoadFilter = "区域='广州'"
+        w.Controls("TextBox1").Value = "区域='广州'"
+        w.Controls("Button_91c7540b").PerformClick()
         Pick(w, "NumericComboBox1", "5", Keys.None)
         Dialogs.Reset("OK")
         Pick(w, "NumericComboBox2", , Keys.None)

@@ -29,12 +29,20 @@ Public Class ProjectEventsTests
     End Sub
 
     <Fact>
-    Public Sub NextOpenConnectsTheOuterDatabaseFromTheStoredString()
+    Public Sub NextOpenConnectsFromTheStoredStringAndAsksAgainWhenItsFileIsGone()
         Dim folder As String = TestProject.Open()
         Dialogs.Reset("Yes")
         Assert.True(Host.CloseProject())
+        Dialogs.Reset()
+        Assert.True(Host.OpenProject(folder))
+        Assert.Empty(Dialogs.Seen)
+        Assert.True(GlobalProperties.Forms("登陆窗口").Opened)
+        Dialogs.Reset("Yes")
+        Assert.True(Host.CloseProject())
+        File.Delete(Path.Combine(folder, "监测数据库.db"))
         Dialogs.Reset("Yes", "=Data Source=second.db")
         Assert.True(Host.OpenProject(folder))
+        Assert.Equal("系统提示|数据库连接错误, 是否需要修改? ", Dialogs.Seen(0))
         Dim c As Connection = GlobalProperties.Connections("监测数据库")
         Assert.Equal("Data Source=second.db", c.ConnectionString)
         Using cmd As New SqliteCommand("select count(*) from sqlite_master where name='user_管理'", c.Open())

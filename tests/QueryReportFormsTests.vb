@@ -95,6 +95,21 @@ Public Class QueryReportFormsTests
     End Sub
 
     <Fact>
+    Public Sub TheDetailQueryListsTheAdsOfItsConditionAndRefusesAnUnknownColumn()
+        Start()
+        Press("Cxtj/Cx/Ggcx")
+        Dim q = Open("查询窗口")
+        q.Controls("TextBox3").Value = "未知列='A'"
+        Refused("信息提示|查询条件有误, 请重新设置! ", Sub() Press(q, "Button_e08b4b3a"))
+        Assert.Equal(0, Tables("查询窗口_Table1").Rows.Count)
+        Press(q, "Button_3af96021")
+        Forms("查询条件").Controls("TextBox4").Value = "A"
+        Press(Forms("查询条件"), "Button_ff698bba")
+        Press(q, "Button_e08b4b3a")
+        Assert.Equal({"A", "A"}, Tables("查询窗口_Table1").Rows.Select(Function(r) r("品牌")))
+    End Sub
+
+    <Fact>
     Public Sub AColumnViewIsSavedByNameAndApplied()
         Dim folder = Start()
         Press("Cxtj/Cx/Ggcx")

@@ -219,9 +219,9 @@ Public Class UsersAndExchangeTests
         C("查询条件", "TextBox4").Value = "甲牌"
         Click("查询条件", "Button_ff698bba")
         Assert.Equal("(品牌 like '%甲牌%')", C("数据合并", "TextBox1").Value)
-        ' Button_86a7803a lists the rows after a check (global function SQL) through OleDb, which Mono lacks.
+        Click("数据合并", "Button_86a7803a")
         Dim found As Table = Tables("数据合并_Table1")
-        found.Fill("select 品牌 from ys_广告数据 order by 日期", "监测数据库", True)
+        Assert.Equal({"甲牌"}, found.Rows.Select(Function(r) r("品牌")))
         found.Rows(0).Checked = True
         Click("数据合并", "Button_1a1b7425", "OK", "OK")
         CurrentTable = Tables("_录入")

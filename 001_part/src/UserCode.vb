@@ -65,8 +65,8 @@ Public Module UserCode
 
         ' If Connect.Ini is missing, the string stays empty, Open fails, and the user is asked to
         ' set up the connection.
+        Dim conn As New System.Data.OleDb.OleDbConnection(ConnectionStr)
         Try
-            Dim conn As New System.Data.OleDb.OleDbConnection(ConnectionStr)
             conn.Open()
             conn.Close()
         Catch ex As Exception  '失败, 提示用户

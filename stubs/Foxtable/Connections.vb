@@ -58,6 +58,15 @@ Namespace Foxtable
             If db IsNot Nothing Then db.Dispose()
             db = Nothing
         End Sub
+
+        ''' <summary>The rows of a query, its text rewritten by the SQL layer (the OleDb stand-in hands on to it).</summary>
+        Public Function Query(ByVal sql As String) As System.Data.DataTable
+            Dim t As New System.Data.DataTable()
+            Using cmd As New SqliteCommand(SqlLayer.Rewrite(sql), Open()), a As New SqliteDataAdapter(cmd)
+                a.Fill(t)
+            End Using
+            Return t
+        End Function
     End Class
 
     Public Class ConnectionsCollection
