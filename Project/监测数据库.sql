@@ -21,7 +21,8 @@
 --   (005 ADIEBAN), "with rollup" (026 UserCode.25.vb), '%'+计价周期+'%' string concatenation
 --   (026 UserCode.40.vb), "alter table ys_客户资料 add Date smalldatetime" (login, only when Date is
 --   missing — it is present here).
--- Types: TEXT, DOUBLE (amounts, sizes, rates), INTEGER (counts, flags, keys), DATETIME (dates).
+-- Types: TEXT, DOUBLE (amounts, sizes, rates), INTEGER (counts, flags, keys), DATETIME (dates), BIT
+-- (logical columns the code compares with True/False: read back as Boolean).
 
 -- ============================================================================================
 -- Ad data
@@ -317,7 +318,7 @@ CREATE TABLE 采集_行业设置 (
     二级行业    TEXT,
     三级行业    TEXT,
     扣率        DOUBLE,
-    图片        INTEGER
+    图片        BIT
 );
 
 -- Industry tree. Used by 007 (品牌管理 tree, 查询窗口 lists), 016_part (代码 for 原稿图片), 020_part
@@ -452,20 +453,29 @@ CREATE TABLE lssj (
     广告主      TEXT
 );
 
--- Web用户管理_Table1 (025_My: username, password, sh, mtqx, hyqx, dqqx, mtqxsql, hyqxsql, dqqxsql;
--- DeleteFor/Save in 026 BeforeClose_be689192) is bound to an outer table the code never names; no
--- given SQL uses it, so it is not laid here.
+-- Web users, kept for the form table Web用户管理_Table1 (025_My computes the *sql columns from the
+-- rights; 026 BeforeClose_be689192 deletes incomplete rows and saves). The code never names the
+-- outer table: Tables.ini keeps the form table in this one.
+CREATE TABLE web_用户 (
+    _Identify   INTEGER PRIMARY KEY AUTOINCREMENT,
+    username    TEXT,
+    password    TEXT,
+    sh          BIT,
+    mtqx        TEXT,
+    hyqx        TEXT,
+    dqqx        TEXT,
+    mtqxsql     TEXT,
+    hyqxsql     TEXT,
+    dqqxsql     TEXT
+);
 
 -- seed
--- The login compares the password as plain text inside the SQL ("… and 密码='<typed text>'"), and
--- 026 UserCode.6.vb changes it the same way ("Update User_管理 set 密码='<new>' …"): no hashing or
--- encryption of 密码 anywhere (EncryptFunction is used only for Net\Connect.Ini, DefaultJpg.Ini and
--- Httjsz.Ini). So 'admin' plain is what the login expects.
--- Empty rights = full rights (see user_管理). Note: the ribbon item Guanli/User is disabled for every
--- user not named '管理员' (007 SelectTab_1709d291), and 日志查询 lists other users only for '管理员'
--- (026 AfterLoad_8f4f6505); a second seed row named '管理员' would be needed for those:
--- INSERT INTO user_管理 (用户名, 密码, 用户组, 媒体权限, 行业权限, 部门权限, 功能权限, 右键权限) VALUES ('管理员', 'admin', '', '', '', '', '', '');
-INSERT INTO user_管理 (用户名, 密码, 用户组, 媒体权限, 行业权限, 部门权限, 功能权限, 右键权限) VALUES ('admin', 'admin', '', '', '', '', '', '');
+-- The administrator the code names: the ribbon item Guanli/User is disabled for every user not
+-- named '管理员' (007 SelectTab_1709d291), and 日志查询 lists other users only for '管理员'
+-- (026 AfterLoad_8f4f6505). The login compares the password as plain text inside the SQL
+-- ("… and 密码='<typed text>'"), and 026 UserCode.6.vb changes it the same way, so it is kept plain.
+-- Empty rights = full rights (see user_管理).
+INSERT INTO user_管理 (用户名, 密码, 用户组, 媒体权限, 行业权限, 部门权限, 功能权限, 右键权限) VALUES ('管理员', 'admin', '', '', '', '', '', '');
 
 -- Other outer data sources that SQL targets (ConnectionName / Fill data source other than 监测数据库):
 -- lssj  Jet connection added at run time to an .xls workbook (sheets as [Name$]):

@@ -48,7 +48,8 @@ Public Class EntryFormsTests
         Ins("采集_广告颜色", "广告颜色", "彩色")
         Gz("采集_规格列表", "规格,高,宽,尺寸,面积", "半版", 2, 3, "2×3", 6)
         Gz("采集_刊例价格", "价格体系,广告类型,计价版位,规格,尺寸,适应周期,彩色", "2010版", "品牌", "普通", "半版", "2×3", "星期二", 1000)
-        Gz("采集_行业设置", "价格体系,一级行业,二级行业,扣率", "2010版", "家电", "空调", 0.5)
+        Gz("采集_行业设置", "价格体系,一级行业,二级行业,扣率,图片", "2010版", "家电", "空调", 0.5, True)
+        Ins("采集_行业列表", "一级行业,二级行业,代码", "家电", "空调", 7)
         Ins("ys_客户资料", "客户类型,品牌,一级行业,二级行业,广告主", "非代理", "美的", "家电", "空调", "美的集团")
         Ins("ys_商品名称", "品牌,一级行业,商品名称", "美的", "家电", "变频空调")
         Ins("ys_商品名称", "品牌,一级行业,商品名称", "美的", "家电", "冰箱")
@@ -97,7 +98,7 @@ Public Class EntryFormsTests
         Dim e As WinForm.Form = OpenEntry()
         Dim r As Row = Tb("_录入").Current
         EnterAd(e)
-        Assert.Equal("星期二|A叠|要闻|普通|2×3|6|家电|美的集团|1000|500", String.Join("|", "计价周期,版面叠次,叠次名称,计价版位,尺寸,面积,一级行业,广告主,刊例费用,推算费用".Split(","c).Select(Function(c) r(c))))
+        Assert.Equal("星期二|A叠|要闻|普通|2×3|6|家电|美的集团|1000|500|YC_7_20100302_1", String.Join("|", "计价周期,版面叠次,叠次名称,计价版位,尺寸,面积,一级行业,广告主,刊例费用,推算费用,原稿图片".Split(","c).Select(Function(c) r(c))))
         e.Controls("Button_2ca661f9").PerformClick()
         Assert.Equal("美的|500", Row1("select 品牌, 推算费用 from ys_广告数据 where 日期='2010-03-02'"))
         Assert.Equal(2L, LoginTests.LogCount("新增了一条广告监测数据"))
@@ -240,7 +241,7 @@ Public Class EntryFormsTests
         Dialogs.Reset("OK")
         w.Controls("Button_4256e7be").PerformClick()
         w.Controls("Button_557c8d22").PerformClick()
-        Assert.Contains("【admin】将 〖ID〗中的", C("备注信息", "TextBox1").Value)
+        Assert.Contains("【管理员】将 〖ID〗中的", C("备注信息", "TextBox1").Value)
         w.Controls("Button_7fcd5573").PerformClick()
         Assert.Equal(1L, TestProject.Scalar("select ID from ys_广告数据 where 品牌='品牌21'"))
     End Sub

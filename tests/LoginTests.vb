@@ -3,7 +3,7 @@ Imports Mono.Data.Sqlite
 
 Public Class LoginTests
 
-    Public Shared Sub LogIn(Optional ByVal user As String = "admin", Optional ByVal password As String = "admin")
+    Public Shared Sub LogIn(Optional ByVal user As String = "管理员", Optional ByVal password As String = "admin")
         Dim f As WinForm.Form = GlobalProperties.Forms("登陆窗口")
         f.Controls("ComboBox1").Value = user
         f.Controls("TextBox1").Value = password
@@ -22,10 +22,10 @@ Public Class LoginTests
         TestProject.Open()
         Dim f As WinForm.Form = GlobalProperties.Forms("登陆窗口")
         Assert.True(f.Opened)
-        Assert.Contains("admin", CStr(f.Controls("ComboBox1").ComboList))
+        Assert.Contains("管理员", CStr(f.Controls("ComboBox1").ComboList))
         LogIn()
         Assert.False(f.Opened)
-        Assert.Equal("admin", GlobalProperties.Vars("User"))
+        Assert.Equal("管理员", GlobalProperties.Vars("User"))
         Assert.Equal("(日期>='2010-1-1' And 日期<='2011-2-28')", GlobalProperties.Vars("Rqqx"))
         Assert.Equal(1L, LogCount("进入系统"))
         Assert.True(GlobalProperties.Forms("主窗口").Opened)
@@ -35,7 +35,7 @@ Public Class LoginTests
     Public Sub AWrongPasswordKeepsTheFormOpenAndLogsNothing()
         TestProject.Open()
         Dialogs.Reset("OK")
-        LogIn("admin", "wrong")
+        LogIn("管理员", "wrong")
         Assert.Equal("信息提示|用户名或密码不正确,请重新输入! ", Dialogs.Seen.Single())
         Assert.True(GlobalProperties.Forms("登陆窗口").Opened)
         Assert.Equal(0L, LogCount("进入系统"))

@@ -81,6 +81,7 @@ Public Class QueryReportFormsTests
         Sets(q, "DateTimePicker3", #1/1/2010#, "DateTimePicker4", #12/31/2010#, "CheckedComboBox5", "广州", "CheckedComboBox6", "羊城晚报")
         Press(q, "Button_afe9a846")
         Assert.Equal(0.05, CDbl(Tables("查询窗口_Table2").Rows.Single()("面积_广告占版率")))
+        Assert.Equal("星期二", Tables("查询窗口_Table2").Rows.Single()("星期"))
         Assert.Equal(1, Tables("查询窗口_Table3").Rows.Count)
         ' The customer query: the brands of an industry, then the ads of the brand ticked.
         Press("Cxtj/Cx/Khcx")

@@ -27,8 +27,7 @@ Public Class UsersAndExchangeTests
     ''' <summary>Logs in as the administrator, for whom the system tab keeps its user item.</summary>
     Private Shared Function OpenAsAdministrator() As String
         Dim folder As String = TestProject.Open()
-        TestProject.Sql("insert into user_管理 (用户名, 密码) values (@p0, @p1)", "管理员", "admin")
-        LoginTests.LogIn("管理员", "admin")
+        LoginTests.LogIn()
         RibbonTabs("Sys").Select()
         Return folder
     End Function
@@ -37,6 +36,7 @@ Public Class UsersAndExchangeTests
     Public Sub AUserGivenRightsLogsInWithOnlyThoseAndIsDeleted()
         OpenAsAdministrator()
         Item("Sys/Guanli/User").PerformClick()
+        Assert.True(Forms("用户管理").Opened)
         Dim users As Table = Tables("用户管理_Table2")
         Click("用户管理", "Button_7209b524")
         Assert.Equal("信息提示|用户名和密码不得为空! ", Click("用户管理", "Button_7209b524"))
@@ -60,13 +60,29 @@ Public Class UsersAndExchangeTests
     End Sub
 
     <Fact>
+    Public Sub WebUsersAreKeptAcrossARestartAndIncompleteOnesDropped()
+        Dim folder As String = OpenAsAdministrator()
+        Item("Sys/Guanli/User/WebUser").PerformClick()
+        Dim users As Table = Tables("Web用户管理_Table1")
+        For Each name In {"甲", "乙", ""}
+            Click("Web用户管理", "Button_0eaf884f")
+            users.Edit(users.Position, "username", name)
+            users.Edit(users.Position, "password", "pw")
+        Next
+        Forms("Web用户管理").Close()
+        Dialogs.Reset("Yes", "=" & TestProject.ConnectionString)
+        Host.OpenProject(folder)
+        Assert.Equal({"甲", "乙"}, Tables("Web用户管理_Table1").Rows.Select(Function(r) r("username")))
+    End Sub
+
+    <Fact>
     Public Sub TheLogIsSearchedByUserAndDate()
         OpenAsAdministrator()
         TestProject.Sql("insert into user_日志 (用户名, 日期, 操作内容) values (@p0, @p1, @p2), (@p3, @p1, @p2), (@p0, @p4, @p5)",
-                        "admin", #3/2/2010 9:00:00 AM#, "导出数据", "张三", #5/1/2010#, "进入系统")
+                        "管理员", #3/2/2010 9:00:00 AM#, "导出数据", "张三", #5/1/2010#, "进入系统")
         Item("Sys/Guanli/User/Log").PerformClick()
         Assert.Equal("信息提示|请先输入查询条件! ", Click("日志查询", "Button_6c0d735c"))
-        C("日志查询", "CheckedComboBox1").Value = "admin"
+        C("日志查询", "CheckedComboBox1").Value = "管理员"
         C("日志查询", "DateTimePicker1").Value = #3/1/2010#
         C("日志查询", "DateTimePicker2").Value = #3/31/2010#
         Click("日志查询", "Button_6c0d735c")
@@ -225,7 +241,7 @@ Public Class UsersAndExchangeTests
         found.Rows(0).Checked = True
         Click("数据合并", "Button_1a1b7425", "OK", "OK")
         CurrentTable = Tables("_录入")
-        Assert.EndsWith("【admin】合并生成了本条记录", CurrentTable.Rows.Single(Function(r) r("品牌") <> "")("备注"))
+        Assert.EndsWith("【管理员】合并生成了本条记录", CurrentTable.Rows.Single(Function(r) r("品牌") <> "")("备注"))
         ContextMenus("Cell")("Dcsj").PerformClick()
         Assert.Equal("信息提示|数据导出设置不完整! ", Click("导出数据", "Button_520b8ae8"))
         C("导出数据", "TextBox1").Value = "合并"

@@ -34,6 +34,7 @@ Namespace Foxtable
         ''' <summary>The T-SQL functions SQLite lacks, registered once before any connection opens.</summary>
         Shared Sub New()
             SqliteFunction.RegisterFunction(GetType(DatePartFunction))
+            SqliteFunction.RegisterFunction(GetType(DateNameFunction))
             SqliteFunction.RegisterFunction(GetType(ConvertFunction))
             SqliteFunction.RegisterFunction(GetType(PlusFunction))
         End Sub
@@ -145,7 +146,7 @@ Namespace Foxtable
             s = Regex.Replace(s, "\bIsNull\(", "ifnull(", RegexOptions.IgnoreCase)
             s = Regex.Replace(s, "\bLen\(", "length(", RegexOptions.IgnoreCase)
             s = Regex.Replace(s, "\bDatePart\(\s*(\w+)\s*,", Function(m) "DATEPART('" & m.Groups(1).Value.ToLower() & "',", RegexOptions.IgnoreCase)
-            s = Regex.Replace(s, "\bDateName\(\s*(\w+)\s*,", Function(m) "DATEPART('" & m.Groups(1).Value.ToLower() & "',", RegexOptions.IgnoreCase)
+            s = Regex.Replace(s, "\bDateName\(\s*(\w+)\s*,", Function(m) "DATENAME('" & m.Groups(1).Value.ToLower() & "',", RegexOptions.IgnoreCase)
             s = Regex.Replace(s, "\bConvert\(\s*(\w+)(?:\(\d+(?:,\d+)?\))?\s*,", Function(m) "CONVERT('" & m.Groups(1).Value.ToLower() & "',", RegexOptions.IgnoreCase)
             ' SELECT TOP n … : … LIMIT n
             Dim top As Match = Regex.Match(s, "^\s*select\s+(distinct\s+)?top\s+(\d+)\s+", RegexOptions.IgnoreCase)
@@ -184,6 +185,19 @@ Namespace Foxtable
                 Case "dayofyear", "dy" : Return d.DayOfYear
             End Select
             Return DBNull.Value
+        End Function
+    End Class
+
+    ''' <summary>DateName: the weekday's name as a Chinese system gives it (星期一 … 星期日), else the part as text.</summary>
+    <SqliteFunction(Name:="DATENAME", Arguments:=2, FuncType:=FunctionType.Scalar)>
+    Public Class DateNameFunction
+        Inherits SqliteFunction
+        Public Overrides Function Invoke(ByVal args() As Object) As Object
+            If args(1) Is Nothing OrElse args(1) Is DBNull.Value Then Return DBNull.Value
+            If CStr(args(0)) = "weekday" OrElse CStr(args(0)) = "dw" Then
+                Return New Globalization.CultureInfo("zh-CN").DateTimeFormat.GetDayName(CDate(args(1)).DayOfWeek)
+            End If
+            Return CStr(New DatePartFunction().Invoke(args))
         End Function
     End Class
 
