@@ -40,6 +40,18 @@ Public Class RibbonTests
     End Sub
 
     <Fact>
+    Public Sub NothingInADisabledGroupCanBeClicked()
+        TestProject.Open()
+        LoginTests.LogIn()
+        ' With nothing to review, selecting 编辑审核 disables its 编辑 group.
+        CType(Item("Edit"), RibbonMenu.Tab).Select()
+        Assert.False(Item("Edit/Edit").Enabled)
+        Syscmd.Log.Clear()
+        Item("Edit/Edit/Find").PerformClick()
+        Assert.Empty(Syscmd.Log)
+    End Sub
+
+    <Fact>
     Public Sub TheCurrentTableIsExportedToXls()
         Dim folder As String = TestProject.Open()
         Dim file As String = Path.Combine(folder, "导出.xls")

@@ -45,7 +45,7 @@ Namespace Foxtable
                                               If TypeOf item Is RibbonMenu.Tab Then CType(item, RibbonMenu.Tab).Select()
                                               For Each sub_ As ToolStripMenuItem In m.DropDownItems.OfType(Of ToolStripMenuItem)()
                                                   Dim r As RibbonMenu.RibbonItem = CType(sub_.Tag, RibbonMenu.RibbonItem)
-                                                  sub_.Enabled = r.Enabled
+                                                  sub_.Enabled = r.Usable
                                                   sub_.Visible = r.Visible
                                                   If TypeOf r Is RibbonMenu.ToggleButton Then sub_.Checked = CType(r, RibbonMenu.ToggleButton).Pressed
                                                   If TypeOf r Is RibbonMenu.CheckBox Then sub_.Checked = CType(r, RibbonMenu.CheckBox).Checked

@@ -28,9 +28,16 @@ Namespace Foxtable.RibbonMenu
             Return New RibbonButtonEventArgs(Me)
         End Function
 
+        ''' <summary>Whether a click reaches the item: it and the group and tab it stands in are enabled.</summary>
+        Friend ReadOnly Property Usable As Boolean
+            Get
+                Return Enabled AndAlso (Parent Is Nothing OrElse Parent.Usable)
+            End Get
+        End Property
+
         ''' <summary>Uses the item as a click would: its own Click, then the host's Click of any ribbon item.</summary>
         Public Overridable Sub PerformClick()
-            If Not Enabled Then Return
+            If Not Usable Then Return
             Raise("Click")
             RaiseHostClick()
         End Sub
@@ -154,7 +161,7 @@ Namespace Foxtable.RibbonMenu
         End Function
         ''' <summary>A click flips the state, then raises Click.</summary>
         Public Overrides Sub PerformClick()
-            If Not Enabled Then Return
+            If Not Usable Then Return
             Pressed = Not Pressed
             Raise("Click")
             RaiseHostClick()
@@ -178,7 +185,7 @@ Namespace Foxtable.RibbonMenu
             Return New RibbonCheckBoxEventArgs(Me)
         End Function
         Public Overrides Sub PerformClick()
-            If Not Enabled Then Return
+            If Not Usable Then Return
             Checked = Not Checked
             Raise("Click")
             RaiseHostClick()
