@@ -57,4 +57,22 @@ Public Class LoginTests
         Assert.Equal("羊城晚报", main.Controls("ComboBox2").ComboList)
     End Sub
 
+    <Fact>
+    Public Sub APickFromTheRegionListIsTakenAsTypingIs()
+        TestProject.Open()
+        TestProject.Sql("insert into 采集_价格体系 (区域, 媒体名称, 价格体系, 起, 止) values (@p0, @p1, @p2, @p3, @p4), (@p5, @p6, @p2, @p3, @p4)",
+                        "宁波", "宁波日报", "2010版", #1/1/2010#, #12/31/2010#, "杭州", "杭州日报")
+        LogIn()
+        Dim main As WinForm.Form = GlobalProperties.Forms("主窗口")
+        Dim region As WinForm.ComboBox = main.Controls("ComboBox1")
+        main.Controls("DateTimePicker1").Value = #3/2/2010#
+        region.SelectedIndex = region.Items.IndexOf("杭州")
+        ' Another date lists the regions anew; the user clears the box and picks 杭州 again.
+        main.Controls("DateTimePicker1").Value = #3/3/2010#
+        region.Value = ""
+        region.SelectedIndex = region.Items.IndexOf("杭州")
+        Assert.Equal("杭州", GlobalProperties.Vars("Dq"))
+        Assert.Equal("杭州日报", main.Controls("ComboBox2").ComboList)
+    End Sub
+
 End Class

@@ -384,11 +384,21 @@ Namespace Foxtable.WinForm
         End Sub
     End Class
 
-    ''' <summary>A drop-down list; ComboList holds its items, "a|b|c".</summary>
+    ''' <summary>A drop-down list; ComboList holds its items, "a|b|c". A pick from the list raises
+    ''' ValueChanged as typing does, also where Mono raises no TextChanged for it (the box's own text
+    ''' already held the item, as after the box was cleared).</summary>
     Public Class ComboBox
         Inherits TextBox
+        ''' <summary>The text that ValueChanged was last raised for.</summary>
+        Private raisedText As String = ""
         Public Sub New(ByVal name As String, ByVal form As Form)
             MyBase.New(name, form, New SWF.ComboBox With {.Width = 160})
+            AddHandler Box.TextChanged, Sub(s, e) raisedText = Box.Text
+            AddHandler Box.SelectedIndexChanged, Sub(s, e)
+                                                     If Box.Text = raisedText Then Return
+                                                     raisedText = Box.Text
+                                                     Raise("ValueChanged", New ControlEventArgs(form, Me))
+                                                 End Sub
         End Sub
         Protected ReadOnly Property Box As SWF.ComboBox
             Get
