@@ -75,4 +75,18 @@ Public Class LoginTests
         Assert.Equal("杭州日报", main.Controls("ComboBox2").ComboList)
     End Sub
 
+    <Fact>
+    Public Sub AnEmptiedDateMeetsTheMainWindowsOwnCheck()
+        TestProject.Open()
+        LogIn()
+        Dim main As WinForm.Form = GlobalProperties.Forms("主窗口")
+        main.Controls("DateTimePicker1").Value = #3/2/2010#
+        main.Controls("DateTimePicker1").Select()
+        Dialogs.Reset("OK")
+        main.Controls("DateTimePicker1").Value = Nothing
+        Assert.Null(main.Controls("DateTimePicker2").Value)
+        main.Controls("TextBox1").Select()
+        Assert.Equal("警告|日期不能为空,请重新设置! ", Dialogs.Seen.Single())
+    End Sub
+
 End Class

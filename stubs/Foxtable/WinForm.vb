@@ -509,7 +509,8 @@ Namespace Foxtable.WinForm
         End Property
     End Class
 
-    ''' <summary>A date box: its Value is a Date, Nothing while empty.</summary>
+    ''' <summary>A date box: its Value is a Date, Nothing while empty. As the host's, it holds an empty
+    ''' value: the Delete key empties it, and so does the empty date (a Date that is Nothing).</summary>
     Public Class DateTimePicker
         Inherits Control
         Private empty As Boolean = True
@@ -519,6 +520,7 @@ Namespace Foxtable.WinForm
                                                                                empty = False
                                                                                Raise("ValueChanged", New ControlEventArgs(form, Me))
                                                                            End Sub
+            AddHandler BaseControl.KeyDown, Sub(s, e) If e.KeyCode = SWF.Keys.Delete OrElse e.KeyCode = SWF.Keys.Back Then Value = Nothing
         End Sub
         Public Overrides Property Value As Object
             Get
@@ -526,7 +528,7 @@ Namespace Foxtable.WinForm
                 Return CType(BaseControl, SWF.DateTimePicker).Value.Date
             End Get
             Set(ByVal v As Object)
-                If v Is Nothing OrElse (TypeOf v Is String AndAlso CStr(v) = "") Then
+                If v Is Nothing OrElse (TypeOf v Is String AndAlso CStr(v) = "") OrElse (TypeOf v Is Date AndAlso CDate(v) = Nothing) Then
                     empty = True
                     Raise("ValueChanged", New ControlEventArgs(Form, Me))
                 Else
