@@ -64,7 +64,7 @@ Public Class QueryReportFormsTests
             Dim r As Row = Tables(p(0)).AddNew()
             r("A") = p(1) : r("B") = p(2) : r("C") = p(3)
         Next
-        Return Forms(If(node = "fz", "分组统计", "交叉统计"))
+        Return Forms(If(node = "fz", "分组统计", If(node = "jc", "交叉统计", "序列统计")))
     End Function
 
     <Fact>
@@ -134,6 +134,27 @@ Public Class QueryReportFormsTests
         Tables("交叉统计_Table2")(0, "C") = "年"
         Press(f, "Button1")
         Assert.Equal({230.0, 150.0, 380.0}, {"V1", "V2", "合计"}.Select(Function(c) CDbl(t.Rows.Single(Function(x) x("媒体") = "合计")(c))))
+    End Sub
+
+    <Fact>
+    Public Sub ASeriesStatisticByMonthIsSavedUnderAFreeNameAndReopened()
+        Start()
+        Dim f = NewStatistic("xl")
+        Sets(f, "DateTimePicker3", #6/30/2010#, "NumericComboBox1", 0, "CheckedComboBox1", "媒体名称", "ComboBox2", "推算费用")
+        f.Controls("RadioButton4").Checked = True
+        Press(f, "Button1")
+        Dim t = Tables("输出_Table1")
+        Dim march = Function() t.Rows.Select(Function(r) r("媒体名称") & "=" & r("§3月")).OrderBy(Function(x) x)
+        Assert.Equal({"广州日报=80", "深圳特区报=50", "羊城晚报=100"}, march())
+        Refused("信息提示|为保证管理有序, 请给当前的统计项目设置一个不重复的名称! ", Sub() Press(f, "Button4"))
+        f.Controls("TextBox8").Value = "月度"
+        Refused("信息提示|当前设置保存成功! ", Sub() Press(f, "Button4"))
+        f.Close()
+        Dim xl As WinForm.TreeNode = Forms("输出").Controls("TreeView1").Nodes("xl")
+        Click(xl.Nodes(0), 2)
+        Assert.Equal("月度", f.Controls("TextBox8").Value)
+        Press(f, "Button1")
+        Assert.Equal({"广州日报=80", "深圳特区报=50", "羊城晚报=100"}, march())
     End Sub
 
     <Fact>

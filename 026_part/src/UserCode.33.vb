@@ -225,6 +225,51 @@ Partial Public Module UserCode
         e.Form.Controls("Button7").PerformClick()
     End Sub
 
+    Public Sub Click_d14a6e3b(ByVal e As Foxtable.ControlEventArgs)
+        '统计及保存设置
+        Dim sql As String = e.Form.Controls("TextBox7").Value
+        If sql <> "" Then
+            If Functions.Execute("SQL", sql) = "NO" Then Exit Sub
+        End If
+        Dim str As String = e.Form.Controls("TextBox8").Value & "ㄉ" & e.Form.Controls("RadioButton1").Checked & "ㄉ" & e.Form.Controls("RadioButton2").Checked & "ㄉ" & _
+        e.Form.Controls("DateTimePicker1").Value & "ㄉ" & e.Form.Controls("DateTimePicker2").Value & "ㄉ" & e.Form.Controls("NumericComboBox1").Value & "ㄉ" & _
+        e.Form.Controls("DateTimePicker3").Value & "ㄉ" & e.Form.Controls("RadioButton3").Checked & "ㄉ" & e.Form.Controls("RadioButton4").Checked & "ㄉ" & _
+        e.Form.Controls("RadioButton5").Checked & "ㄉ" & e.Form.Controls("CheckedComboBox1").Value & "ㄉ" & e.Form.Controls("ComboBox1").Value & "ㄉ" & _
+        e.Form.Controls("ComboBox2").Value & "ㄉ" & e.Form.Controls("CheckBox1").Checked & "ㄉ" & e.Form.Controls("CheckBox2").Checked & "ㄉ" & _
+        e.Form.Controls("NumericComboBox2").Value & "ㄉ" & e.Form.Controls("TextBox1").Value & "ㄉ" & e.Form.Controls("CheckBox3").Checked & "ㄉ" & _
+        e.Form.Controls("TextBox2").Value & "ㄉ" & e.Form.Controls("CheckBox4").Checked & "ㄉ" & e.Form.Controls("TextBox3").Value & "ㄉ" & _
+        e.Form.Controls("CheckBox5").Checked & "ㄉ" & e.Form.Controls("TextBox4").Value & "ㄉ" & e.Form.Controls("CheckBox6").Checked & "ㄉ" & _
+        e.Form.Controls("TextBox5").Value & "ㄉ" & e.Form.Controls("CheckBox7").Checked & "ㄉ" & e.Form.Controls("TextBox6").Value & "ㄉ" & _
+        e.Form.Controls("CheckBox8").Checked & "ㄉ" & sql & "§" & Tables("_查询")(0, "I3")
+        Dim tag As String = ProjectConfig.GetConfigValue("tjly", "")
+        If e.Form.Controls("Button1").Focused Then
+            Functions.Execute("Tj_xl", str)
+            Dim f = Forms("输出")
+            f.Controls("TabControl1").SelectedIndex = 0
+            f.Controls("Label16").Text = "【自定义序列统计结果】"
+            f.Controls("TabControl1").Visible = True
+            Functions.Execute("Menu_PT")
+            Functions.Execute("Menu_Cx")
+        End If
+        If e.Form.Controls("Button4").Focused Then
+            If e.Form.Controls("TextBox8").Value = "" Then
+                MessageBox.Show("为保证管理有序, 请给当前的统计项目设置一个不重复的名称! ", "信息提示", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                Exit Sub
+            End If
+            Dim tv As Foxtable.WinForm.TreeNode = Forms("输出").Controls("TreeView1").SelectedNode
+            If tag <> "新增" Then tv = tv.ParentNode
+            For Each tn As Foxtable.WinForm.TreeNode In tv.Nodes
+                If tn.Text = e.Form.Controls("TextBox8").Value AndAlso (tag = "新增" Or Forms("输出").Controls("TreeView1").SelectedNode.Text <> tn.Text) Then
+                    MessageBox.Show("保存的项目名称不能与现有的重复, 请重新设置! ", "信息提示", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                    Exit Sub
+                End If
+            Next
+            Functions.Execute("MailEdit", "XltjList.Txt", str, e.Form.Controls("TextBox8").Value)
+            ProjectConfig.SaveConfigValue("tjly", str)
+            MessageBox.Show("当前设置保存成功! ", "信息提示", MessageBoxButtons.OK, MessageBoxIcon.Information)
+        End If
+    End Sub
+
     Public Sub Click_d15d6192(ByVal e As Foxtable.ControlEventArgs)
         Dim dtl As DataTable = CurrentTable.DataTable
         Dim ColumnsName As String
