@@ -149,6 +149,8 @@ Public Class QueryReportFormsTests
         Refused("信息提示|为保证管理有序, 请给当前的统计项目设置一个不重复的名称! ", Sub() Press(f, "Button4"))
         f.Controls("TextBox8").Value = "月度"
         Refused("信息提示|当前设置保存成功! ", Sub() Press(f, "Button4"))
+        NewStatistic("xl")
+        Refused("信息提示|保存的项目名称不能与现有的重复, 请重新设置! ", Sub() Press(f, "Button4"))
         f.Close()
         Dim xl As WinForm.TreeNode = Forms("输出").Controls("TreeView1").Nodes("xl")
         Click(xl.Nodes(0), 2)

@@ -224,8 +224,10 @@ Namespace Foxtable
             End If
         End Sub
 
+        ''' <summary>As on Windows, whatever the case of the name (MONO_IOMAP opens it so, File.Exists does not).</summary>
         Public Function FileExists(ByVal file As String) As Boolean
-            Return System.IO.File.Exists(Map(file))
+            Dim p As String = Map(file), dir As String = Path.GetDirectoryName(p)
+            Return System.IO.File.Exists(p) OrElse (Directory.Exists(dir) AndAlso Directory.GetFiles(dir).Any(Function(f) String.Equals(f, p, StringComparison.OrdinalIgnoreCase)))
         End Function
 
         Public Sub DeleteFile(ByVal file As String, Optional ByVal ui As Microsoft.VisualBasic.FileIO.UIOption = 0, Optional ByVal recycle As Microsoft.VisualBasic.FileIO.RecycleOption = 0)
