@@ -43,7 +43,6 @@ Public Class UsersAndExchangeTests
         Dim i As Integer = users.Position
         users.Edit(i, "用户名", "张三")
         users.Edit(i, "密码", "zs")
-        CurrentTable = users
         users.PressCellButton(i, "功能权限")
         C("权限列表", "TreeView1").Nodes("数据录入").Nodes("媒体资料").Nodes("区域").Checked = True
         Click("权限列表", "Button1")

@@ -125,9 +125,12 @@ Namespace Foxtable
             For Each c As System.Data.DataColumn In t.Columns
                 DataCols.Add(c.ColumnName, If(c.DataType Is GetType(Long), GetType(Integer), c.DataType))
             Next
+            ' Loading rows raises no add events.
+            RemoveHandler Base.RowChanged, AddressOf OnRowChanged
             For Each r As System.Data.DataRow In t.Rows
                 Base.Rows.Add(r.ItemArray.Select(Function(v) If(TypeOf v Is Long, CObj(CInt(v)), v)).ToArray())
             Next
+            AddHandler Base.RowChanged, AddressOf OnRowChanged
             Base.AcceptChanges()
             If Table IsNot Nothing Then Table.Rebind()
         End Sub
@@ -149,12 +152,12 @@ Namespace Foxtable
         End Function
 
         Private Sub OnColumnChanging(ByVal sender As Object, ByVal e As System.Data.DataColumnChangeEventArgs)
-            If e.Row.RowState = System.Data.DataRowState.Detached Then Return
+            If e.Row.RowState = System.Data.DataRowState.Detached OrElse Not DataCols.Contains(e.Column.ColumnName) Then Return
             RaiseEvent_("DataColChanging", New DataColEventArgs(Me, Wrap(e.Row), DataCols(e.Column.ColumnName), e.ProposedValue))
         End Sub
 
         Private Sub OnColumnChanged(ByVal sender As Object, ByVal e As System.Data.DataColumnChangeEventArgs)
-            If e.Row.RowState = System.Data.DataRowState.Detached Then Return
+            If e.Row.RowState = System.Data.DataRowState.Detached OrElse Not DataCols.Contains(e.Column.ColumnName) Then Return
             RaiseEvent_("DataColChanged", New DataColEventArgs(Me, Wrap(e.Row), DataCols(e.Column.ColumnName), e.ProposedValue))
         End Sub
 
@@ -248,7 +251,7 @@ Namespace Foxtable
 
         Friend Sub SaveRow(ByVal r As System.Data.DataRow)
             If SourceName = "" Then Return
-            Dim cols = Base.Columns.Cast(Of System.Data.DataColumn)().Where(Function(c) c.ColumnName <> "_Identify" AndAlso c.Expression = "").ToList()
+            Dim cols = Base.Columns.Cast(Of System.Data.DataColumn)().Where(Function(c) c.ColumnName <> "_Identify" AndAlso c.Expression = "" AndAlso DataCols.Contains(c.ColumnName)).ToList()
             Select Case r.RowState
                 Case System.Data.DataRowState.Added
                     SqlLayer.Execute(SourceName, "INSERT INTO [" & SourceTable & "] (" & String.Join(",", cols.Select(Function(c) "[" & c.ColumnName & "]")) & ") VALUES (" &

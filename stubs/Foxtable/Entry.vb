@@ -1,5 +1,5 @@
-' Stand-in of the host: what the entry forms use of it. A box that its form definition binds to
-' "table.column" (the binding of Maintenance.vb) follows the table's current row: it shows the cell
+' Stand-in of the host: what the entry forms use of it. A box bound to "table.column" (by its form
+' definition or BindingField, Maintenance.vb) follows the table's current row: it shows the cell
 ' anew when the row changes or the cell is set; BindCol is the column bound.
 ' A clone of a row is added without BeforeAddDataRow. The user's own actions, as the tests drive
 ' them: a key pressed in a control, a grid cell double-clicked.
@@ -22,10 +22,25 @@ Namespace Foxtable.WinForm
         Private followsRow As Boolean
 
         Friend Sub Bind(ByVal field As String)
-            followsRow = True
             BindingField = field
+        End Sub
+
+        ''' <summary>Makes the box follow the current row of the table it is bound to.</summary>
+        Private Sub Follow()
+            followsRow = True
             shownRow = CurrentBase()
+            RemoveHandler BoundTable.DataTable.Base.ColumnChanged, AddressOf CellChanged
             AddHandler BoundTable.DataTable.Base.ColumnChanged, AddressOf CellChanged
+            RemoveHandler BoundTable.CurrentMoved, AddressOf RowMoved
+            AddHandler BoundTable.CurrentMoved, AddressOf RowMoved
+        End Sub
+
+        Private Sub RowMoved()
+            If BaseControl.IsDisposed Then
+                RemoveHandler BoundTable.CurrentMoved, AddressOf RowMoved
+            ElseIf CurrentBase() IsNot shownRow Then
+                ShowCell()
+            End If
         End Sub
 
         Private ReadOnly Property BoundTable As Foxtable.Table
@@ -85,7 +100,7 @@ Namespace Foxtable
             Dim r As System.Data.DataRow = DataTable.Base.NewRow()
             DataTable.RaiseEvent_("DataRowAdding", New DataRowEventArgs(DataTable, New DataRow(DataTable, r)))
             DataTable.Base.Rows.Add(r)
-            Position = FindRow(DataTable.Wrap(r))
+            MakeCurrent(r)
             Return Current
         End Function
 

@@ -133,6 +133,8 @@ Namespace Foxtable
         Friend Sub Reset()
             CheckedRows.Clear()
             _position = 0
+            _current = Nothing
+            _filter = ""
             View.RowFilter = ""
             View.Sort = ""
         End Sub
@@ -144,6 +146,7 @@ Namespace Foxtable
                 g.DataSource = Nothing
                 g.DataSource = View
             Next
+            RaiseEvent CurrentMoved()
         End Sub
         Private ReadOnly grids As New List(Of System.Windows.Forms.DataGridView)
 
@@ -163,14 +166,21 @@ Namespace Foxtable
             End Get
         End Property
 
+        ''' <summary>The filter set; a row added while it hides the row stays shown until it is set again.</summary>
         Public Property Filter As String
             Get
-                Return View.RowFilter
+                Return _filter
             End Get
             Set(ByVal value As String)
-                View.RowFilter = value
+                _filter = If(value, "")
+                View.RowFilter = _filter
+                If DataTable.Base.Columns.Contains(KeptShown) Then DataTable.Base.Columns.Remove(KeptShown)
+                RaiseEvent CurrentMoved()
             End Set
         End Property
+        Private _filter As String = ""
+        ''' <summary>The mark (a column of the rows only, not of the data table's columns) of the rows added while the filter hides them.</summary>
+        Private Const KeptShown As String = "_KeptShown"
 
         Public Property Sort As String
             Get
@@ -178,19 +188,41 @@ Namespace Foxtable
             End Get
             Set(ByVal value As String)
                 View.Sort = value
+                RaiseEvent CurrentMoved()
             End Set
         End Property
 
+        ''' <summary>The current row's place among the visible rows: the current row stays current while the
+        ''' sort or filter moves it; where it is gone, the row now at its place is current.</summary>
         Public Property Position As Integer
             Get
+                If _current IsNot Nothing AndAlso Not (_position >= 0 AndAlso _position < View.Count AndAlso View(_position).Row Is _current) Then
+                    Dim i As Integer = FindRow(DataTable.Wrap(_current))
+                    If i >= 0 Then _position = i Else _current = Nothing
+                End If
                 Return Math.Min(_position, View.Count - 1)
             End Get
             Set(ByVal value As Integer)
-                Dim changed As Boolean = value <> _position
+                Dim changed As Boolean = value <> Position
                 _position = value
+                _current = If(value >= 0 AndAlso value < View.Count, View(value).Row, Nothing)
+                RaiseEvent CurrentMoved()
                 If changed Then DataTable.RaiseEvent_("CurrentChanged", New TableEventArgs(Me))
             End Set
         End Property
+        Private _current As System.Data.DataRow
+        ''' <summary>Raised where the current row may have changed (the boxes bound to the table show it).</summary>
+        Friend Event CurrentMoved()
+
+        ''' <summary>Makes a row just added the current one; while the filter hides it, it is marked to stay shown.</summary>
+        Friend Sub MakeCurrent(ByVal r As System.Data.DataRow)
+            If FindRow(DataTable.Wrap(r)) < 0 AndAlso _filter <> "" Then
+                If Not DataTable.Base.Columns.Contains(KeptShown) Then DataTable.Base.Columns.Add(KeptShown, GetType(Boolean))
+                r(KeptShown) = True
+                View.RowFilter = "(" & _filter & ") or [" & KeptShown & "] = true"
+            End If
+            Position = FindRow(DataTable.Wrap(r))
+        End Sub
 
         Public ReadOnly Property Current As Row
             Get
@@ -242,9 +274,7 @@ Namespace Foxtable
         Public Function AddNew() As Row
             Dim r As DataRow = DataTable.AddNew()
             If r Is Nothing Then Return Nothing
-            For i As Integer = 0 To View.Count - 1
-                If View(i).Row Is r.Base Then Position = i
-            Next
+            MakeCurrent(r.Base)
             Return Current
         End Function
 
@@ -309,8 +339,16 @@ Namespace Foxtable
         End Sub
 
         Public Sub [Select](ByVal row As Integer, ByVal col As Object)
+            FocusCell(row, If(TypeOf col Is String, Cols.IndexOf(CStr(col)), CInt(col)))
+        End Sub
+
+        ''' <summary>Moves the focus to a cell; where it is another cell of an editable table, PrepareEdit is raised
+        ''' with IsFocusCell, for the cell's editor to be made ready.</summary>
+        Private Sub FocusCell(ByVal row As Integer, ByVal col As Integer)
+            Dim moved As Boolean = row <> Position OrElse col <> ColSel
             Position = row
-            ColSel = If(TypeOf col Is String, Cols.IndexOf(CStr(col)), CInt(col))
+            ColSel = col
+            If moved AndAlso AllowEdit AndAlso Current IsNot Nothing AndAlso col >= 0 Then DataTable.RaiseEvent_("PrepareEdit", New RowColEventArgs(Me, Current, Cols(col)) With {.IsFocusCell = True})
         End Sub
 
         Public Sub Focus()
@@ -320,8 +358,7 @@ Namespace Foxtable
         ''' <summary>A user's edit of a cell: PrepareEdit, ValidateEdit (either may cancel), the value set
         ''' (DataColChanging, DataColChanged), AfterEdit. False when the edit was cancelled.</summary>
         Public Function Edit(ByVal row As Integer, ByVal col As String, ByVal text As String) As Boolean
-            Position = row
-            ColSel = Cols.IndexOf(col)
+            FocusCell(row, Cols.IndexOf(col))
             Dim r As Row = Rows(row)
             Dim c As Col = Cols(col)
             Dim prepare As New RowColEventArgs(Me, r, c)
@@ -348,9 +385,28 @@ Namespace Foxtable
             grids.Add(g)
             AddHandler g.CurrentCellChanged, Sub(s, e)
                                                  If g.CurrentCell Is Nothing Then Return
-                                                 ColSel = Cols.IndexOf(g.Columns(g.CurrentCell.ColumnIndex).DataPropertyName)
-                                                 Position = g.CurrentCell.RowIndex
+                                                 FocusCell(g.CurrentCell.RowIndex, Cols.IndexOf(g.Columns(g.CurrentCell.ColumnIndex).DataPropertyName))
                                              End Sub
+            AddHandler g.DataBindingComplete, Sub(s, e) ShowCols()
+            AddHandler g.Enter, Sub(s, e) CurrentTable = Me
+            AddHandler g.CellFormatting, Sub(s, e) DrawCell(g, e)
+            AddHandler g.EditingControlShowing, Sub(s, e)
+                                                    RemoveHandler e.Control.KeyDown, AddressOf EditKeyDown
+                                                    AddHandler e.Control.KeyDown, AddressOf EditKeyDown
+                                                End Sub
+            AddHandler g.CellMouseDown, Sub(s, e)
+                                            If e.Button <> System.Windows.Forms.MouseButtons.Right OrElse e.RowIndex < 0 OrElse e.ColumnIndex < 0 Then Return
+                                            g.CurrentCell = g(e.ColumnIndex, e.RowIndex)
+                                            Dim menu As RibbonMenu.RibbonItem = ShowContextMenu()
+                                            If menu Is Nothing Then Return
+                                            Dim strip As New System.Windows.Forms.ContextMenuStrip
+                                            For Each c As RibbonMenu.RibbonItem In menu.Items
+                                                Dim m As System.Windows.Forms.ToolStripMenuItem = MainForm.MenuItem(c)
+                                                m.Enabled = c.Enabled
+                                                strip.Items.Add(m)
+                                            Next
+                                            strip.Show(System.Windows.Forms.Cursor.Position)
+                                        End Sub
             AddHandler g.KeyDown, Sub(s, e) e.Handled = Not PressKey(e.KeyData)
             AddHandler g.CellDoubleClick, Sub(s, e) DataTable.RaiseEvent_("DoubleClick", New RowColEventArgs(Me, If(e.RowIndex >= 0, Rows(e.RowIndex), Nothing), If(e.ColumnIndex >= 0, Cols(g.Columns(e.ColumnIndex).DataPropertyName), Nothing)))
             AddHandler g.CellBeginEdit, Sub(s, e)
@@ -367,6 +423,63 @@ Namespace Foxtable
             AddHandler g.CellEndEdit, Sub(s, e) DataTable.RaiseEvent_("AfterEdit", New RowColEventArgs(Me, Rows(e.RowIndex), Cols(g.Columns(e.ColumnIndex).DataPropertyName)))
         End Sub
 
+        ''' <summary>A cell drawn: DrawCell may give the text shown and a style (one added by AddUserStyle).</summary>
+        Private Sub DrawCell(ByVal g As System.Windows.Forms.DataGridView, ByVal e As System.Windows.Forms.DataGridViewCellFormattingEventArgs)
+            If e.RowIndex < 0 OrElse e.RowIndex >= View.Count OrElse e.ColumnIndex < 0 OrElse Not Cols.Contains(g.Columns(e.ColumnIndex).DataPropertyName) Then Return
+            Dim a As New DrawCellEventArgs(Me, New Row(Me, DataTable.Wrap(View(e.RowIndex).Row), e.RowIndex), Cols(g.Columns(e.ColumnIndex).DataPropertyName), Convert.ToString(e.Value))
+            If Not DataTable.RaiseEvent_("DrawCell", a) Then Return
+            e.Value = a.Text
+            e.FormattingApplied = True
+            If String.IsNullOrEmpty(a.Style) Then Return
+            If Not DataTable.SysStyles(a.Style).BackColor.IsEmpty Then e.CellStyle.BackColor = DataTable.SysStyles(a.Style).BackColor
+            If Not DataTable.SysStyles(a.Style).ForeColor.IsEmpty Then e.CellStyle.ForeColor = DataTable.SysStyles(a.Style).ForeColor
+        End Sub
+
+        ''' <summary>A key pressed while the current cell is edited: KeyDownEdit, whose handler may give the text
+        ''' put in at the caret (SelectedText) or cancel the key.</summary>
+        Public Function PressEditKey(ByVal key As System.Windows.Forms.Keys) As KeyEditEventArgs
+            Dim a As New KeyEditEventArgs(Me, key, Current, Cols(ColSel))
+            DataTable.RaiseEvent_("KeyDownEdit", a)
+            Return a
+        End Function
+
+        Private Sub EditKeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs)
+            Dim a As KeyEditEventArgs = PressEditKey(e.KeyData)
+            If a.SelectedText IsNot Nothing AndAlso TypeOf sender Is System.Windows.Forms.TextBoxBase Then CType(sender, System.Windows.Forms.TextBoxBase).SelectedText = a.SelectedText
+            If a.Cancel Then e.SuppressKeyPress = True
+        End Sub
+
+        ''' <summary>A right click in the grid: the table becomes the current one and BeforeShowContextMenu may choose
+        ''' the menu (the host's menu of a cell where it chooses none); the menu then shows (Popup). Nothing for no menu.</summary>
+        Public Function ShowContextMenu() As RibbonMenu.RibbonItem
+            CurrentTable = Me
+            Dim a As New BeforeShowContextMenuEventArgs(Me) With {.ContextMenu = If(ContextMenus.Contains("Cell"), ContextMenus("Cell"), Nothing)}
+            DataTable.RaiseEvent_("BeforeShowContextMenu", a)
+            Dim menu As RibbonMenu.RibbonItem = TryCast(a.ContextMenu, RibbonMenu.RibbonItem)
+            If menu IsNot Nothing Then menu.Raise("Popup")
+            Return menu
+        End Function
+
+        ''' <summary>The grids show the columns in the table's order with the widths set, and hide those set hidden
+        ''' and the host's own (_Identify …). The columns to show are shown first, for the current cell to stay in its row.</summary>
+        Friend Sub ShowCols()
+            grids.RemoveAll(Function(g) g.IsDisposed)
+            For Each g In grids
+                Dim shown = g.Columns.Cast(Of System.Windows.Forms.DataGridViewColumn)().Where(Function(gc) Cols.Contains(gc.DataPropertyName)).ToList()
+                For Each gc In shown.OrderBy(Function(x) Cols.IndexOf(x.DataPropertyName))
+                    gc.DisplayIndex = Math.Min(Cols.IndexOf(gc.DataPropertyName), g.Columns.Count - 1)
+                Next
+                For Each gc In shown.OrderBy(Function(x) If(Cols(x.DataPropertyName).Visible, 0, 1))
+                    Dim c As Col = Cols(gc.DataPropertyName)
+                    gc.Visible = c.Visible AndAlso Not c.Name.StartsWith("_")
+                    gc.Width = c.Width
+                Next
+                For Each gc In g.Columns.Cast(Of System.Windows.Forms.DataGridViewColumn)().Except(shown)
+                    gc.Visible = False
+                Next
+            Next
+        End Sub
+
         Public Sub StopRedraw()
         End Sub
 
@@ -380,13 +493,16 @@ Namespace Foxtable
         Public Sub SetColVisibleWidth(ByVal spec As String)
             Dim parts() As String = spec.Split(New Char() {"|"c, ","c})
             For Each c As Col In Cols
-                c.Visible = False
+                c.Shown = False
             Next
             Dim i As Integer = 0
+            Dim placed As Integer = 0
             While i < parts.Length
                 Dim name As String = parts(i)
                 If Cols.Contains(name) Then
-                    Cols(name).Visible = True
+                    Cols(name).Shown = True
+                    DataTable.DataCols(name).Base.SetOrdinal(placed)
+                    placed += 1
                     If i + 1 < parts.Length AndAlso IsNumeric(parts(i + 1)) Then
                         Cols(name).Width = CInt(parts(i + 1))
                         i += 1
@@ -394,6 +510,7 @@ Namespace Foxtable
                 End If
                 i += 1
             End While
+            ShowCols()
         End Sub
 
         ''' <summary>The position of a data row among the visible rows, -1 when it is not shown.</summary>
@@ -433,6 +550,15 @@ Namespace Foxtable
                 DataRow(col) = value
             End Set
         End Property
+        ''' <summary>The cell of the grid's column at an index (its columns in their order).</summary>
+        Default Public Property Item(ByVal col As Integer) As Object
+            Get
+                Return DataRow(Table.Cols(col).Name)
+            End Get
+            Set(ByVal value As Object)
+                DataRow(Table.Cols(col).Name) = value
+            End Set
+        End Property
         Public Property Checked As Boolean
             Get
                 Return Table.CheckedRows.Contains(DataRow.Base)
@@ -451,6 +577,9 @@ Namespace Foxtable
         End Property
         Public Function IsNull(ByVal col As String) As Boolean
             Return DataRow.IsNull(col)
+        End Function
+        Public Function IsNull(ByVal col As Integer) As Boolean
+            Return DataRow.IsNull(Table.Cols(col).Name)
         End Function
         Public Sub Delete()
             DataRow.Delete()
@@ -471,7 +600,17 @@ Namespace Foxtable
     Public Class Col
         Public ReadOnly Property Table As Table
         Public ReadOnly Property Name As String
-        Public Property Visible As Boolean = True
+        Public Property Visible As Boolean
+            Get
+                Return Shown
+            End Get
+            Set(ByVal v As Boolean)
+                Shown = v
+                Table.ShowCols()
+            End Set
+        End Property
+        ''' <summary>Whether the column shows, set without showing it in the grids yet.</summary>
+        Friend Shown As Boolean = True
         Public Property Width As Integer = 80
         Public Property ComboList As String
         Public Property AllowDirectType As Boolean = True
@@ -483,6 +622,7 @@ Namespace Foxtable
         ''' <summary>Moves the column to a position among the data table's columns.</summary>
         Public Sub Move(ByVal index As Integer)
             DataCol.Base.SetOrdinal(Math.Min(index, Table.DataTable.Base.Columns.Count - 1))
+            Table.ShowCols()
         End Sub
         Public Sub New(ByVal t As Table, ByVal name As String)
             Table = t
@@ -538,7 +678,11 @@ Namespace Foxtable
         End Sub
         ''' <summary>The columns listed: the host's own (_Identify, _Locked …) are reached by name only.</summary>
         Private Function All() As List(Of Col)
-            Return (From c As DataCol In table.DataTable.DataCols Where Not c.Name.StartsWith("_") Select Item(c.Name)).ToList()
+            Return (From n In Names() Where Not n.StartsWith("_") Select Item(n)).ToList()
+        End Function
+        ''' <summary>The columns' names in the grid's order: the data table's order as SetColVisibleWidth and Move set it.</summary>
+        Private Function Names() As List(Of String)
+            Return (From c As System.Data.DataColumn In table.DataTable.Base.Columns Where table.DataTable.DataCols.Contains(c.ColumnName) Select c.ColumnName).ToList()
         End Function
         Default Public ReadOnly Property Item(ByVal name As String) As Col
             Get
@@ -551,7 +695,7 @@ Namespace Foxtable
         End Property
         Default Public ReadOnly Property Item(ByVal index As Integer) As Col
             Get
-                Return Item(table.DataTable.DataCols(index).Name)
+                Return Item(Names()(index))
             End Get
         End Property
         Public Function Contains(ByVal name As String) As Boolean
@@ -563,10 +707,7 @@ Namespace Foxtable
             table.DataTable.DataCols.Remove(name)
         End Sub
         Public Function IndexOf(ByVal name As String) As Integer
-            For i As Integer = 0 To table.DataTable.DataCols.Count - 1
-                If String.Equals(table.DataTable.DataCols(i).Name, name, StringComparison.OrdinalIgnoreCase) Then Return i
-            Next
-            Return -1
+            Return Names().FindIndex(Function(n) String.Equals(n, name, StringComparison.OrdinalIgnoreCase))
         End Function
         Public ReadOnly Property Count As Integer
             Get

@@ -30,7 +30,7 @@ Namespace Foxtable
         End Sub
 
         ''' <summary>A menu entry for a ribbon item: tabs and groups open their items; an item's click uses it.</summary>
-        Private Function MenuItem(ByVal item As RibbonMenu.RibbonItem) As ToolStripMenuItem
+        Friend Shared Function MenuItem(ByVal item As RibbonMenu.RibbonItem) As ToolStripMenuItem
             Dim m As New ToolStripMenuItem(item.Text)
             If item.Items.Count > 0 AndAlso item.Handlers.Any(Function(h) h.StartsWith("Click_")) AndAlso Not TypeOf item Is RibbonMenu.Tab Then
                 ' A split button's own command comes first in its list.

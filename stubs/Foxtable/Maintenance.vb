@@ -51,6 +51,7 @@ Namespace Foxtable.WinForm
             Set(ByVal v As String)
                 If _bindingField Is Nothing Then AddHandler BaseControl.TextChanged, Sub(s, e) WriteBound()
                 _bindingField = v
+                Follow()
                 Dim r As Row = Tables(v.Split("."c)(0)).Current
                 showing = True
                 Value = If(r Is Nothing, Nothing, r(v.Split("."c)(1)))

@@ -23,9 +23,10 @@ Namespace Foxtable
     End Class
 
     Partial Public Class Table
-        ''' <summary>A click on the button of a cell (a column whose ComboList is "..."): the cell becomes
-        ''' the current one, then CellButtonClick is raised.</summary>
+        ''' <summary>A click on the button of a cell (a column whose ComboList is "..."): the table becomes the
+        ''' current table and the cell the current one, then CellButtonClick is raised.</summary>
         Public Sub PressCellButton(ByVal row As Integer, ByVal col As String)
+            CurrentTable = Me
             Position = row
             ColSel = Cols.IndexOf(col)
             DataTable.RaiseEvent_("CellButtonClick", New RowColEventArgs(Me, Rows(row), Cols(col)))

@@ -117,6 +117,11 @@ Namespace Foxtable.WinForm
                 panel.Controls.Add(c.Container)
             Next
             AddHandler f.FormClosed, Sub(s, e) built = False
+            ' The focus goes back to the window before, and so does the current table where it was one of this form's.
+            Dim tableBefore As Foxtable.Table = CurrentTable
+            AddHandler f.FormClosed, Sub(s, e)
+                                         If _controls.OfType(Of TableGrid)().Any(Function(g) g.Grid Is CurrentTable) Then CurrentTable = tableBefore
+                                     End Sub
             AddHandler f.FormClosing, Sub(s, e)
                                           Dim a As New FormEventArgs(Me)
                                           Raise(formHandlers, "BeforeClose", a)
