@@ -168,6 +168,33 @@ Public Class EntryFormsTests
     End Sub
 
     <Fact>
+    Public Sub TheBoxesFollowTheAdMovedTo()
+        Seed()
+        Gz("ys_广告数据", "日期,套色,广告条数", #3/2/2010#, "彩色", 3)
+        Gz("ys_广告数据", "日期,套色,广告条数", #3/2/2010#, "黑白", 2)
+        Dim e As WinForm.Form = OpenEntry()
+        e.Controls("Button_87dc754b").PerformClick()
+        Assert.Equal("黑白", e.Controls("TextBox10").Text)
+        e.Controls("NumericComboBox5").Value = 5
+        Assert.Equal({3, 5}, Tb("_录入").Rows.Select(Function(r) CInt(r("广告条数"))))
+    End Sub
+
+    ''' <summary>In the ads' grid a focused cell gets its list (PrepareEdit), Ctrl+digit types a numeral (KeyDownEdit).</summary>
+    <Fact>
+    Public Sub TheAdGridPreparesTheFocusedCellAndTypesNumerals()
+        Seed()
+        Dim e As WinForm.Form = OpenEntry()
+        Pick(e, "TextBox7")
+        Dim t As Table = Tb("_录入")
+        t.Select(t.Position, "计价版位")
+        Assert.Equal("普通", t.Cols("计价版位").ComboList)
+        t.Select(t.Position, "版面名称")
+        Dim k As KeyEditEventArgs = t.PressEditKey(Keys.Control Or Keys.D2)
+        Assert.Equal("Ⅱ", k.SelectedText)
+        Assert.True(k.Cancel)
+    End Sub
+
+    <Fact>
     Public Sub SpaceAdjustTakesTheSizesArea()
         Seed()
         F("分组统计").Open()

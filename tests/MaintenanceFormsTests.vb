@@ -84,6 +84,7 @@ Public Class MaintenanceFormsTests
         ad("高") = 4.0 : ad("宽") = 6.0 : ad("广告类型") = "品牌" : ad("计价版位") = "普通" : ad("规格") = "整版" : ad("套色") = "彩色" : ad("计价周期") = "星期二"
         Click("主窗口", "Button8")
         Click("刊例价格", "Button_5e3fa6a4")
+        Assert.Equal(4000.0, C("刊例价格", "NumericComboBox3").Value)
         C("刊例价格", "NumericComboBox4").Value = 5000
         Click("刊例价格", "Button_4ac68629")
         Assert.Equal("信息提示|请先进入数据录入状态! ", Dialogs.Seen(0))
@@ -102,6 +103,65 @@ Public Class MaintenanceFormsTests
         GlobalProperties.Forms("候选值").Close()
         Assert.Equal("52×36", TestProject.Scalar("select 尺寸 from 采集_报型 where 区域='广州' and 媒体名称='羊城晚报' and 报型='对开'"))
         Assert.Equal(1872.0, TestProject.Scalar("select 整版面积 from 采集_媒体列表 where 报型='对开'"))
+    End Sub
+
+    <Fact>
+    Public Sub APriceSystemClickedAgainLoadsItsRowsWithoutAddingThem()
+        TestProject.Open()
+        SeedMedium()
+        TestProject.Sql("insert into 采集_计价版位 (区域, 媒体名称, 价格体系, 广告类型, 计价版位) values ('广州', '羊城晚报', '2010版', '品牌', '普通')")
+        LoginTests.LogIn()
+        Press("Sjlr/Lrsz/Jgtx/Jgtxgl")
+        C("价格体系管理", "TreeView1").ClickNode("广州\羊城晚报\2010版\品牌")
+        C("价格体系管理", "TreeView1").ClickNode("广州\羊城晚报\2010版\品牌")
+        Assert.Equal({1, 1}, {Tb("价格体系管理_Table1").Count, Tb("价格体系管理_Table2").Count})
+        Assert.Equal("1,1", TestProject.Scalar("select (select count(*) from 采集_计价版位) || ',' || (select count(*) from 采集_刊例价格)"))
+    End Sub
+
+    ''' <summary>The list shows its columns in the order given, _Identify hidden; the clone is current and marked in the first.</summary>
+    <Fact>
+    Public Sub ACloneOfAMediumIsTheCurrentRowMarkedInItsFirstColumn()
+        TestProject.Open()
+        SeedMedium()
+        TestProject.Sql("insert into 采集_媒体列表 (区域, 媒体名称, 媒体代码) values ('广州', '广州日报', 'GR')")
+        LoginTests.LogIn()
+        Press("Sjlr/Mtzl/Mtmc")
+        Dim grid As System.Windows.Forms.DataGridView = C("候选值", "Table1").BaseControl
+        Dim shown = grid.Columns.Cast(Of System.Windows.Forms.DataGridViewColumn)().Where(Function(c) c.Visible).OrderBy(Function(c) c.DisplayIndex)
+        Assert.Equal({"区域", "媒体名称", "媒体代码", "异型加收", "整版面积", "报型"}, shown.Select(Function(c) c.DataPropertyName))
+        Dim media As Table = Tb("候选值_Table1")
+        media.Position = media.FindRow("媒体名称='羊城晚报'")
+        Click("候选值", "Button_580be6d3")
+        Assert.Equal("广州(克隆)|羊城晚报", media.Current("区域") & "|" & media.Current("媒体名称"))
+        Assert.Equal("YC", C("媒体名称", "TextBox2").Value)
+    End Sub
+
+    <Fact>
+    Public Sub AMediumOpensAgainAfterItsPaperTypesWereListed()
+        TestProject.Open()
+        SeedMedium()
+        LoginTests.LogIn()
+        Press("Sjlr/Mtzl/Mtmc")
+        Click("候选值", "Button3")
+        Click("媒体名称", "Button_ac57bf7a")
+        GlobalProperties.Forms("候选值2").Close()
+        GlobalProperties.Forms("媒体名称").Close()
+        Click("候选值", "Button3")
+        Assert.Equal("YC", C("媒体名称", "TextBox2").Value)
+    End Sub
+
+    ''' <summary>A stack added from the search text, which hides the new row, is the row the editor opens on.</summary>
+    <Fact>
+    Public Sub AStackAddedFromTheSearchTextIsTheRowEdited()
+        TestProject.Open()
+        SeedMedium()
+        TestProject.Sql("insert into 采集_叠类 (区域, 媒体名称, 版面叠次, 叠次名称) values ('广州', '羊城晚报', 'A叠', '要闻')")
+        LoginTests.LogIn()
+        Press("Sjlr/Lrsz/Dcsz")
+        C("选择维护窗口", "TreeView1").ClickNode("广州\羊城晚报")
+        C("选择维护窗口", "TextBox1").Value = "B叠,经济"
+        Click("选择维护窗口", "Button_e26e4a9f")
+        Assert.Equal({"B叠", "经济"}, {C("版面叠次", "TextBox1").Value, C("版面叠次", "ComboBox1").Value})
     End Sub
 
     <Fact>

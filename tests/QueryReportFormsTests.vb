@@ -182,6 +182,32 @@ Public Class QueryReportFormsTests
         Assert.Equal(0, Tables("客户明细_Table7").Rows.Count)
     End Sub
 
+    ''' <summary>The key customers' settings list is numbered and grown from its menu; the shares are drawn as percentages.</summary>
+    <Fact>
+    Public Sub KeyCustomersAreSetThroughTheListsMenuAndShownAsShares()
+        Start()
+        Press("Cxtj/Tj/Tjfx")
+        Dim o = Open("输出")
+        Dim gs As WinForm.TreeNode = o.Controls("TreeView1").Nodes("gs")
+        Click(gs.Nodes("gs0"), 2)
+        Dim f = Forms("统计区间设置")
+        Sets(f, "DateTimePicker1", #1/1/2010#, "DateTimePicker2", #12/31/2010#, "ComboBox1", "广州", "TextBox1", "1=1", "NumericComboBox1", 10)
+        Dim t = Tables("统计区间设置_Table1")
+        t.ShowContextMenu()("AddNew").PerformClick()
+        t.Edit(t.Position, "A", "广州")
+        t.Edit(t.Position, "B", "羊城晚报,广州日报")
+        Assert.Equal("Tj_1", t.ShowContextMenu().Name)
+        Assert.Equal(1, t.Current("序号"))
+        f.Controls("CheckBox1").Checked = True
+        f.Controls("RadioButton5").Checked = True
+        Press(f, "Button_3834e5b1")
+        Click(gs.Nodes("gs10"), 2)
+        Click(gs.Nodes("gs10").Nodes(0), 2)
+        Dim out = Tables("输出_Table1")
+        Dim g As DataGridView = o.Controls("Table1").BaseControl
+        Assert.Equal({"100.00%", "1 个"}, {"客户='A'", "客户='最高份额客户数量'"}.Select(Function(w) g("羊城晚报febl1", out.FindRow(w)).FormattedValue))
+    End Sub
+
     <Fact>
     Public Sub TheAdsOfABrandAreShownInDetail()
         Start()

@@ -123,7 +123,9 @@ Namespace Foxtable
             DataCols.Clear()
             wrappers.Clear()
             For Each c As System.Data.DataColumn In t.Columns
-                DataCols.Add(c.ColumnName, If(c.DataType Is GetType(Long), GetType(Integer), c.DataType))
+                ' A column of nulls only ("null as x") is an integer one, as in the database the SQL was written for.
+                Dim nulls As Boolean = c.DataType Is GetType(Object) AndAlso t.Rows.Cast(Of System.Data.DataRow)().All(Function(r) r.IsNull(c))
+                DataCols.Add(c.ColumnName, If(c.DataType Is GetType(Long) OrElse nulls, GetType(Integer), c.DataType))
             Next
             ' Loading rows raises no add events.
             RemoveHandler Base.RowChanged, AddressOf OnRowChanged

@@ -206,6 +206,7 @@ Namespace Foxtable
                 Dim changed As Boolean = value <> Position
                 _position = value
                 _current = If(value >= 0 AndAlso value < View.Count, View(value).Row, Nothing)
+                ShowCurrent()
                 RaiseEvent CurrentMoved()
                 If changed Then DataTable.RaiseEvent_("CurrentChanged", New TableEventArgs(Me))
             End Set
@@ -213,6 +214,18 @@ Namespace Foxtable
         Private _current As System.Data.DataRow
         ''' <summary>Raised where the current row may have changed (the boxes bound to the table show it).</summary>
         Friend Event CurrentMoved()
+
+        ''' <summary>The grids show the current row as theirs. A grid's own moves are taken only from its user (userMoving):
+        ''' it also moves its current cell by itself as its rows change, to a place that may hold another row by then.</summary>
+        Private Sub ShowCurrent()
+            grids.RemoveAll(Function(g) g.IsDisposed)
+            For Each g In grids
+                If _position < 0 OrElse _position >= g.Rows.Count OrElse g.IsCurrentCellInEditMode OrElse (g.CurrentCell IsNot Nothing AndAlso g.CurrentCell.RowIndex = _position) Then Continue For
+                Dim c = If(g.CurrentCell IsNot Nothing AndAlso g.CurrentCell.Visible, g.Columns(g.CurrentCell.ColumnIndex), g.Columns.GetFirstColumn(System.Windows.Forms.DataGridViewElementStates.Visible))
+                If c IsNot Nothing Then g.CurrentCell = g(c.Index, _position)
+            Next
+        End Sub
+        Private userMoving As Boolean
 
         ''' <summary>Makes a row just added the current one; while the filter hides it, it is marked to stay shown.</summary>
         Friend Sub MakeCurrent(ByVal r As System.Data.DataRow)
@@ -383,8 +396,11 @@ Namespace Foxtable
         Friend Sub Bind(ByVal g As System.Windows.Forms.DataGridView)
             g.DataSource = View
             grids.Add(g)
+            AddHandler g.MouseDown, Sub(s, e) userMoving = True
+            AddHandler g.MouseUp, Sub(s, e) userMoving = False
+            AddHandler g.KeyUp, Sub(s, e) userMoving = False
             AddHandler g.CurrentCellChanged, Sub(s, e)
-                                                 If g.CurrentCell Is Nothing Then Return
+                                                 If g.CurrentCell Is Nothing OrElse Not userMoving Then Return
                                                  FocusCell(g.CurrentCell.RowIndex, Cols.IndexOf(g.Columns(g.CurrentCell.ColumnIndex).DataPropertyName))
                                              End Sub
             AddHandler g.DataBindingComplete, Sub(s, e) ShowCols()
@@ -407,7 +423,10 @@ Namespace Foxtable
                                             Next
                                             strip.Show(System.Windows.Forms.Cursor.Position)
                                         End Sub
-            AddHandler g.KeyDown, Sub(s, e) e.Handled = Not PressKey(e.KeyData)
+            AddHandler g.KeyDown, Sub(s, e)
+                                      userMoving = True
+                                      e.Handled = Not PressKey(e.KeyData)
+                                  End Sub
             AddHandler g.CellDoubleClick, Sub(s, e) DataTable.RaiseEvent_("DoubleClick", New RowColEventArgs(Me, If(e.RowIndex >= 0, Rows(e.RowIndex), Nothing), If(e.ColumnIndex >= 0, Cols(g.Columns(e.ColumnIndex).DataPropertyName), Nothing)))
             AddHandler g.CellBeginEdit, Sub(s, e)
                                             Dim a As New RowColEventArgs(Me, Rows(e.RowIndex), Cols(g.Columns(e.ColumnIndex).DataPropertyName))

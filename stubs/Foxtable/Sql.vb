@@ -152,6 +152,19 @@ Namespace Foxtable
             If top.Success Then
                 s = "SELECT " & top.Groups(1).Value & s.Substring(top.Length) & " LIMIT " & top.Groups(2).Value
             End If
+            ' (SELECT TOP n …) in a subquery: … LIMIT n before its closing parenthesis.
+            top = Regex.Match(s, "\(\s*select\s+(distinct\s+)?top\s+(\d+)\s+", RegexOptions.IgnoreCase)
+            While top.Success
+                Dim depth As Integer = 0
+                Dim i As Integer = top.Index
+                Do
+                    If s(i) = "("c Then depth += 1
+                    If s(i) = ")"c Then depth -= 1
+                    i += 1
+                Loop Until depth = 0 OrElse i = s.Length
+                s = s.Substring(0, top.Index) & "(SELECT " & top.Groups(1).Value & s.Substring(top.Index + top.Length, i - 1 - top.Index - top.Length) & " LIMIT " & top.Groups(2).Value & s.Substring(i - 1)
+                top = Regex.Match(s, "\(\s*select\s+(distinct\s+)?top\s+(\d+)\s+", RegexOptions.IgnoreCase)
+            End While
             ' UPDATE t SET … FROM t WHERE … : the target repeated in FROM is dropped.
             Dim upd As Match = Regex.Match(s, "^\s*update\s+(\[?[^\s\]]+\]?)\s+set\s+(.*?)\s+from\s+\1(\s+where\s+.*)?$", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
             If upd.Success Then s = "UPDATE " & upd.Groups(1).Value & " SET " & upd.Groups(2).Value & upd.Groups(3).Value
