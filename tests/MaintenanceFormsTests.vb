@@ -127,7 +127,7 @@ Public Class MaintenanceFormsTests
         LoginTests.LogIn()
         Press("Sjlr/Mtzl/Mtmc")
         Dim grid As System.Windows.Forms.DataGridView = C("候选值", "Table1").BaseControl
-        Dim shown = grid.Columns.Cast(Of System.Windows.Forms.DataGridViewColumn)().Where(Function(c) c.Visible).OrderBy(Function(c) c.DisplayIndex)
+        Dim shown = grid.Columns.Cast(Of System.Windows.Forms.DataGridViewColumn)().Where(Function(c) c.Visible).OrderBy(Function(c) c.Index)
         Assert.Equal({"区域", "媒体名称", "媒体代码", "异型加收", "整版面积", "报型"}, shown.Select(Function(c) c.DataPropertyName))
         Dim media As Table = Tb("候选值_Table1")
         media.Position = media.FindRow("媒体名称='羊城晚报'")

@@ -219,13 +219,15 @@ Namespace Foxtable
         ''' it also moves its current cell by itself as its rows change, to a place that may hold another row by then.</summary>
         Private Sub ShowCurrent()
             grids.RemoveAll(Function(g) g.IsDisposed)
+            Dim p As Integer = Position
             For Each g In grids
-                If _position < 0 OrElse _position >= g.Rows.Count OrElse g.IsCurrentCellInEditMode OrElse (g.CurrentCell IsNot Nothing AndAlso g.CurrentCell.RowIndex = _position) Then Continue For
+                If p < 0 OrElse p >= g.Rows.Count OrElse g.IsCurrentCellInEditMode OrElse (g.CurrentCell IsNot Nothing AndAlso g.CurrentCell.RowIndex = p) Then Continue For
                 Dim c = If(g.CurrentCell IsNot Nothing AndAlso g.CurrentCell.Visible, g.Columns(g.CurrentCell.ColumnIndex), g.Columns.GetFirstColumn(System.Windows.Forms.DataGridViewElementStates.Visible))
-                If c IsNot Nothing Then g.CurrentCell = g(c.Index, _position)
+                If c IsNot Nothing Then g.CurrentCell = g(c.Index, p)
             Next
         End Sub
         Private userMoving As Boolean
+        Private rebinding As Boolean
 
         ''' <summary>Makes a row just added the current one; while the filter hides it, it is marked to stay shown.</summary>
         Friend Sub MakeCurrent(ByVal r As System.Data.DataRow)
@@ -400,7 +402,12 @@ Namespace Foxtable
             AddHandler g.MouseUp, Sub(s, e) userMoving = False
             AddHandler g.KeyUp, Sub(s, e) userMoving = False
             AddHandler g.CurrentCellChanged, Sub(s, e)
-                                                 If g.CurrentCell Is Nothing OrElse Not userMoving Then Return
+                                                 If g.CurrentCell Is Nothing Then Return
+                                                 If Not userMoving Then
+                                                     ' The grid moved by itself (its rows changed): it is put back on the current row.
+                                                     If g.IsHandleCreated AndAlso g.CurrentCell.RowIndex <> Position Then g.BeginInvoke(New Action(AddressOf ShowCurrent))
+                                                     Return
+                                                 End If
                                                  FocusCell(g.CurrentCell.RowIndex, Cols.IndexOf(g.Columns(g.CurrentCell.ColumnIndex).DataPropertyName))
                                              End Sub
             AddHandler g.DataBindingComplete, Sub(s, e) ShowCols()
@@ -410,19 +417,20 @@ Namespace Foxtable
                                                     RemoveHandler e.Control.KeyDown, AddressOf EditKeyDown
                                                     AddHandler e.Control.KeyDown, AddressOf EditKeyDown
                                                 End Sub
-            AddHandler g.CellMouseDown, Sub(s, e)
-                                            If e.Button <> System.Windows.Forms.MouseButtons.Right OrElse e.RowIndex < 0 OrElse e.ColumnIndex < 0 Then Return
-                                            g.CurrentCell = g(e.ColumnIndex, e.RowIndex)
-                                            Dim menu As RibbonMenu.RibbonItem = ShowContextMenu()
-                                            If menu Is Nothing Then Return
-                                            Dim strip As New System.Windows.Forms.ContextMenuStrip
-                                            For Each c As RibbonMenu.RibbonItem In menu.Items
-                                                Dim m As System.Windows.Forms.ToolStripMenuItem = MainForm.MenuItem(c)
-                                                m.Enabled = c.Enabled
-                                                strip.Items.Add(m)
-                                            Next
-                                            strip.Show(System.Windows.Forms.Cursor.Position)
-                                        End Sub
+            AddHandler g.MouseDown, Sub(s, e)
+                                        If e.Button <> System.Windows.Forms.MouseButtons.Right Then Return
+                                        Dim hit = g.HitTest(e.X, e.Y)
+                                        If hit.RowIndex >= 0 AndAlso hit.ColumnIndex >= 0 Then g.CurrentCell = g(hit.ColumnIndex, hit.RowIndex)
+                                        Dim menu As RibbonMenu.RibbonItem = ShowContextMenu()
+                                        If menu Is Nothing Then Return
+                                        Dim strip As New System.Windows.Forms.ContextMenuStrip
+                                        For Each c As RibbonMenu.RibbonItem In menu.Items
+                                            Dim m As System.Windows.Forms.ToolStripMenuItem = MainForm.MenuItem(c)
+                                            m.Enabled = c.Enabled
+                                            strip.Items.Add(m)
+                                        Next
+                                        strip.Show(System.Windows.Forms.Cursor.Position)
+                                    End Sub
             AddHandler g.KeyDown, Sub(s, e)
                                       userMoving = True
                                       e.Handled = Not PressKey(e.KeyData)
@@ -480,14 +488,19 @@ Namespace Foxtable
         End Function
 
         ''' <summary>The grids show the columns in the table's order with the widths set, and hide those set hidden
-        ''' and the host's own (_Identify …). The columns to show are shown first, for the current cell to stay in its row.</summary>
+        ''' and the host's own (_Identify …). The columns to show are shown first, for the current cell to stay in its row.
+        ''' A grid whose columns are in another order is bound afresh: it makes them in the table's order.</summary>
         Friend Sub ShowCols()
             grids.RemoveAll(Function(g) g.IsDisposed)
-            For Each g In grids
+            For Each g In grids.ToList()
                 Dim shown = g.Columns.Cast(Of System.Windows.Forms.DataGridViewColumn)().Where(Function(gc) Cols.Contains(gc.DataPropertyName)).ToList()
-                For Each gc In shown.OrderBy(Function(x) Cols.IndexOf(x.DataPropertyName))
-                    gc.DisplayIndex = Math.Min(Cols.IndexOf(gc.DataPropertyName), g.Columns.Count - 1)
-                Next
+                If Not rebinding AndAlso Not shown.Select(Function(gc) Cols.IndexOf(gc.DataPropertyName)).SequenceEqual(shown.Select(Function(gc) Cols.IndexOf(gc.DataPropertyName)).OrderBy(Function(i) i)) Then
+                    rebinding = True
+                    g.DataSource = Nothing
+                    g.DataSource = View
+                    rebinding = False
+                    shown = g.Columns.Cast(Of System.Windows.Forms.DataGridViewColumn)().Where(Function(gc) Cols.Contains(gc.DataPropertyName)).ToList()
+                End If
                 For Each gc In shown.OrderBy(Function(x) If(Cols(x.DataPropertyName).Visible, 0, 1))
                     Dim c As Col = Cols(gc.DataPropertyName)
                     gc.Visible = c.Visible AndAlso Not c.Name.StartsWith("_")
