@@ -12,6 +12,8 @@ Public Class Dialogs
     ''' <summary>What a test does on a dialog itself (sets its controls, clicks them): the answer "!" takes the next step.</summary>
     Public Shared ReadOnly Steps As New Queue(Of Action)
     Private Shared installed As Boolean
+    ''' <summary>The dialogs whose step is running: a dialog that the step opens is answered meanwhile.</summary>
+    Private Shared ReadOnly busy As New HashSet(Of Form)
 
     Public Shared Sub Reset(ByVal ParamArray answersToGive() As String)
         ' Mono's file dialog keeps the names given before and offers them as the name is typed:
@@ -29,14 +31,25 @@ Public Class Dialogs
         Next
     End Sub
 
+    ''' <summary>Queues a step that the test takes on the next dialog (the answer "!").</summary>
+    Public Shared Sub Act(ByVal [step] As Action)
+        Answers.Enqueue("!")
+        Steps.Enqueue([step])
+    End Sub
+
     Private Shared Sub OnIdle(ByVal sender As Object, ByVal e As EventArgs)
         For Each f As Form In Application.OpenForms.Cast(Of Form)().ToList()
-            If Not f.Modal OrElse Not f.Visible Then Continue For
+            If Not f.Modal OrElse Not f.Visible OrElse busy.Contains(f) Then Continue For
             Dim msg As FieldInfo = f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
             Seen.Add(f.Text & "|" & If(msg Is Nothing, "", CStr(msg.GetValue(f))))
             Dim answer As String = If(Answers.Count > 0, Answers.Dequeue(), "")
             If answer = "!" Then
-                Steps.Dequeue()()
+                busy.Add(f)
+                Try
+                    Steps.Dequeue()()
+                Finally
+                    busy.Remove(f)
+                End Try
                 Continue For
             End If
             If answer.StartsWith("=") Then

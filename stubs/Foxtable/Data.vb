@@ -6,29 +6,49 @@ Imports System.IO
 Namespace Foxtable
 
     Partial Public Class DataModel
-        ''' <summary>Builds the host's own tables from Tables.ini: [name], Columns=A,B:Double,…, Rows=n, Data=file, Part=NNN_part.</summary>
+        ''' <summary>Tables.ini of the open project.</summary>
+        Friend Shared TablesIni As IniFile
+
+        ''' <summary>Builds the host's own tables from Tables.ini: [name], Columns=A,B:Double,…, Rows=n, Data=file, Part=NNN_part,
+        ''' Window=form; then the tables of the forms' grids (Forms/*.txt, kind Table), which exist from the open too.</summary>
         Friend Shared Sub LoadProjectTables()
-            Dim ini As New IniFile(Path.Combine(FileSystem.Map(ProjectPath), "Tables.ini"))
-            For Each name As String In ini.Sections
-                Dim dt As New DataTable(name, ini.Value(name, "Part"))
-                For Each c As String In ini.List(name, "Columns")
-                    Dim p() As String = c.Split(":"c)
-                    dt.DataCols.Add(p(0), If(p.Length > 1, Type.GetType("System." & p(1)), GetType(String)))
-                Next
-                Dim n As Integer = Val(ini.Value(name, "Rows"))
-                For i As Integer = 1 To n
-                    dt.Base.Rows.Add(dt.Base.NewRow())
-                Next
-                LoadRows(dt, ini.Value(name, "Data"))
-                dt.Base.AcceptChanges()
-                Dim src() As String = ini.Value(name, "Source").Split(":"c)
-                If src.Length = 2 Then
-                    dt.SourceName = src(0)
-                    dt.SourceTable = src(1)
-                    dt.LoadFilter = ini.Value(name, "LoadFilter")
-                End If
+            TablesIni = New IniFile(Path.Combine(FileSystem.Map(ProjectPath), "Tables.ini"))
+            For Each name As String In TablesIni.Sections
+                Dim dt As New DataTable(name, TablesIni.Value(name, "Part"))
+                dt.Window = TablesIni.Value(name, "Window")
+                Lay(dt)
                 DataTables.Add(dt)
             Next
+            Dim forms As String = Path.Combine(FileSystem.Map(ProjectPath), "Forms")
+            If Not Directory.Exists(forms) Then Return
+            For Each def As String In Directory.GetFiles(forms, "*.txt")
+                For Each p() As String In File.ReadAllLines(def).Select(Function(l) l.Split(ControlChars.Tab))
+                    Dim name As String = Path.GetFileNameWithoutExtension(def) & "_" & p(0).Trim()
+                    If p.Length > 1 AndAlso p(1).Trim() = "Table" AndAlso Not p(0).StartsWith("#") AndAlso Not DataTables.Contains(name) Then DataTables.Add(New DataTable(name))
+                Next
+            Next
+        End Sub
+
+        ''' <summary>Lays a table as Tables.ini defines it (its columns, blank rows and kept rows, the outer table it is
+        ''' kept in), replacing what it holds; a table kept in an outer table loads its rows once the sources are connected.</summary>
+        Friend Shared Sub Lay(ByVal dt As DataTable)
+            Dim name As String = dt.Name
+            Dim laid As New DataTable(name)
+            For Each c As String In TablesIni.List(name, "Columns")
+                Dim p() As String = c.Split(":"c)
+                laid.DataCols.Add(p(0), If(p.Length > 1, Type.GetType("System." & p(1)), GetType(String)))
+            Next
+            Dim n As Integer = Val(TablesIni.Value(name, "Rows"))
+            For i As Integer = 1 To n
+                laid.Base.Rows.Add(laid.Base.NewRow())
+            Next
+            LoadRows(laid, TablesIni.Value(name, "Data"))
+            dt.Fill(laid.Base)
+            Dim src() As String = TablesIni.Value(name, "Source").Split(":"c)
+            dt.SourceName = If(src.Length = 2, src(0), "")
+            dt.SourceTable = If(src.Length = 2, src(1), "")
+            dt.LoadFilter = TablesIni.Value(name, "LoadFilter")
+            If src.Length = 2 AndAlso Connections.Contains(src(0)) Then dt.Load()
         End Sub
 
         ''' <summary>Loads the tables kept in an outer data source, once the sources are connected.</summary>
@@ -54,6 +74,8 @@ Namespace Foxtable
         ''' <summary>The rows a page loads: a number, or "" (or 0) to load them all.</summary>
         Public Property LoadTop As Object = 0
         Public Property LoadOrder As String = ""
+        ''' <summary>The form kept in the table's window: it shows when the table becomes the main table.</summary>
+        Public Property Window As String = ""
 
         ''' <summary>The grid styles: only the colours the code sets are held.</summary>
         Public ReadOnly Property SysStyles As New StyleCollection

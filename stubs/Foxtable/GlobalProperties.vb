@@ -16,7 +16,8 @@ Namespace Foxtable
         Public Property Connections As New ConnectionsCollection
         Public Property RibbonTabs As New RibbonMenu.ItemCollection
         Public Property ContextMenus As New RibbonMenu.ItemCollection
-        ''' <summary>The table shown in the main window; setting it makes it the current table too.</summary>
+        ''' <summary>The table shown in the main window; setting it makes it the current table too, and shows the
+        ''' form kept in its window.</summary>
         Public Property MainTable As Table
             Get
                 Return _mainTable
@@ -24,6 +25,7 @@ Namespace Foxtable
             Set(ByVal value As Table)
                 _mainTable = value
                 CurrentTable = value
+                If value IsNot Nothing AndAlso value.DataTable.Window <> "" Then Forms(value.DataTable.Window).Open()
                 If Host.MainWindow IsNot Nothing Then Host.MainWindow.ShowTable(value)
             End Set
         End Property

@@ -50,6 +50,11 @@ Namespace Foxtable
             DataModel.LoadOuterTables()
             Raise("ProjectEvents", "Initialize")
             IsOpen = True
+            ' The tables' windows are made with the project, each with the form kept in it; the first table is the main one.
+            For Each t As DataTable In DataTables.Where(Function(x) x.Window <> "").ToList()
+                GlobalProperties.Forms(t.Window).Open()
+            Next
+            If DataModel.TablesIni.Sections.Any() Then GlobalProperties.MainTable = GlobalProperties.Tables(DataModel.TablesIni.Sections.First())
             For Each name As String In Settings.List("Project", "AutoOpen")
                 GlobalProperties.Forms(name).Open()
             Next

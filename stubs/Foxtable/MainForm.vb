@@ -1,5 +1,5 @@
 ' Stand-in of the host: its main window: the ribbon as a plain menu bar, the main table in a
-' grid and a status line. Closing it raises BeforeCloseProject, which may cancel; its idle ticks
+' grid (or the form kept in its window), a bar of the project's own tables to pick from and a status line. Closing it raises BeforeCloseProject, which may cancel; its idle ticks
 ' raise SystemIdle.
 Imports System.Windows.Forms
 
@@ -10,6 +10,7 @@ Namespace Foxtable
         Private grid As New DataGridView With {.Dock = DockStyle.Fill, .AllowUserToAddRows = False}
         Private ReadOnly status As New StatusStrip
         Private ReadOnly statusText As New ToolStripStatusLabel
+        Private ReadOnly tableBar As New ToolStrip With {.Dock = DockStyle.Bottom, .GripStyle = ToolStripGripStyle.Hidden}
 
         Public Sub New()
             Text = IO.Path.GetFileName(FileSystem.Map(ProjectPath).TrimEnd(IO.Path.DirectorySeparatorChar))
@@ -21,8 +22,15 @@ Namespace Foxtable
                 menu.Items.Add(MenuItem(t))
             Next
             status.Items.Add(statusText)
+            ' The project's own tables (not the forms' grids): a click makes one the main table.
+            For Each n As String In DataModel.TablesIni.Sections.Where(Function(x) Not System.Text.RegularExpressions.Regex.IsMatch(x, "_Table\d+$"))
+                Dim b As New ToolStripButton(n) With {.Name = n}
+                AddHandler b.Click, Sub(s, e) MainTable = Tables(b.Name)
+                tableBar.Items.Add(b)
+            Next
             Controls.Add(grid)
             Controls.Add(menu)
+            Controls.Add(tableBar)
             Controls.Add(status)
             MainMenuStrip = menu
             AddHandler Application.Idle, AddressOf OnIdle
@@ -56,9 +64,26 @@ Namespace Foxtable
             Return m
         End Function
 
-        ''' <summary>Shows a table in a new grid, so that only its events are raised from there.</summary>
+        ''' <summary>Shows a table in a new grid, so that only its events are raised from there; a table with a
+        ''' form kept in its window shows that form instead, in the window's place.</summary>
         Public Sub ShowTable(ByVal t As Table)
             If t Is Nothing Then Return
+            For Each b As ToolStripButton In tableBar.Items
+                b.Checked = b.Name = t.Name
+            Next
+            For Each f As Form In DataTables.Where(Function(x) x.Window <> "" AndAlso Forms(x.Window).Opened).Select(Function(x) Forms(x.Window).BaseForm)
+                If f.TopLevel Then
+                    f.Owner = Nothing
+                    f.TopLevel = False
+                    f.FormBorderStyle = FormBorderStyle.None
+                    f.Dock = DockStyle.Fill
+                    Controls.Add(f)
+                End If
+                f.Visible = f.Name = t.DataTable.Window
+                If f.Visible Then f.BringToFront()
+            Next
+            grid.Visible = t.DataTable.Window = ""
+            If Not grid.Visible Then Return
             Dim g As New DataGridView With {.Dock = DockStyle.Fill, .AllowUserToAddRows = False}
             Controls.Remove(grid)
             grid.Dispose()
@@ -76,7 +101,7 @@ Namespace Foxtable
         ''' <summary>The project's forms opened with the project stay above the main window.</summary>
         Protected Overrides Sub OnShown(ByVal e As EventArgs)
             MyBase.OnShown(e)
-            For Each f As WinForm.Form In Forms.OpenForms()
+            For Each f As WinForm.Form In Forms.OpenForms().Where(Function(x) x.BaseForm.TopLevel)
                 f.BaseForm.Owner = Me
                 f.BaseForm.BringToFront()
             Next

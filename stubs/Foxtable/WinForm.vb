@@ -58,14 +58,19 @@ Namespace Foxtable.WinForm
             Return done
         End Function
 
-        ''' <summary>Opens the form (modeless); the position arguments are the code's and change nothing here.</summary>
+        ''' <summary>Opens the form, its own tables laid afresh (a form open already is shown); the position arguments
+        ''' are the code's and change nothing here.</summary>
         Public Sub Open(Optional ByVal x As Integer = -1, Optional ByVal y As Integer = -1)
             GlobalProperties.Forms.OpenLog.Add(Name)
             If Opened Then
+                If Not BaseForm.Visible Then BaseForm.Show()
                 BaseForm.Activate()
                 Return
             End If
             If Not built Then MakeControls()
+            For Each g As TableGrid In _controls.OfType(Of TableGrid)()
+                If g.Grid.Name = Name & "_" & g.Name Then DataModel.Lay(g.Grid.DataTable)
+            Next
             Build()
             Raise(formHandlers, "BeforeLoad", New FormEventArgs(Me))
             If Modal Then
@@ -100,17 +105,18 @@ Namespace Foxtable.WinForm
                     formHandlers.AddRange(handlers.Select(Function(h) h.Trim()))
                     Continue For
                 End If
-                Dim c As Control = Control.Create(p(1).Trim(), p(0).Trim(), Me)
+                Dim bound As String = If(p.Length > 4, p(4).Trim(), "")
+                Dim c As Control = If(p(1).Trim() = "Table" AndAlso bound <> "", New TableGrid(p(0).Trim(), Me, bound), Control.Create(p(1).Trim(), p(0).Trim(), Me))
                 c.Handlers.AddRange(handlers.Select(Function(h) h.Trim()))
                 If p.Length > 3 AndAlso p(3).Trim() <> "" Then c.BaseControl.Text = p(3).Trim()
-                If p.Length > 4 AndAlso p(4).Trim() <> "" Then CType(c, TextBox).Bind(p(4).Trim())
+                If bound <> "" AndAlso TypeOf c Is TextBox Then CType(c, TextBox).Bind(bound)
                 _controls.Add(c)
             Next
         End Sub
 
         ''' <summary>Makes the window and puts the controls on it; a closed window's controls are made anew at the next open.</summary>
         Private Sub Build()
-            Dim f As New SWF.Form With {.Text = _text, .Width = 760, .Height = 560, .StartPosition = SWF.FormStartPosition.CenterScreen}
+            Dim f As New SWF.Form With {.Name = Name, .Text = _text, .Width = 760, .Height = 560, .StartPosition = SWF.FormStartPosition.CenterScreen}
             Dim panel As New SWF.FlowLayoutPanel With {.Dock = SWF.DockStyle.Fill, .AutoScroll = True}
             f.Controls.Add(panel)
             For Each c As Control In _controls
@@ -720,16 +726,21 @@ Namespace Foxtable.WinForm
     ''' <summary>A grid (kind "Table"): shows the data table "form_name" and raises that table's grid events into its part.</summary>
     Partial Public Class TableGrid
         Inherits Control
+        Private ReadOnly tableName As String
         Public Sub New(ByVal name As String, ByVal form As Form)
+            Me.New(name, form, form.Name & "_" & name)
+        End Sub
+        ''' <summary>A grid showing a table: its own (Tables("form_name")), or one of the host's named on its line.</summary>
+        Public Sub New(ByVal name As String, ByVal form As Form, ByVal shows As String)
             MyBase.New(name, form, New SWF.DataGridView With {.Width = 700, .Height = 260, .AutoGenerateColumns = True, .AllowUserToAddRows = False})
-            Dim tableName As String = form.Name & "_" & name
+            tableName = shows
             If Not DataTables.Contains(tableName) Then DataTables.Add(New DataTable(tableName))
             Grid.Bind(CType(BaseControl, SWF.DataGridView))
         End Sub
-        ''' <summary>The grid's own table (Tables("form_name")).</summary>
+        ''' <summary>The table the grid shows.</summary>
         Public ReadOnly Property Grid As Foxtable.Table
             Get
-                Return Tables(Form.Name & "_" & Name)
+                Return Tables(tableName)
             End Get
         End Property
         Public ReadOnly Property Table As Foxtable.Table
