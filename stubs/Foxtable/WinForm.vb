@@ -390,11 +390,21 @@ Namespace Foxtable.WinForm
         End Sub
     End Class
 
-    ''' <summary>A drop-down list; ComboList holds its items, "a|b|c".</summary>
+    ''' <summary>A drop-down list; ComboList holds its items, "a|b|c". A pick from the list raises
+    ''' ValueChanged as typing does, also where Mono raises no TextChanged for it (the box's own text
+    ''' already held the item, as after the box was cleared).</summary>
     Public Class ComboBox
         Inherits TextBox
+        ''' <summary>The text that ValueChanged was last raised for.</summary>
+        Private raisedText As String = ""
         Public Sub New(ByVal name As String, ByVal form As Form)
             MyBase.New(name, form, New SWF.ComboBox With {.Width = 160})
+            AddHandler Box.TextChanged, Sub(s, e) raisedText = Box.Text
+            AddHandler Box.SelectedIndexChanged, Sub(s, e)
+                                                     If Box.Text = raisedText Then Return
+                                                     raisedText = Box.Text
+                                                     Raise("ValueChanged", New ControlEventArgs(form, Me))
+                                                 End Sub
         End Sub
         Protected ReadOnly Property Box As SWF.ComboBox
             Get
@@ -505,7 +515,8 @@ Namespace Foxtable.WinForm
         End Property
     End Class
 
-    ''' <summary>A date box: its Value is a Date, Nothing while empty.</summary>
+    ''' <summary>A date box: its Value is a Date, Nothing while empty. As the host's, it holds an empty
+    ''' value: the Delete key empties it, and so does the empty date (a Date that is Nothing).</summary>
     Public Class DateTimePicker
         Inherits Control
         Private empty As Boolean = True
@@ -515,6 +526,7 @@ Namespace Foxtable.WinForm
                                                                                empty = False
                                                                                Raise("ValueChanged", New ControlEventArgs(form, Me))
                                                                            End Sub
+            AddHandler BaseControl.KeyDown, Sub(s, e) If e.KeyCode = SWF.Keys.Delete OrElse e.KeyCode = SWF.Keys.Back Then Value = Nothing
         End Sub
         Public Overrides Property Value As Object
             Get
@@ -522,7 +534,7 @@ Namespace Foxtable.WinForm
                 Return CType(BaseControl, SWF.DateTimePicker).Value.Date
             End Get
             Set(ByVal v As Object)
-                If v Is Nothing OrElse (TypeOf v Is String AndAlso CStr(v) = "") Then
+                If v Is Nothing OrElse (TypeOf v Is String AndAlso CStr(v) = "") OrElse (TypeOf v Is Date AndAlso CDate(v) = Nothing) Then
                     empty = True
                     Raise("ValueChanged", New ControlEventArgs(Form, Me))
                 Else
