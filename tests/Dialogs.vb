@@ -7,7 +7,7 @@ Public Class Dialogs
     ''' <summary>Answers to give: a button's text ("Yes", "No", "OK", "确定" …), or "=text" to type into the
     ''' dialog's text box (a file dialog's file name) and press its OK button.</summary>
     Public Shared ReadOnly Answers As New Queue(Of String)
-    ''' <summary>The texts of the dialogs answered ("caption|message").</summary>
+    ''' <summary>The texts of the dialogs answered ("caption|message"), but for the project's own forms.</summary>
     Public Shared ReadOnly Seen As New List(Of String)
     ''' <summary>What a test does on a dialog itself (sets its controls, clicks them): the answer "!" takes the next step.</summary>
     Public Shared ReadOnly Steps As New Queue(Of Action)
@@ -41,7 +41,12 @@ Public Class Dialogs
         For Each f As Form In Application.OpenForms.Cast(Of Form)().ToList()
             If Not f.Modal OrElse Not f.Visible OrElse busy.Contains(f) Then Continue For
             Dim msg As FieldInfo = f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
-            Seen.Add(f.Text & "|" & If(msg Is Nothing, "", CStr(msg.GetValue(f))))
+            If f.Name = "" Then Seen.Add(f.Text & "|" & If(msg Is Nothing, "", CStr(msg.GetValue(f))))
+            ' A form of the project that no answer is left for is closed, as its user would close it.
+            If Answers.Count = 0 AndAlso f.Name <> "" Then
+                f.Close()
+                Continue For
+            End If
             Dim answer As String = If(Answers.Count > 0, Answers.Dequeue(), "")
             If answer = "!" Then
                 busy.Add(f)

@@ -88,18 +88,28 @@ Public Class MaintenanceFormsTests
         Click("刊例价格", "Button_4ac68629")
         Assert.Equal("信息提示|请先进入数据录入状态! ", Dialogs.Seen(0))
         Assert.Equal("2000.0,2800.0,4000.0,5000.0", TestProject.Scalar("select 黑白 || ',' || 套红 || ',' || 彩色 || ',' || 豪华 from 采集_刊例价格 where 规格='整版' and 尺寸='4×6'"))
+        ' The list, the medium's editor, its paper types and a paper type's editor, each modal in the one before.
+        Dialogs.Reset()
+        Dialogs.Act(Sub()
+                        Click("候选值", "Button3")
+                        GlobalProperties.Forms("候选值").Close()
+                    End Sub)
+        Dialogs.Act(Sub()
+                        Click("媒体名称", "Button_ac57bf7a")
+                        C("媒体名称", "ComboBox2").Value = "对开"
+                        Click("媒体名称", "Button_e9f75a1d")
+                    End Sub)
+        Dialogs.Act(Sub()
+                        Click("候选值2", "Button_55d6761a")
+                        GlobalProperties.Forms("候选值2").Close()
+                    End Sub)
+        Dialogs.Act(Sub()
+                        C("媒体报型", "ComboBox1").Value = "对开"
+                        C("媒体报型", "NumericComboBox1").Value = 52
+                        C("媒体报型", "NumericComboBox2").Value = 36
+                        Click("媒体报型", "Button_ab0308a8")
+                    End Sub)
         Press("Sjlr/Mtzl/Mtmc")
-        Click("候选值", "Button3")
-        Click("媒体名称", "Button_ac57bf7a")
-        Click("候选值2", "Button_55d6761a")
-        C("媒体报型", "ComboBox1").Value = "对开"
-        C("媒体报型", "NumericComboBox1").Value = 52
-        C("媒体报型", "NumericComboBox2").Value = 36
-        Click("媒体报型", "Button_ab0308a8")
-        GlobalProperties.Forms("候选值2").Close()
-        C("媒体名称", "ComboBox2").Value = "对开"
-        Click("媒体名称", "Button_e9f75a1d")
-        GlobalProperties.Forms("候选值").Close()
         Assert.Equal("52×36", TestProject.Scalar("select 尺寸 from 采集_报型 where 区域='广州' and 媒体名称='羊城晚报' and 报型='对开'"))
         Assert.Equal(1872.0, TestProject.Scalar("select 整版面积 from 采集_媒体列表 where 报型='对开'"))
     End Sub
@@ -109,23 +119,28 @@ Public Class MaintenanceFormsTests
         TestProject.Open()
         SeedBrands()
         LoginTests.LogIn()
+        Dim synced As Object = Nothing
+        Dialogs.Reset("!", "OK", "=乙品牌", "OK", "确定", "OK")
+        Dialogs.Steps.Enqueue(
+            Sub()
+                Click("候选值", "Button7")
+                C("品牌日期", "DateTimePicker1").Value = Nothing
+                C("品牌日期", "DateTimePicker2").Value = Nothing
+                Click("品牌日期", "Button_893698bc")
+                C("品牌日期", "DateTimePicker1").Value = #1/1/2010#
+                C("品牌日期", "DateTimePicker2").Value = #12/31/2010#
+                Click("品牌日期", "Button_893698bc")
+                Dim brands As Table = Tb("候选值_Table1")
+                brands.Position = brands.FindRow("品牌='甲品牌'")
+                C("候选值", "CheckBox1").Checked = True
+                Click("候选值", "Button3")
+                synced = TestProject.Scalar("select 品牌 from ys_广告数据")
+                C("候选值", "TextBox1").Value = "丙品牌"
+                Click("候选值", "Button_0c3a8e69")
+                GlobalProperties.Forms("候选值").Close()
+            End Sub)
         Press("Sjlr/Khzl/Khzl")
-        Click("候选值", "Button7")
-        C("品牌日期", "DateTimePicker1").Value = Nothing
-        C("品牌日期", "DateTimePicker2").Value = Nothing
-        Dialogs.Reset("OK", "=乙品牌", "OK", "确定", "OK")
-        Click("品牌日期", "Button_893698bc")
-        C("品牌日期", "DateTimePicker1").Value = #1/1/2010#
-        C("品牌日期", "DateTimePicker2").Value = #12/31/2010#
-        Click("品牌日期", "Button_893698bc")
-        Dim brands As Table = Tb("候选值_Table1")
-        brands.Position = brands.FindRow("品牌='甲品牌'")
-        C("候选值", "CheckBox1").Checked = True
-        Click("候选值", "Button3")
-        Assert.Equal("乙品牌", TestProject.Scalar("select 品牌 from ys_广告数据"))
-        C("候选值", "TextBox1").Value = "丙品牌"
-        Click("候选值", "Button_0c3a8e69")
-        GlobalProperties.Forms("候选值").Close()
+        Assert.Equal("乙品牌", synced)
         Assert.Equal("乙品牌,乙品牌,丙品牌", TestProject.Scalar("select group_concat(品牌) from ys_客户资料"))
         Press("Sjlr/Ppgl/Hygl")
         Click("品牌管理", "Button_942a926d")
@@ -145,22 +160,26 @@ Public Class MaintenanceFormsTests
         TestProject.Sql("insert into ys_广告数据 (日期, 品牌) values (@p0, '丁品牌'), (@p0, '戊品牌')", #3/3/2010#)
         Reopen(folder)
         LoginTests.LogIn()
+        Dialogs.Reset()
+        Dialogs.Act(Sub()
+                        C("候选值", "TextBox1").Value = "丁品牌"
+                        Click("候选值", "Button_0c3a8e69")
+                        GlobalProperties.Forms("候选值").Close()
+                    End Sub)
+        Dialogs.Act(Sub()
+                        C("品牌", "ComboBox1").Value = "房地产"
+                        C("品牌", "ComboBox2").Value = "住宅"
+                        C("品牌", "TextBox3").Value = "丁有限公司"
+                        Click("品牌", "Button_070ff2e2")
+                        Click("品牌", "Button_5d103fcc")
+                    End Sub)
+        Dialogs.Act(Sub()
+                        Click("候选值2", "Button_55d6761a")
+                        GlobalProperties.Forms("候选值2").Close()
+                    End Sub)
+        Dialogs.Act(Sub() Click("部门关联", "Button_7ad5ac77"))
+        Dialogs.Answers.Enqueue("OK")
         Press("Sjlr/Khzl/Khzl")
-        C("候选值", "TextBox1").Value = "丁品牌"
-        Dialogs.Reset("!", "OK")
-        Dialogs.Steps.Enqueue(
-            Sub()
-                C("品牌", "ComboBox1").Value = "房地产"
-                C("品牌", "ComboBox2").Value = "住宅"
-                C("品牌", "TextBox3").Value = "丁有限公司"
-                Click("品牌", "Button_070ff2e2")
-                Click("候选值2", "Button_55d6761a")
-                Click("部门关联", "Button_7ad5ac77")
-                GlobalProperties.Forms("候选值2").Close()
-                Click("品牌", "Button_5d103fcc")
-            End Sub)
-        Click("候选值", "Button_0c3a8e69")
-        GlobalProperties.Forms("候选值").Close()
         Assert.Equal("地产部", TestProject.Scalar("select 一级部门 from ys_品牌部门 where 品牌='丁品牌' and 一级行业='房地产' and 二级行业='住宅'"))
         Press("Sjlr/Ppgl/Hygl")
         C("品牌管理", "TreeView1").ClickNode("房地产")
@@ -175,17 +194,26 @@ Public Class MaintenanceFormsTests
         Assert.Equal("信息提示|没有找到该客户资料! ", Dialogs.Seen.Last())
         C("查询窗口", "TreeView1").DoubleClickNode("丁品牌")
         Assert.Equal({"丁有限公司", "王经理"}, {C("客户资料", "TextBox7").Value, C("客户资料", "TextBox10").Value})
+        Dialogs.Reset()
+        Dialogs.Act(Sub()
+                        Click("候选值", "Button_0c3a8e69")
+                        GlobalProperties.Forms("候选值").Close()
+                    End Sub)
+        Dialogs.Act(Sub()
+                        C("部门人员", "ComboBox1").Value = "广州"
+                        C("部门人员", "TextBox1").Value = "汽车部"
+                        Click("部门人员", "Button_d5bae97a")
+                        Click("部门人员", "Button_34e1956e")
+                    End Sub)
+        Dialogs.Act(Sub()
+                        Click("候选值2", "Button_55d6761a")
+                        GlobalProperties.Forms("候选值2").Close()
+                    End Sub)
+        Dialogs.Act(Sub()
+                        C("单值", "TextBox1").Value = "张三"
+                        Click("单值", "Button_d15d6192")
+                    End Sub)
         Press("Sjlr/Khzl/Khzl/Bmry")
-        Click("候选值", "Button_0c3a8e69")
-        C("部门人员", "ComboBox1").Value = "广州"
-        C("部门人员", "TextBox1").Value = "汽车部"
-        Click("部门人员", "Button_d5bae97a")
-        Click("候选值2", "Button_55d6761a")
-        C("单值", "TextBox1").Value = "张三"
-        Click("单值", "Button_d15d6192")
-        GlobalProperties.Forms("候选值2").Close()
-        Click("部门人员", "Button_34e1956e")
-        GlobalProperties.Forms("候选值").Close()
         Assert.Equal("广州", TestProject.Scalar("select 来源地 from 采集_部门 where 一级部门='汽车部'"))
         Assert.Equal("张三", TestProject.Scalar("select 人员 from 采集_部门人员 where 来源地='广州' and 一级部门='汽车部'"))
     End Sub
@@ -193,7 +221,6 @@ Public Class MaintenanceFormsTests
     <Fact>
     Public Sub PictureSettingsAreSavedAndReadBackByTheQueryWindowsPictureColumn()
         Dim folder As String = TestProject.Open()
-        GlobalProperties.Forms("查询窗口").Open()
         Dim col As DataCol = GlobalProperties.DataTables("查询窗口_Table1").DataCols("原稿图片")
         Assert.Equal(ExtendTypeEnum.无, col.ExtendType)
         Press("Print/Setup/Picture")
@@ -203,7 +230,6 @@ Public Class MaintenanceFormsTests
         C("图片设置", "TextBox3").Value = "secret"
         Click("图片设置", "Button_34d311fc")
         Reopen(folder)
-        GlobalProperties.Forms("查询窗口").Open()
         col = GlobalProperties.DataTables("查询窗口_Table1").DataCols("原稿图片")
         Assert.Equal(ExtendTypeEnum.Img, col.ExtendType)
         Assert.True(col.Remote)

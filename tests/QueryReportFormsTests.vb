@@ -25,8 +25,10 @@ Public Class QueryReportFormsTests
         Return folder
     End Function
 
-    Private Shared Function Open(ByVal form As String) As WinForm.Form
-        Forms(form).Open() : Return Forms(form)
+    ''' <summary>A form that the ribbon item pressed before shows, kept in its table's window.</summary>
+    Private Shared Function Shown(ByVal form As String) As WinForm.Form
+        Assert.True(Forms(form).BaseForm.Visible)
+        Return Forms(form)
     End Function
 
     ''' <summary>Clicks a button as a mouse does, giving it the focus.</summary>
@@ -56,7 +58,7 @@ Public Class QueryReportFormsTests
     ''' <summary>Adds a statistic under 输出's tree node fz or jc, with its items "table;A;B;C".</summary>
     Private Shared Function NewStatistic(ByVal node As String, ByVal ParamArray items() As String) As WinForm.Form
         Press("Cxtj/Tj/Tjfx")
-        Dim tv As WinForm.TreeView = Open("输出").Controls("TreeView1")
+        Dim tv As WinForm.TreeView = Shown("输出").Controls("TreeView1")
         tv.SelectedNode = tv.Nodes(node)
         Press(Forms("输出"), "Button_5c454b4f")
         For Each i In items
@@ -76,7 +78,7 @@ Public Class QueryReportFormsTests
                         "广州", "羊城晚报", #3/2/2010#, #2/1/2011#, "广州日报")
         TestProject.Sql("insert into ys_叠版数据 (区域, 媒体名称, 日期, 版面叠次, 叠次名称, 报型) values (@p0, @p1, @p2, 'A', 'B', 'C')", "广州", "羊城晚报", #3/2/2010#)
         Press("Cxtj/Cx/Dbcx")
-        Dim q = Open("查询窗口")
+        Dim q = Shown("查询窗口")
         Refused("警告|请先设置查询条件! ", Sub() Press(q, "Button_afe9a846"))
         Sets(q, "DateTimePicker3", #1/1/2010#, "DateTimePicker4", #12/31/2010#, "CheckedComboBox5", "广州", "CheckedComboBox6", "羊城晚报")
         Press(q, "Button_afe9a846")
@@ -99,7 +101,7 @@ Public Class QueryReportFormsTests
     Public Sub TheDetailQueryListsTheAdsOfItsConditionAndRefusesAnUnknownColumn()
         Start()
         Press("Cxtj/Cx/Ggcx")
-        Dim q = Open("查询窗口")
+        Dim q = Shown("查询窗口")
         q.Controls("TextBox3").Value = "未知列='A'"
         Refused("信息提示|查询条件有误, 请重新设置! ", Sub() Press(q, "Button_e08b4b3a"))
         Assert.Equal(0, Tables("查询窗口_Table1").Rows.Count)
@@ -114,7 +116,7 @@ Public Class QueryReportFormsTests
     Public Sub AColumnViewIsSavedByNameAndApplied()
         Dim folder = Start()
         Press("Cxtj/Cx/Ggcx")
-        Open("查询窗口").Controls("Button_2860c723").PerformClick()
+        Shown("查询窗口").Controls("Button_2860c723").PerformClick()
         Dim m = Forms("交流管理窗口")
         Press(m, "Button_0d2c3233")
         Dim v = Forms("视图")
@@ -202,7 +204,7 @@ Public Class QueryReportFormsTests
         TestProject.Sql("insert into ys_广告数据 (区域, 媒体名称, 日期, 一级行业, 品牌, 推算费用, 面积) values (@p0, @p1, @p2, @p3, 'A', 70, 1)", "广州", "广州日报", #5/1/2010#, "房地产")
         TestProject.Sql("update ys_广告数据 set 广告类型='普通'")
         Press("Cxtj/Tj/Tjfx")
-        Dim o = Open("输出")
+        Dim o = Shown("输出")
         Dim kh As WinForm.TreeNode = o.Controls("TreeView1").Nodes("kh")
         Click(kh.Nodes("kh0"), 2)
         Dim f = Forms("统计设置")
@@ -227,7 +229,7 @@ Public Class QueryReportFormsTests
         TestProject.Sql("insert into 采集_行业列表 (一级行业) values (@p0)", "房地产")
         TestProject.Sql("insert into ys_客户资料 (客户类型, 品牌, 一级行业, 广告主) values (@p0, 'A', @p1, 'a')", "非代理", "房地产")
         Press("Sjlr/Ppgl/Hygl")
-        Dim b = Open("品牌管理")
+        Dim b = Shown("品牌管理")
         Click(b.Controls("TreeView1").Nodes("房地产"), 1)
         Tables("品牌管理_Table1").Position = 0
         Press(b, "Button_d8d4e454")
@@ -252,9 +254,14 @@ Public Class QueryReportFormsTests
         o.Controls("CheckBox5").Checked = True
         o.Controls("ComboBox2").Value = "下边"
         Assert.Equal(CompassEnum.South, ch.LegendCompass)
+        Dim title As String = ""
+        Dialogs.Act(Sub()
+                        title = Forms("图系").Text
+                        Forms("图系").Controls("TextBox_db3e6059").Value = "推算额(元)"
+                        Forms("图系").Close()
+                    End Sub)
         Invoke(ch.BaseControl, "OnMouseDown", New MouseEventArgs(MouseButtons.Left, 1, 20, 100, 0))
-        Assert.Equal("图系【(1)推算额】设置窗口", Forms("图系").Text)
-        Forms("图系").Controls("TextBox_db3e6059").Value = "推算额(元)"
+        Assert.Equal("图系【(1)推算额】设置窗口", title)
         Dim file = Path.Combine(folder, "图表.wmf")
         Dialogs.Reset("=" & file)
         Press(o, "Button_6e0a2cfb")

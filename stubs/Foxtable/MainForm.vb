@@ -72,13 +72,7 @@ Namespace Foxtable
                 b.Checked = b.Name = t.Name
             Next
             For Each f As Form In DataTables.Where(Function(x) x.Window <> "" AndAlso Forms(x.Window).Opened).Select(Function(x) Forms(x.Window).BaseForm)
-                If f.TopLevel Then
-                    f.Owner = Nothing
-                    f.TopLevel = False
-                    f.FormBorderStyle = FormBorderStyle.None
-                    f.Dock = DockStyle.Fill
-                    Controls.Add(f)
-                End If
+                If f.Parent Is Nothing Then Controls.Add(f)
                 f.Visible = f.Name = t.DataTable.Window
                 If f.Visible Then f.BringToFront()
             Next
@@ -98,9 +92,11 @@ Namespace Foxtable
             statusText.Text = RibbonMenu.StatusBar.DefaultMessage & "  " & RibbonMenu.StatusBar.Message3
         End Sub
 
-        ''' <summary>The project's forms opened with the project stay above the main window.</summary>
+        ''' <summary>The project's forms opened with the project stay above the main window; the form shown in
+        ''' the main table's window has the focus (its controls are not left, so not validated, by the window's own).</summary>
         Protected Overrides Sub OnShown(ByVal e As EventArgs)
             MyBase.OnShown(e)
+            ActiveControl = Controls.OfType(Of Form)().FirstOrDefault(Function(f) f.Visible)
             For Each f As WinForm.Form In Forms.OpenForms().Where(Function(x) x.BaseForm.TopLevel)
                 f.BaseForm.Owner = Me
                 f.BaseForm.BringToFront()
