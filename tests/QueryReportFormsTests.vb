@@ -178,6 +178,21 @@ Public Class QueryReportFormsTests
     End Sub
 
     <Fact>
+    Public Sub AGroupStatisticReopenedFromItsItemGivesTheSameColumns()
+        Start()
+        Dim f = NewStatistic("fz", "分组统计_Table1;媒体名称;媒体;", "分组统计_Table2;推算费用;推算额;合计")
+        Press(f, "Button1")
+        Dim columns = Function() String.Join(",", Tables("输出_Table1").DataTable.DataCols.Select(Function(c) c.Name))
+        Dim first As String = columns()
+        f.Controls("TextBox3").Value = "媒体推算额"
+        Refused("信息提示|当前设置保存成功! ", Sub() Press(f, "Button4"))
+        f.Close()
+        Click(Forms("输出").Controls("TreeView1").Nodes("fz").Nodes(0), 2)
+        Press(f, "Button1")
+        Assert.Equal(first, columns())
+    End Sub
+
+    <Fact>
     Public Sub ACustomReportScriptFillsTheOutputTable()
         Start()
         Press("Cxtj/Tj/Dzbb")

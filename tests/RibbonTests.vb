@@ -26,6 +26,25 @@ Public Class RibbonTests
     End Sub
 
     <Fact>
+    Public Sub EachTableShowsTheFormKeptInItsWindowInTheMainWindow()
+        TestProject.Open()
+        LoginTests.LogIn()
+        Host.MainWindow = New MainForm()
+        Try
+            Host.MainWindow.Show()
+            For Each p In {"Sys/Guanli/CloseData|Start", "Cxtj/Cx/Ggcx|查询窗口", "Cxtj/Tj/Tjfx|输出", "Sjlr/Ppgl/Hygl|品牌管理", "Edit/Bjsh/Bjsh|编辑审核主窗口", "Sjlr/Sjlr/Gglr|主窗口"}
+                Item(p.Split("|"c)(0)).PerformClick()
+                Dim shown = Host.MainWindow.Controls.OfType(Of System.Windows.Forms.Form)().Where(Function(f) f.Visible).Select(Function(f) f.Name)
+                Assert.Equal({p.Split("|"c)(1)}, shown)
+            Next
+        Finally
+            Dialogs.Reset("Yes")
+            Host.MainWindow.Close()
+            Host.MainWindow = Nothing
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub TheMainTableAndItsViewSwitch()
         TestProject.Open()
         LoginTests.LogIn()

@@ -148,7 +148,9 @@ Public Class ToolsTests
         Dialogs.Reset("=1", "=1")
         w.Controls("Button_5f80208f").PerformClick()
         w.Controls("Button_6551d0f2").PerformClick()
-        Dim prices As Table = Tables("刊例价格")
+        ' The tools window's 刊例价格 opens a form whose grid shows the table.
+        Dim prices As Table = Open("Button_3126c57f", "刊例价格").Controls("Table1").Grid
+        Assert.Same(Tables("刊例价格"), prices)
         prices.Edit(0, "高", "35")
         prices.Edit(0, "宽", "24.5")
         Assert.Equal("35×24.5", prices(0, "尺寸"))
