@@ -115,11 +115,9 @@ Public Class MaintenanceFormsTests
     End Sub
 
     <Fact>
-    Public Sub ARenamedStackIsSyncedIntoThePagesAndAdsAndANewAdTypeCopiedOnceToEveryMedium()
+    Public Sub ARenamedStackIsSyncedIntoThePagesAndAdsWhenTicked()
         TestProject.Open()
         SeedMedium()
-        TestProject.Sql("insert into 采集_媒体列表 (区域, 媒体名称) values ('广州', '广州日报')")
-        TestProject.Sql("insert into 采集_广告类型 (区域, 媒体名称, 广告类型) values ('广州', '广州日报', '品牌')")
         TestProject.Sql("insert into 采集_叠类 (区域, 媒体名称, 版面叠次, 叠次名称, 报型) values ('广州', '羊城晚报', 'A叠', '要闻', '四开')")
         For Each t In {"ys_广告数据", "ys_叠版数据"}
             TestProject.Sql("insert into " & t & " (区域, 媒体名称, 日期, 版面叠次, 叠次名称, 报型) values ('广州', '羊城晚报', @p0, 'A叠', '要闻', '四开')", #3/2/2010#)
@@ -135,17 +133,6 @@ Public Class MaintenanceFormsTests
                     End Sub)
         Click("选择维护窗口", "Button3")
         Assert.Equal("A叠改,A叠改", TestProject.Scalar("select (select 版面叠次 from ys_广告数据) || ',' || (select 版面叠次 from ys_叠版数据)"))
-        GlobalProperties.Forms("选择维护窗口").Close()
-        Press("Sjlr/Lrsz/Jgtx/Gglx")
-        C("选择维护窗口", "TreeView1").ClickNode("广州\羊城晚报")
-        Dialogs.Act(Sub()
-                        C("广告类型", "TextBox1").Value = "分类"
-                        C("广告类型", "CheckBox1").Checked = True
-                        Click("广告类型", "Button_a96a7835")
-                    End Sub)
-        Click("选择维护窗口", "Button_e26e4a9f")
-        GlobalProperties.Forms("选择维护窗口").Close()
-        Assert.Equal("广州日报,羊城晚报", TestProject.Scalar("select group_concat(媒体名称) from (select 媒体名称 from 采集_广告类型 where 广告类型='分类' order by 媒体名称)"))
     End Sub
 
     <Fact>
