@@ -2,7 +2,7 @@
 ' System.Windows.Forms control. A form is built from its definition Forms/<name>.txt in the
 ' project folder: one line a control, "name <TAB> kind <TAB> handlers [<TAB> caption [<TAB> table.column]]",
 ' the form itself named "*" (kind Form, or Modal for a form whose Open returns once it is closed);
-' the last field binds a text box to a column (see Entry.vb).
+' the last field binds a text box to a column (see Entry.vb), or names the host table a grid shows.
 ' A handler "Event_id" is raised into the part that Project.ini names as FormEvents.
 Imports System.IO
 Imports SWF = System.Windows.Forms
