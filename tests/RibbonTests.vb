@@ -38,8 +38,7 @@ Public Class RibbonTests
                 Assert.Equal({p.Split("|"c)(1)}, shown)
             Next
         Finally
-            Dialogs.Reset("Yes")
-            Host.MainWindow.Close()
+            Host.MainWindow.Dispose()
             Host.MainWindow = Nothing
         End Try
     End Sub

@@ -108,9 +108,9 @@ Namespace Foxtable
             MyBase.OnFormClosing(e)
         End Sub
 
-        Protected Overrides Sub OnFormClosed(ByVal e As FormClosedEventArgs)
+        Protected Overrides Sub Dispose(ByVal disposing As Boolean)
             RemoveHandler Application.Idle, AddressOf OnIdle
-            MyBase.OnFormClosed(e)
+            MyBase.Dispose(disposing)
         End Sub
     End Class
 
