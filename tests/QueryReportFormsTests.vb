@@ -243,7 +243,7 @@ Public Class QueryReportFormsTests
     Public Sub KeyCustomersAreSetThroughTheListsMenuAndShownAsShares()
         Start()
         Press("Cxtj/Tj/Tjfx")
-        Dim o = Open("输出")
+        Dim o = Shown("输出")
         Dim gs As WinForm.TreeNode = o.Controls("TreeView1").Nodes("gs")
         Click(gs.Nodes("gs0"), 2)
         Dim f = Forms("统计区间设置")

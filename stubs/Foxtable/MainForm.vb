@@ -72,7 +72,13 @@ Namespace Foxtable
                 b.Checked = b.Name = t.Name
             Next
             For Each f As Form In DataTables.Where(Function(x) x.Window <> "" AndAlso Forms(x.Window).Opened).Select(Function(x) Forms(x.Window).BaseForm)
-                If f.Parent Is Nothing Then Controls.Add(f)
+                If f.TopLevel Then
+                    f.Owner = Nothing
+                    f.TopLevel = False
+                    f.FormBorderStyle = FormBorderStyle.None
+                    f.Dock = DockStyle.Fill
+                    Controls.Add(f)
+                End If
                 f.Visible = f.Name = t.DataTable.Window
                 If f.Visible Then f.BringToFront()
             Next

@@ -134,14 +134,7 @@ Namespace Foxtable.WinForm
                                           e.Cancel = a.Cancel
                                       End Sub
             AddHandler f.FormClosed, Sub(s, e) Raise(formHandlers, "AfterClose", New FormEventArgs(Me))
-            If DataTables.Any(Function(t) t.Window = Name) Then
-                ' Kept in a table's window: the main window shows it in the place of that table's grid.
-                f.TopLevel = False
-                f.FormBorderStyle = SWF.FormBorderStyle.None
-                f.Dock = SWF.DockStyle.Fill
-            ElseIf Host.MainWindow IsNot Nothing AndAlso Not Host.MainWindow.IsDisposed Then
-                f.Owner = Host.MainWindow
-            End If
+            If Host.MainWindow IsNot Nothing AndAlso Not Host.MainWindow.IsDisposed Then f.Owner = Host.MainWindow
             BaseForm = f
         End Sub
     End Class
