@@ -135,15 +135,24 @@ Public Class MaintenanceFormsTests
         SeedMedium()
         TestProject.Sql("insert into 采集_媒体列表 (区域, 媒体名称, 媒体代码) values ('广州', '广州日报', 'GR')")
         LoginTests.LogIn()
-        Press("Sjlr/Mtzl/Mtmc")
-        Dim grid As System.Windows.Forms.DataGridView = C("候选值", "Table1").BaseControl
-        Dim shown = grid.Columns.Cast(Of System.Windows.Forms.DataGridViewColumn)().Where(Function(c) c.Visible).OrderBy(Function(c) c.Index)
-        Assert.Equal({"区域", "媒体名称", "媒体代码", "异型加收", "整版面积", "报型"}, shown.Select(Function(c) c.DataPropertyName))
         Dim media As Table = Tb("候选值_Table1")
-        media.Position = media.FindRow("媒体名称='羊城晚报'")
-        Click("候选值", "Button_580be6d3")
-        Assert.Equal("广州(克隆)|羊城晚报", media.Current("区域") & "|" & media.Current("媒体名称"))
-        Assert.Equal("YC", C("媒体名称", "TextBox2").Value)
+        Dim shown, clone, code As String
+        Dialogs.Act(Sub()
+                        Dim grid As System.Windows.Forms.DataGridView = C("候选值", "Table1").BaseControl
+                        shown = String.Join(",", grid.Columns.Cast(Of System.Windows.Forms.DataGridViewColumn)().Where(Function(c) c.Visible).OrderBy(Function(c) c.Index).Select(Function(c) c.DataPropertyName))
+                        media.Position = media.FindRow("媒体名称='羊城晚报'")
+                        Click("候选值", "Button_580be6d3")
+                        clone = media.Current("区域") & "|" & media.Current("媒体名称")
+                        GlobalProperties.Forms("候选值").Close()
+                    End Sub)
+        Dialogs.Act(Sub()
+                        code = C("媒体名称", "TextBox2").Value
+                        GlobalProperties.Forms("媒体名称").Close()
+                    End Sub)
+        Press("Sjlr/Mtzl/Mtmc")
+        Assert.Equal("区域,媒体名称,媒体代码,异型加收,整版面积,报型", shown)
+        Assert.Equal("广州(克隆)|羊城晚报", clone)
+        Assert.Equal("YC", code)
     End Sub
 
     <Fact>
@@ -151,13 +160,23 @@ Public Class MaintenanceFormsTests
         TestProject.Open()
         SeedMedium()
         LoginTests.LogIn()
+        Dim code As String = ""
+        Dialogs.Act(Sub()
+                        Click("候选值", "Button3")
+                        Click("候选值", "Button3")
+                        GlobalProperties.Forms("候选值").Close()
+                    End Sub)
+        Dialogs.Act(Sub()
+                        Click("媒体名称", "Button_ac57bf7a")
+                        GlobalProperties.Forms("媒体名称").Close()
+                    End Sub)
+        Dialogs.Act(Sub() GlobalProperties.Forms("候选值2").Close())
+        Dialogs.Act(Sub()
+                        code = C("媒体名称", "TextBox2").Value
+                        GlobalProperties.Forms("媒体名称").Close()
+                    End Sub)
         Press("Sjlr/Mtzl/Mtmc")
-        Click("候选值", "Button3")
-        Click("媒体名称", "Button_ac57bf7a")
-        GlobalProperties.Forms("候选值2").Close()
-        GlobalProperties.Forms("媒体名称").Close()
-        Click("候选值", "Button3")
-        Assert.Equal("YC", C("媒体名称", "TextBox2").Value)
+        Assert.Equal("YC", code)
     End Sub
 
     ''' <summary>A stack added from the search text, which hides the new row, is the row the editor opens on.</summary>
@@ -170,8 +189,13 @@ Public Class MaintenanceFormsTests
         Press("Sjlr/Lrsz/Dcsz")
         C("选择维护窗口", "TreeView1").ClickNode("广州\羊城晚报")
         C("选择维护窗口", "TextBox1").Value = "B叠,经济"
+        Dim edited As Object() = Nothing
+        Dialogs.Act(Sub()
+                        edited = {C("版面叠次", "TextBox1").Value, C("版面叠次", "ComboBox1").Value}
+                        GlobalProperties.Forms("版面叠次").Close()
+                    End Sub)
         Click("选择维护窗口", "Button_e26e4a9f")
-        Assert.Equal({"B叠", "经济"}, {C("版面叠次", "TextBox1").Value, C("版面叠次", "ComboBox1").Value})
+        Assert.Equal({"B叠", "经济"}, edited)
     End Sub
 
     <Fact>
