@@ -1,10 +1,7 @@
--- Schema of the tools program's outer data sources cx, gz, zsj and cnb (SQL Server in the
--- original, SQLite files here; one schema for the four): the tables and columns that part 014's
--- SQL and 024's export (Dcsj) use. Every table has the host's row key _Identify.
--- Types: TEXT, DOUBLE (sizes, areas, amounts, rates: their sums are divided), INTEGER (counts),
--- DATETIME (dates, kept as ISO text).
+-- Schema of the tools program's outer data sources cx, gz, zsj and cnb (SQLite files, one schema for the four,
+-- laid when a source's file is new). _Identify is the host's row key; dates are kept as ISO text.
 
--- The ad records: the export (Dcsj), 导出图库, 广日数据's ads and the electronic report (cx).
+-- The ad records.
 CREATE TABLE ys_广告数据 (
     _Identify   INTEGER PRIMARY KEY AUTOINCREMENT,
     区域        TEXT,
@@ -46,7 +43,7 @@ CREATE TABLE ys_广告数据 (
     原稿图片    TEXT
 );
 
--- The pages of a day's stacks (版面叠次/叠次名称/报型): the export, 广日数据, the special issue.
+-- The pages of a day's stacks.
 CREATE TABLE ys_叠版数据 (
     _Identify   INTEGER PRIMARY KEY AUTOINCREMENT,
     区域        TEXT,
@@ -64,7 +61,7 @@ CREATE TABLE ys_叠版数据 (
     面积        DOUBLE
 );
 
--- Pages per stack: the export, 广日数据, the special issue and the report.
+-- Pages per stack.
 CREATE TABLE ys_版面数据 (
     _Identify   INTEGER PRIMARY KEY AUTOINCREMENT,
     区域        TEXT,
@@ -79,7 +76,7 @@ CREATE TABLE ys_版面数据 (
     面积        DOUBLE
 );
 
--- Customers (zsj): 品牌检查导入 compares an imported workbook's brands with them and adds the new ones.
+-- Customers (zsj).
 CREATE TABLE ys_客户资料 (
     _Identify   INTEGER PRIMARY KEY AUTOINCREMENT,
     客户类型    TEXT,
@@ -89,14 +86,14 @@ CREATE TABLE ys_客户资料 (
     广告主      TEXT
 );
 
--- The monitored media (gz, zsj): 媒体列表's tree of regions and media.
+-- The monitored media (gz, zsj).
 CREATE TABLE 采集_媒体列表 (
     _Identify   INTEGER PRIMARY KEY AUTOINCREMENT,
     区域        TEXT,
     媒体名称    TEXT
 );
 
--- The events' pictures (cnb): the 活动 output of the tools window.
+-- The events' pictures (cnb).
 CREATE TABLE 活动 (
     id          INTEGER PRIMARY KEY AUTOINCREMENT,
     刊发日期    DATETIME,
