@@ -73,6 +73,10 @@ Public Class LoginTests
         region.SelectedIndex = region.Items.IndexOf("杭州")
         Assert.Equal("杭州", GlobalProperties.Vars("Dq"))
         Assert.Equal("杭州日报", main.Controls("ComboBox2").ComboList)
+        ' A region typed that is not in the list, then 杭州 picked again.
+        region.Value = "温州"
+        region.SelectedIndex = region.Items.IndexOf("杭州")
+        Assert.Equal("杭州日报", main.Controls("ComboBox2").ComboList)
     End Sub
 
     <Fact>

@@ -155,6 +155,19 @@ Public Class QueryReportFormsTests
     End Sub
 
     <Fact>
+    Public Sub AnEmptyDivisorTakesEachMediumsOwnAndTheGridsShowCaptionsAndFormats()
+        Start()
+        Dim f = NewStatistic("fz", "分组统计_Table1;一级行业;行业;", "分组统计_Table2;面积;面积;合计")
+        Assert.Equal("字段名称", CType(f.Controls("Table1").BaseControl, DataGridView).Columns("A").HeaderText)
+        Sets(f, "CheckBox1", True, "CheckBox6", True, "TextBox2", "广州;羊城晚报;整版;4|深圳;深圳特区报;整版;2")
+        Press(f, "Button1")
+        Dim t = Tables("输出_Table1")
+        Dim i = t.FindRow("行业='房地产'")
+        Assert.Equal(1.75, CDbl(t.Rows(i)("面积")))
+        Assert.Equal("100.00%", CType(Forms("输出").Controls("Table1").BaseControl, DataGridView)("面积gdr", i).FormattedValue)
+    End Sub
+
+    <Fact>
     Public Sub ASeriesStatisticByMonthIsSavedUnderAFreeNameAndReopened()
         Start()
         Dim f = NewStatistic("xl")
@@ -291,7 +304,10 @@ Public Class QueryReportFormsTests
         Assert.Equal({"(1)推算额", "(2)面积"}, ch.SeriesList.Select(Function(x) x.Text))
         Assert.Equal(Tables("输出_Table1").Rows.Select(Function(r) r("面积")), ch.SeriesList(1).Y.Values)
         o.Controls("RadioButton2").Checked = True
-        Assert.Equal(ChartTypeEnum.Line, ch.ChartType)
+        Sets(o, "CheckedComboBox2", "(2)面积")
+        o.Controls("RadioButton4").Checked = True
+        Assert.True(o.Controls("RadioButton2").Checked)
+        Assert.Equal({ChartTypeEnum.Line, ChartTypeEnum.Column}, {ch.ChartType, ch.ChartType2})
         o.Controls("CheckBox5").Checked = True
         o.Controls("ComboBox2").Value = "下边"
         Assert.Equal(CompassEnum.South, ch.LegendCompass)
@@ -332,6 +348,8 @@ Public Class QueryReportFormsTests
         Press("Print/Setup/Page")
         Assert.Equal("A3", f.Controls("ComboBox1").Value)
         Assert.True(f.Controls("RadioButton2").Checked)
+        f.Controls("RadioButton1").Checked = True
+        Assert.False(f.Controls("RadioButton2").Checked)
         Press("Print/Setup/HeaderFooter")
         Assert.Equal("广告监测", h.Controls("TextBox2").Value)
     End Sub

@@ -315,6 +315,7 @@ Namespace Foxtable
             End Get
             Set(ByVal value As String)
                 Base.Caption = value
+                DataTable.Table?.ShowCols()
             End Set
         End Property
         Public ReadOnly Property DataType As Type
@@ -356,6 +357,7 @@ Namespace Foxtable
         Public Property Format As String
         Public Sub SetFormat(ByVal f As String)
             Format = f
+            DataTable.Table?.ShowCols()
         End Sub
         Public Property Expression As String
             Get

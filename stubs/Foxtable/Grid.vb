@@ -453,7 +453,7 @@ Namespace Foxtable
         ''' <summary>A cell drawn: DrawCell may give the text shown and a style (one added by AddUserStyle).</summary>
         Private Sub DrawCell(ByVal g As System.Windows.Forms.DataGridView, ByVal e As System.Windows.Forms.DataGridViewCellFormattingEventArgs)
             If e.RowIndex < 0 OrElse e.RowIndex >= View.Count OrElse e.ColumnIndex < 0 OrElse Not Cols.Contains(g.Columns(e.ColumnIndex).DataPropertyName) Then Return
-            Dim a As New DrawCellEventArgs(Me, New Row(Me, DataTable.Wrap(View(e.RowIndex).Row), e.RowIndex), Cols(g.Columns(e.ColumnIndex).DataPropertyName), Convert.ToString(e.Value))
+            Dim a As New DrawCellEventArgs(Me, New Row(Me, DataTable.Wrap(View(e.RowIndex).Row), e.RowIndex), Cols(g.Columns(e.ColumnIndex).DataPropertyName), ShownText(e))
             If Not DataTable.RaiseEvent_("DrawCell", a) Then Return
             e.Value = a.Text
             e.FormattingApplied = True
@@ -461,6 +461,12 @@ Namespace Foxtable
             If Not DataTable.SysStyles(a.Style).BackColor.IsEmpty Then e.CellStyle.BackColor = DataTable.SysStyles(a.Style).BackColor
             If Not DataTable.SysStyles(a.Style).ForeColor.IsEmpty Then e.CellStyle.ForeColor = DataTable.SysStyles(a.Style).ForeColor
         End Sub
+
+        ''' <summary>A cell's text as its column's format shows it.</summary>
+        Private Shared Function ShownText(ByVal e As System.Windows.Forms.DataGridViewCellFormattingEventArgs) As String
+            If TypeOf e.Value Is IFormattable AndAlso Not String.IsNullOrEmpty(e.CellStyle.Format) Then Return CType(e.Value, IFormattable).ToString(e.CellStyle.Format, Nothing)
+            Return Convert.ToString(e.Value)
+        End Function
 
         ''' <summary>A key pressed while the current cell is edited: KeyDownEdit, whose handler may give the text
         ''' put in at the caret (SelectedText) or cancel the key.</summary>
@@ -505,6 +511,8 @@ Namespace Foxtable
                     Dim c As Col = Cols(gc.DataPropertyName)
                     gc.Visible = c.Visible AndAlso Not c.Name.StartsWith("_")
                     gc.Width = c.Width
+                    gc.HeaderText = c.Caption
+                    gc.DefaultCellStyle.Format = c.DataCol.Format
                 Next
                 For Each gc In g.Columns.Cast(Of System.Windows.Forms.DataGridViewColumn)().Except(shown)
                     gc.Visible = False

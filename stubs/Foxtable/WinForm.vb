@@ -110,6 +110,12 @@ Namespace Foxtable.WinForm
                 c.Handlers.AddRange(handlers.Select(Function(h) h.Trim()))
                 If p.Length > 3 AndAlso p(3).Trim() <> "" Then c.BaseControl.Text = p(3).Trim()
                 If bound <> "" AndAlso TypeOf c Is TextBox Then CType(c, TextBox).Bind(bound)
+                Dim list As String = If(p.Length > 5, p(5).Trim(), "")
+                If TypeOf c Is RadioButton Then
+                    CType(c, RadioButton).Group = list
+                ElseIf list <> "" AndAlso TypeOf c Is ComboBox Then
+                    CType(c, ComboBox).ComboList = list
+                End If
                 _controls.Add(c)
             Next
         End Sub
@@ -119,8 +125,19 @@ Namespace Foxtable.WinForm
             Dim f As New SWF.Form With {.Name = Name, .Text = _text, .Width = 760, .Height = 560, .StartPosition = SWF.FormStartPosition.CenterScreen}
             Dim panel As New SWF.FlowLayoutPanel With {.Dock = SWF.DockStyle.Fill, .AutoScroll = True}
             f.Controls.Add(panel)
+            ' Radio buttons exclude each other within their group, as the host's do within the box they sit in.
+            Dim groups As New Dictionary(Of String, SWF.FlowLayoutPanel)
             For Each c As Control In _controls
-                panel.Controls.Add(c.Container)
+                Dim radio As RadioButton = TryCast(c, RadioButton)
+                If radio Is Nothing Then
+                    panel.Controls.Add(c.Container)
+                    Continue For
+                End If
+                If Not groups.ContainsKey(radio.Group) Then
+                    groups(radio.Group) = New SWF.FlowLayoutPanel With {.AutoSize = True}
+                    panel.Controls.Add(groups(radio.Group))
+                End If
+                groups(radio.Group).Controls.Add(c.Container)
             Next
             AddHandler f.FormClosed, Sub(s, e) built = False
             ' The focus goes back to the window before, and so does the current table where it was one of this form's.
@@ -404,13 +421,19 @@ Namespace Foxtable.WinForm
         Private raisedText As String = ""
         Public Sub New(ByVal name As String, ByVal form As Form)
             MyBase.New(name, form, New SWF.ComboBox With {.Width = 160})
-            AddHandler Box.TextChanged, Sub(s, e) raisedText = Box.Text
+            AddHandler Box.TextChanged, Sub(s, e)
+                                            raisedText = Box.Text
+                                            ' As on Windows, a text that is not the selected item leaves no item selected, so that
+                                            ' picking that item again is a change (Mono keeps the index; its field is set here).
+                                            If Box.SelectedIndex >= 0 AndAlso Box.Text <> Box.GetItemText(Box.Items(Box.SelectedIndex)) Then SelectedField.SetValue(Box, -1)
+                                        End Sub
             AddHandler Box.SelectedIndexChanged, Sub(s, e)
                                                      If Box.Text = raisedText Then Return
                                                      raisedText = Box.Text
                                                      Raise("ValueChanged", New ControlEventArgs(form, Me))
                                                  End Sub
         End Sub
+        Private Shared ReadOnly SelectedField As Reflection.FieldInfo = GetType(SWF.ComboBox).GetField("selected_index", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
         Protected ReadOnly Property Box As SWF.ComboBox
             Get
                 Return CType(BaseControl, SWF.ComboBox)
@@ -461,7 +484,7 @@ Namespace Foxtable.WinForm
         End Sub
         Public Overrides Property Value As Object
             Get
-                Return If(IsNumeric(Text), CDbl(Text), Nothing)
+                Return If(IsNumeric(Text), CObj(CDbl(Text)), Nothing)
             End Get
             Set(ByVal v As Object)
                 Text = If(v Is Nothing, "", CStr(v))
@@ -510,6 +533,8 @@ Namespace Foxtable.WinForm
         Public Sub New(ByVal name As String, ByVal form As Form)
             MyBase.New(name, form, New SWF.RadioButton With {.Text = name, .AutoSize = True})
         End Sub
+        ''' <summary>The group its form definition names.</summary>
+        Friend Group As String = ""
         Public Overrides Property Checked As Boolean
             Get
                 Return CType(BaseControl, SWF.RadioButton).Checked
