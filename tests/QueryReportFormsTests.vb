@@ -171,7 +171,12 @@ Public Class QueryReportFormsTests
     Public Sub ASeriesStatisticByMonthIsSavedUnderAFreeNameAndReopened()
         Start()
         Dim f = NewStatistic("xl")
-        Sets(f, "DateTimePicker3", #6/30/2010#, "NumericComboBox1", 0, "CheckedComboBox1", "媒体名称", "ComboBox2", "推算费用")
+        Sets(f, "DateTimePicker3", #6/30/2010#, "NumericComboBox1", 0)
+        ' The field and the measure are picked from the form's own lists.
+        For Each pick In {"CheckedComboBox1=媒体名称", "ComboBox2=推算费用"}
+            Dim box As WinForm.ComboBox = f.Controls(pick.Split("="c)(0))
+            box.SelectedIndex = box.Items.IndexOf(pick.Split("="c)(1))
+        Next
         f.Controls("RadioButton4").Checked = True
         Press(f, "Button1")
         Dim t = Tables("输出_Table1")
