@@ -173,10 +173,9 @@ Public Class QueryReportFormsTests
         Dim f = NewStatistic("xl")
         Sets(f, "DateTimePicker3", #6/30/2010#, "NumericComboBox1", 0)
         ' The field and the measure are picked from the form's own lists.
-        For Each pick In {"CheckedComboBox1=媒体名称", "ComboBox2=推算费用"}
-            Dim box As WinForm.ComboBox = f.Controls(pick.Split("="c)(0))
-            box.SelectedIndex = box.Items.IndexOf(pick.Split("="c)(1))
-        Next
+        Dim fields As WinForm.ComboBox = f.Controls("CheckedComboBox1"), measures As WinForm.ComboBox = f.Controls("ComboBox2")
+        fields.SelectedIndex = fields.Items.IndexOf("媒体名称")
+        measures.SelectedIndex = measures.Items.IndexOf("推算费用")
         f.Controls("RadioButton4").Checked = True
         Press(f, "Button1")
         Dim t = Tables("输出_Table1")
