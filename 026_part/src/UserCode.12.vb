@@ -39,9 +39,8 @@ If Vars("YN2")="新增" Then'当操作新增时才添加所有默认行，编辑
     End Select
 
     For Each Col In T.Cols
-        ' This is a substring test on the whole list text, so any column whose name appears
-        ' anywhere inside cs is skipped.
-        If Not cs.Contains(col.name)Then
+        ' A column is skipped when its whole name is one of the names listed in cs.
+        If Not ("," & cs & ",").Contains("," & col.name & ",")Then
             Tables("视图_Table1").AddNew
             Tables("视图_Table1").Current("字段名称") = Col.Name
             Tables("视图_Table1").Current("显示名称") = Col.Name 
@@ -140,8 +139,8 @@ End If
           e.Form.Controls("Label1").Text = "价格体系设置区"
           e.Form.Controls("Panel1").Visible = False
       Else
-           System.Windows.Forms.Application.DoEvents
           e.Form.Controls("Label1").Text = "数据加载中...."
+           System.Windows.Forms.Application.DoEvents
           s = e.Node.FullPath.Split("\")
 
           ' Single quotes are doubled so the names can sit inside SQL string literals.

@@ -20,7 +20,7 @@ Partial Public Module UserCode
             Str1 = Str1 & " and 日期<='" & JsRq & "'"
         End If
         If Yyqy <> "" Then
-            Dim BzIDS() As String = Yyqy.Replace("[", "").Replace("'", "''").Replace("*", "[*]").Split(",")
+            Dim BzIDS() As String = Yyqy.Replace("'", "''").Split(",")
             Dim STr2 As String = ""
             For Each it As String In BzIDS
                 STr2 = STr2 & " or 区域 = '" & it & "'"
@@ -29,7 +29,7 @@ Partial Public Module UserCode
             Str1 = Str1 & " and (" & STr2.Remove(0, 4) & ")"
         End If
         If QyIDS <> "" Then
-            Dim BzIDS() As String = QyIDS.Replace("[", "").Replace("'", "''").Replace("*", "[*]").Split(",")
+            Dim BzIDS() As String = QyIDS.Replace("'", "''").Split(",")
             Dim STr2 As String = ""
             For Each it As String In BzIDS
                 STr2 = STr2 & " or 媒体名称 = '" & it & "'"

@@ -177,7 +177,8 @@ Partial Public Module UserCode
                 Case Keys.D7 : e.Sender.SelectedText = "Ⅶ"
                 Case Keys.D8 : e.Sender.SelectedText = "Ⅷ"
                 Case Keys.D9 : e.Sender.SelectedText = "Ⅸ"
-                Case Keys.D0 : e.Sender.SelectedText = "Ⅺ"
+                Case Keys.D0 : e.Sender.SelectedText = "Ⅹ"
+                Case Else : Exit Sub
             End Select
             e.Cancel = True
         End If

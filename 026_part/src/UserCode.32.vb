@@ -200,7 +200,7 @@ Partial Public Module UserCode
         strs = str1.Split(",")
 
         For Each str In strs
-            If Not strMc.Contains(str & ",") Then
+            If Not ("," & strMc).Contains("," & str & ",") Then
                 strMc1 &= str & ","
             End If
         Next

@@ -403,6 +403,14 @@ Namespace Foxtable.WinForm
                 CType(BaseControl, SWF.TextBox).PasswordChar = v
             End Set
         End Property
+        Public Property SelectedText As String
+            Get
+                Return CType(BaseControl, SWF.TextBoxBase).SelectedText
+            End Get
+            Set(ByVal v As String)
+                CType(BaseControl, SWF.TextBoxBase).SelectedText = v
+            End Set
+        End Property
         Public Property ReadOnly_ As Boolean
         Public Property BinDingField2 As String
         Public Property Multiline As Boolean
