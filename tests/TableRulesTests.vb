@@ -46,6 +46,17 @@ Public Class TableRulesTests
     End Sub
 
     <Fact>
+    Public Sub AWidthClearedOrNotANumberIsRefused()
+        TestProject.Open()
+        Dim t As Table = Tb("视图_Table1")
+        t.AddNew()
+        Dialogs.Reset("OK", "OK")
+        Assert.False(t.Edit(0, "显示宽度", ""))
+        Assert.False(t.Edit(0, "显示宽度", "宽"))
+        Assert.Equal(Enumerable.Repeat("信息提示|显示宽度设置不正确! ", 2), Dialogs.Seen)
+    End Sub
+
+    <Fact>
     Public Sub ChoosingARegionFillsTheMediaList()
         TestProject.Open()
         TestProject.Sql("insert into 采集_媒体列表 (区域, 媒体名称) values (@p0, @p1), (@p2, @p3)", "广州", "羊城晚报", "深圳", "深圳特区报")

@@ -14,9 +14,8 @@ Public Module UserCode
         End If
         'v18.11.24添加
         If e.Col.Name = "显示宽度" Then
-            ' The text is converted to a number for this comparison, so zero and negative widths
-            ' are rejected.
-            If e.Text <= 0 Then
+            ' Text that is no number, and zero or negative widths, are rejected.
+            If Not IsNumeric(e.Text) OrElse e.Text <= 0 Then
                 e.Cancel = True
                 MessageBox.Show("显示宽度设置不正确! ", "信息提示", MessageBoxButtons.OK, MessageBoxIcon.Warning)
             End If
