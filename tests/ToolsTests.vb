@@ -215,4 +215,25 @@ Public Class ToolsTests
         End Using
     End Sub
 
+    ''' <summary>One ad a day given (区域 广州, 媒体 广州日报, 品牌 康师傅, 一级行业 食品); the report for a period.</summary>
+    Private Shared Sub Report(ByVal d1 As Date, ByVal d2 As Date, ByVal ParamArray days() As Date)
+        For Each d In days
+            SqlLayer.Execute("cx", "insert into ys_广告数据 (区域, 媒体名称, 日期, 品牌, 一级行业, 推算费用, 面积, 刊例费用, 广告条数) values (@p0, @p1, @p2, @p3, @p4, 1000, 840, 1000, 1)",
+                             "广州", "广州日报", d, "康师傅", "食品")
+        Next
+        Dim f As WinForm.Form = Open("Button_f2d41377", "电子报告")
+        Period(f, d1, d2)
+        f.Controls("TextBox1").Value = "报告"
+        Dialogs.Reset("OK")
+        f.Controls("Button1").PerformClick()
+    End Sub
+
+    <Fact>
+    Public Sub TheElectronicReportIsBuiltWithFewBrandsAndNoEstateOrCarAds()
+        Dim folder As String = OpenTools()
+        Report(#3/1/2010#, #3/31/2010#, #3/5/2010#)
+        Assert.Equal("信息提示|数据报告电子版已经生成完毕! ", Dialogs.Seen.Single())
+        Assert.True(File.Exists(Path.Combine(folder, "Out", "报告.xls")))
+    End Sub
+
 End Class

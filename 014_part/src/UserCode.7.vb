@@ -429,7 +429,7 @@ Partial Public Module UserCode
         Application.DoEvents()
         filString = "select top 10 媒体名称,sum(推算费用) as 推算费用 from ys_广告数据 where 一级行业='房地产' and " & filtr & " group by 媒体名称 order by 推算费用 Desc"
         dtb.Fill(filString, "cx", True)
-        total = dtb.DataTable.Compute("sum(推算费用)")
+        If dtb.Rows.Count > 0 Then total = dtb.DataTable.Compute("sum(推算费用)")
         pageN = pageN + 1
         sheet.MergeCell(pageN, 0, 1, 9)
         sheet(pageN, 0).Value = "图11  房地产行业投放广告最多的前10位媒体"
@@ -454,7 +454,7 @@ Partial Public Module UserCode
         Application.DoEvents()
         filString = "select top 10 媒体名称,sum(推算费用) as 推算费用 from ys_广告数据 where 一级行业='汽车' and " & filtr & " group by 媒体名称 order by 推算费用 Desc"
         dtb.Fill(filString, "cx", True)
-        total = dtb.DataTable.Compute("sum(推算费用)")
+        If dtb.Rows.Count > 0 Then total = dtb.DataTable.Compute("sum(推算费用)")
         pageN = pageN + 29
         sheet.MergeCell(pageN, 0, 1, 9)
         sheet(pageN, 0).Value = "图12  汽车行业投放广告最多的前10位媒体"
@@ -1085,7 +1085,7 @@ Partial Public Module UserCode
                 End If
             Next
 
-            For CountN As Integer = 0 To 19
+            For CountN As Integer = 0 To Math.Min(19, TB5.Rows.Count - 1)
                 pageN = pageN + 1
                 sheet.Rows(pageN).Height = 22
                 If colStr.Length < 9 Then sheet.MergeCell(pageN, 0, 1, 10 - colStr.Length)
@@ -1181,7 +1181,7 @@ Partial Public Module UserCode
                 End If
             Next
 
-            For CountN As Integer = 0 To 19
+            For CountN As Integer = 0 To Math.Min(19, TB6.Rows.Count - 1)
                 pageN = pageN + 1
                 sheet.Rows(pageN).Height = 22
                 If colStr.Length < 9 Then sheet.MergeCell(pageN, 0, 1, 10 - colStr.Length)
