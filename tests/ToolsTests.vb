@@ -236,4 +236,11 @@ Public Class ToolsTests
         Assert.True(File.Exists(Path.Combine(folder, "Out", "报告.xls")))
     End Sub
 
+    <Fact>
+    Public Sub TheElectronicReportForTwoMonthsComparesTheTwoBefore()
+        OpenTools()
+        Report(#3/1/2010#, #4/30/2010#, #2/5/2010#, #3/5/2010#)
+        Assert.Equal(1, Tables("电子报告_Table8").DataTable.Find("行业类别='小计'")("稳定客户_客户数_值"))
+    End Sub
+
 End Class

@@ -130,6 +130,9 @@ Partial Public Module UserCode
         ElseIf cyc = 11 Then
             Stsdate2 = Stsdate.AddMonths(-12)
             Etsdate2 = New DateTime(Etsdate.AddMonths(-12).Year, Etsdate.AddMonths(-12).Month, DateTime.DaysInMonth(Etsdate.AddMonths(-12).Year, Etsdate.AddMonths(-12).Month))
+        Else
+            Stsdate2 = Stsdate.AddMonths(-cyc - 1)
+            Etsdate2 = New DateTime(Etsdate.AddMonths(-cyc - 1).Year, Etsdate.AddMonths(-cyc - 1).Month, DateTime.DaysInMonth(Etsdate.AddMonths(-cyc - 1).Year, Etsdate.AddMonths(-cyc - 1).Month))
         End If
         Stsdate3 = Stsdate.AddYears(-1)
         Etsdate3 = New DateTime(Etsdate.AddYears(-1).Year, Etsdate.AddYears(-1).Month, DateTime.DaysInMonth(Etsdate.AddYears(-1).Year, Etsdate.AddYears(-1).Month))
@@ -749,7 +752,7 @@ Partial Public Module UserCode
             gtb = New SQLGroupTableBuilder("tjb", "YS_广告数据")
             gtb.ConnectionName = "cx"
             '写入条件
-            If cyc = 5 Then
+            If cyc <> 0 And cyc <> 2 And cyc <> 11 Then
                 gtb.Filter = "(" & datestr & ") or (" & datestr3 & ")"
             Else
                 gtb.Filter = "(" & datestr & ") or (" & datestr2 & ") or (" & datestr3 & ")"
@@ -784,13 +787,13 @@ Partial Public Module UserCode
             colStr = {"媒体名称", "占版数", "占版数段gpr", "占版数cle", "占版数stp", "广告额", "广告额段gpr", "广告额cle", "广告额stp"}
             RowC = {"媒体名称", "占版数", "", "", "", "广告额", "", "", ""}
             RowN = {"", "占版数", "占总体", "环比", "同比", "万元", "占总体", "环比", "同比"}
-            If cyc = 5 Or cyc = 11 Then
+            If cyc <> 0 And cyc <> 2 Then
                 colStr = {"媒体名称", "占版数", "占版数年gpr", "占版数cle", "广告额", "广告额年gpr", "广告额cle"}
                 RowC = {"媒体名称", "占版数", "", "", "广告额", "", ""}
                 RowN = {"", "占版数", "占总体", "同比", "万元", "占总体", "同比"}
             End If
             pageN = pageN + 2
-            If cyc <> 5 And cyc <> 11 Then
+            If cyc = 0 Or cyc = 2 Then
                 sheet.MergeCell(pageN, 1, 1, 4)
                 sheet.MergeCell(pageN, 5, 1, 4)
             Else
