@@ -42,7 +42,7 @@ Partial Public Module UserCode
         Dim Tableb As Table = Tables("媒体图片_Table1")
         strms = e.Form.Controls("DateTimePicker1").Value
         strme = e.Form.Controls("DateTimePicker2").Value
-        strsavepath = e.Form.Controls("TextBox1").Value
+        strsavepath = e.Form.Controls("TextBox1").Value & ""
         strsql = "select 日期,区域,媒体名称,版数,推算收入,'" & strsavepath.Replace("'", "''") & "\'+图片 as 图片 from {图库} where 日期>=#" & strms & "# And 日期<=#" & strme & "#"
         Tableb.Fill(strsql, True)
         book = New XLS.Book(ProjectPath & "图库输出模板.xls")

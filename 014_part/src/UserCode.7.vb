@@ -561,7 +561,7 @@ Partial Public Module UserCode
         e.Form.Controls("Label4").Text = "正在生成 [客户管理数据] ..."
         Application.DoEvents()
         datestr = "品牌<>'未监测' and 品牌<>'其它' and 品牌 <> '启事' and 推算费用>0 and 日期>='" & Stsdate & "' and 日期<='" & Etsdate & "'"
-        datestr2 = datestr.Replace(CStr(Stsdate), CStr(Stsdate2)).Replace(CStr(Etsdate), CStr(Etsdate2))
+        datestr2 = datestr.Replace("日期>='" & Stsdate & "'", "日期>='" & Stsdate2 & "'").Replace("日期<='" & Etsdate & "'", "日期<='" & Etsdate2 & "'")
         tb8 = New DataTableBuilder("tjb")
         tb8.AddDef("区域", GetType(String), 10)
         tb8.AddDef("媒体名称", GetType(String), 20)
