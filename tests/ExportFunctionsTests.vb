@@ -40,4 +40,14 @@ Public Class ExportFunctionsTests
         Assert.Equal("信息提示|数据导出设置不完整! ", Dialogs.Seen.Single())
     End Sub
 
+    <Fact>
+    Public Sub ACaptionOfNoColumnGivesNoName()
+        ' The tools program takes CtoN from this part.
+        Dialogs.Reset()
+        Assert.True(Host.OpenProject(TestProject.Copy("Tools")))
+        Dim t As Table = GlobalProperties.Tables("规格对照")
+        Assert.Equal("规格", Execute("CtoN", t, "规格"))
+        Assert.Equal("", Execute("CtoN", t, "尺寸"))
+    End Sub
+
 End Class

@@ -28,7 +28,6 @@ Public Module UserCode
         For Each _value In _FilterValue
             If i < _FilterCol.Count Then
                 If Source.Cols(_FilterCol(i)).DataCol.IsNumeric And Trim(_value).Length > 0 _
-                And Char.IsNumber(_value) _
                 And Decimal.TryParse(Trim(_value), System.Globalization.NumberStyles.Float, System.Globalization.CultureInfo.InvariantCulture, _num) Then
                     FilterSql = FilterSql & " and " & _FilterCol(i) & " = " & _num.ToString(System.Globalization.CultureInfo.InvariantCulture)
 
@@ -47,11 +46,11 @@ Public Module UserCode
     End Function
 
     Function ACTON(ByVal Args() As Object)
-        Dim captions As String = Args(1) & ","
-        Dim names As String
+        Dim captions As String = "," & Args(1) & ","
+        Dim names As String = ""
         Dim Source As Table = Args(0)
         For Each c As Col In Source.Cols
-            If captions.Contains(c.Caption & ",") Then
+            If captions.Contains("," & c.Caption & ",") Then
                 names = names & "," & c.Name
             End If
         Next
@@ -382,7 +381,7 @@ Public Module UserCode
             xlsSheet = xlsBook.Sheets(0)
             xlsSheet.Name = Args(2)
         Else
-            If Not sheetsName.Contains(Args(2)) Then
+            If Not (sheetsName & ",").Contains("," & Args(2) & ",") Then
                 xlsSheet = xlsBook.Sheets.Add(Args(2))
             Else
                 xlsSheet = xlsBook.Sheets.Item(Args(2))
