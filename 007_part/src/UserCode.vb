@@ -376,6 +376,13 @@ Public Module UserCode
                 ContextMenus.Items("Column").Items("UnHide").Enabled = False
                 ContextMenus.Items("Column").Items("Freeze").Enabled = False
                 ContextMenus.Items("Column").Items("UnFreeze").Enabled = False
+            ElseIf Vars.Var("Yjqx") <> "" Then
+                Functions.Execute("Menu_Yj")
+            Else
+                ContextMenus.Items("Column").Items("Hide").Enabled = True
+                ContextMenus.Items("Column").Items("UnHide").Enabled = True
+                ContextMenus.Items("Column").Items("Freeze").Enabled = True
+                ContextMenus.Items("Column").Items("UnFreeze").Enabled = True
             End If
         ElseIf Vars.Var("Yjqx") <> "" Then
             Functions.Execute("Menu_Yj")
@@ -1827,9 +1834,6 @@ Public Module UserCode
             ' A single cell has nothing to total.
             If .TopRow = .BottomRow AndAlso .LeftCol = .RightCol Then Exit Sub
             For i As Integer = .LeftCol To .RightCol
-                ' Column index 0 is never checked. Only columns 1 and up decide whether the
-                ' selection is numeric.
-                If i < 1 Then Continue For
                 ' One non-numeric column anywhere in the selection cancels the whole total. The
                 ' flag stays False.
                 If Not .Cols(i).IsNumeric Then Exit Sub
