@@ -62,7 +62,7 @@ Public Module UserCode
                     Case Keys.D9
                         e.SelectedText = "Ⅸ"
                     Case Keys.D0
-                        e.SelectedText = "Ⅺ"
+                        e.SelectedText = "Ⅹ"
                 End Select
                 ' Cancelled for every Ctrl key in a text column, so only the digit keys produce
                 ' output.
