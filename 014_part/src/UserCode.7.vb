@@ -130,6 +130,9 @@ Partial Public Module UserCode
         ElseIf cyc = 11 Then
             Stsdate2 = Stsdate.AddMonths(-12)
             Etsdate2 = New DateTime(Etsdate.AddMonths(-12).Year, Etsdate.AddMonths(-12).Month, DateTime.DaysInMonth(Etsdate.AddMonths(-12).Year, Etsdate.AddMonths(-12).Month))
+        Else
+            Stsdate2 = Stsdate.AddMonths(-cyc - 1)
+            Etsdate2 = New DateTime(Etsdate.AddMonths(-cyc - 1).Year, Etsdate.AddMonths(-cyc - 1).Month, DateTime.DaysInMonth(Etsdate.AddMonths(-cyc - 1).Year, Etsdate.AddMonths(-cyc - 1).Month))
         End If
         Stsdate3 = Stsdate.AddYears(-1)
         Etsdate3 = New DateTime(Etsdate.AddYears(-1).Year, Etsdate.AddYears(-1).Month, DateTime.DaysInMonth(Etsdate.AddYears(-1).Year, Etsdate.AddYears(-1).Month))
@@ -429,7 +432,7 @@ Partial Public Module UserCode
         Application.DoEvents()
         filString = "select top 10 媒体名称,sum(推算费用) as 推算费用 from ys_广告数据 where 一级行业='房地产' and " & filtr & " group by 媒体名称 order by 推算费用 Desc"
         dtb.Fill(filString, "cx", True)
-        total = dtb.DataTable.Compute("sum(推算费用)")
+        If dtb.Rows.Count > 0 Then total = dtb.DataTable.Compute("sum(推算费用)")
         pageN = pageN + 1
         sheet.MergeCell(pageN, 0, 1, 9)
         sheet(pageN, 0).Value = "图11  房地产行业投放广告最多的前10位媒体"
@@ -454,7 +457,7 @@ Partial Public Module UserCode
         Application.DoEvents()
         filString = "select top 10 媒体名称,sum(推算费用) as 推算费用 from ys_广告数据 where 一级行业='汽车' and " & filtr & " group by 媒体名称 order by 推算费用 Desc"
         dtb.Fill(filString, "cx", True)
-        total = dtb.DataTable.Compute("sum(推算费用)")
+        If dtb.Rows.Count > 0 Then total = dtb.DataTable.Compute("sum(推算费用)")
         pageN = pageN + 29
         sheet.MergeCell(pageN, 0, 1, 9)
         sheet(pageN, 0).Value = "图12  汽车行业投放广告最多的前10位媒体"
@@ -558,7 +561,7 @@ Partial Public Module UserCode
         e.Form.Controls("Label4").Text = "正在生成 [客户管理数据] ..."
         Application.DoEvents()
         datestr = "品牌<>'未监测' and 品牌<>'其它' and 品牌 <> '启事' and 推算费用>0 and 日期>='" & Stsdate & "' and 日期<='" & Etsdate & "'"
-        datestr2 = datestr.Replace(CStr(Stsdate), CStr(Stsdate2)).Replace(CStr(Etsdate), CStr(Etsdate2))
+        datestr2 = datestr.Replace("日期>='" & Stsdate & "'", "日期>='" & Stsdate2 & "'").Replace("日期<='" & Etsdate & "'", "日期<='" & Etsdate2 & "'")
         tb8 = New DataTableBuilder("tjb")
         tb8.AddDef("区域", GetType(String), 10)
         tb8.AddDef("媒体名称", GetType(String), 20)
@@ -749,7 +752,7 @@ Partial Public Module UserCode
             gtb = New SQLGroupTableBuilder("tjb", "YS_广告数据")
             gtb.ConnectionName = "cx"
             '写入条件
-            If cyc = 5 Then
+            If cyc <> 0 And cyc <> 2 And cyc <> 11 Then
                 gtb.Filter = "(" & datestr & ") or (" & datestr3 & ")"
             Else
                 gtb.Filter = "(" & datestr & ") or (" & datestr2 & ") or (" & datestr3 & ")"
@@ -784,13 +787,13 @@ Partial Public Module UserCode
             colStr = {"媒体名称", "占版数", "占版数段gpr", "占版数cle", "占版数stp", "广告额", "广告额段gpr", "广告额cle", "广告额stp"}
             RowC = {"媒体名称", "占版数", "", "", "", "广告额", "", "", ""}
             RowN = {"", "占版数", "占总体", "环比", "同比", "万元", "占总体", "环比", "同比"}
-            If cyc = 5 Or cyc = 11 Then
+            If cyc <> 0 And cyc <> 2 Then
                 colStr = {"媒体名称", "占版数", "占版数年gpr", "占版数cle", "广告额", "广告额年gpr", "广告额cle"}
                 RowC = {"媒体名称", "占版数", "", "", "广告额", "", ""}
                 RowN = {"", "占版数", "占总体", "同比", "万元", "占总体", "同比"}
             End If
             pageN = pageN + 2
-            If cyc <> 5 And cyc <> 11 Then
+            If cyc = 0 Or cyc = 2 Then
                 sheet.MergeCell(pageN, 1, 1, 4)
                 sheet.MergeCell(pageN, 5, 1, 4)
             Else
@@ -1085,7 +1088,7 @@ Partial Public Module UserCode
                 End If
             Next
 
-            For CountN As Integer = 0 To 19
+            For CountN As Integer = 0 To Math.Min(19, TB5.Rows.Count - 1)
                 pageN = pageN + 1
                 sheet.Rows(pageN).Height = 22
                 If colStr.Length < 9 Then sheet.MergeCell(pageN, 0, 1, 10 - colStr.Length)
@@ -1181,7 +1184,7 @@ Partial Public Module UserCode
                 End If
             Next
 
-            For CountN As Integer = 0 To 19
+            For CountN As Integer = 0 To Math.Min(19, TB6.Rows.Count - 1)
                 pageN = pageN + 1
                 sheet.Rows(pageN).Height = 22
                 If colStr.Length < 9 Then sheet.MergeCell(pageN, 0, 1, 10 - colStr.Length)
