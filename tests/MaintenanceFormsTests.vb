@@ -219,6 +219,34 @@ Public Class MaintenanceFormsTests
         Assert.Equal("A叠改,A叠改", TestProject.Scalar("select (select 版面叠次 from ys_广告数据) || ',' || (select 版面叠次 from ys_叠版数据)"))
     End Sub
 
+    ''' <summary>Sizes synced into their ads when ticked: one renamed with no height or width, one whose height is cleared.</summary>
+    <Fact>
+    Public Sub SizesWithoutAHeightAreSyncedIntoTheirAds()
+        TestProject.Open()
+        SeedMedium()
+        TestProject.Sql("insert into 采集_规格列表 (区域, 媒体名称, 规格, 高, 宽, 尺寸, 面积) values ('广州', '羊城晚报', '半版', null, null, '2×3', 6), ('广州', '羊城晚报', '整版', 4, 6, '4×6', 24)")
+        TestProject.Sql("insert into ys_广告数据 (区域, 媒体名称, 日期, 规格, 高, 宽, 尺寸, 广告条数) values ('广州', '羊城晚报', @p0, '半版', null, null, '2×3', 1), ('广州', '羊城晚报', @p0, '整版', 4, 6, '4×6', 1)", #3/2/2010#)
+        LoginTests.LogIn()
+        Press("Sjlr/Lrsz/Gggg")
+        C("选择维护窗口", "TreeView1").ClickNode("广州\羊城晚报")
+        C("选择维护窗口", "CheckBox1").Checked = True
+        Dim sizes As Table = Tb("选择维护窗口_Table1")
+        sizes.Position = sizes.FindRow("规格='半版'")
+        Dialogs.Act(Sub()
+                        C("规格", "TextBox1").Value = "半版改"
+                        Click("规格", "Button_f4803b2c")
+                    End Sub)
+        Click("选择维护窗口", "Button3")
+        Assert.Equal(1L, TestProject.Scalar("select count(*) from ys_广告数据 where 规格='半版改'"))
+        sizes.Position = sizes.FindRow("规格='整版'")
+        Dialogs.Act(Sub()
+                        C("规格", "NumericComboBox1").Value = Nothing
+                        Click("规格", "Button_f4803b2c")
+                    End Sub)
+        Click("选择维护窗口", "Button3")
+        Assert.Null(TestProject.Scalar("select 高 from ys_广告数据 where 规格='整版'"))
+    End Sub
+
     <Fact>
     Public Sub BrandsOfADateRangeAreAddedAndMergedAndFoundByTheirIndustry()
         TestProject.Open()

@@ -217,6 +217,78 @@ Public Class UsersAndExchangeTests
         Next
     End Sub
 
+    ''' <summary>The export form set to 广州 羊城晚报 in March 2010 and run, into Out\三月.xls.</summary>
+    Private Shared Sub ExportMarch()
+        TestProject.Sql("insert into 采集_媒体列表 (区域, 媒体名称) values (@p0, @p1)", "广州", "羊城晚报")
+        Item("Sys/Tool/Export").PerformClick()
+        Click(Export, "Button_cfa26741")
+        C("权限列表", "TreeView1").Nodes("广州").Nodes("羊城晚报").Checked = True
+        Click("权限列表", "Button1")
+        C(Export, "DateTimePicker1").Value = #3/1/2010#
+        C(Export, "DateTimePicker2").Value = #3/31/2010#
+        C(Export, "TextBox2").Value = "三月"
+        Click(Export, "Button_12d2eb00")
+    End Sub
+
+    <Fact>
+    Public Sub AMonthOfAdsWithoutPagesIsExported()
+        Dim folder As String = OpenAsAdministrator()
+        TestProject.Sql("insert into ys_广告数据 (区域, 媒体名称, 日期, 面积) values (@p0, @p1, @p2, 1)", "广州", "羊城晚报", #3/2/2010#)
+        ExportMarch()
+        Dim sheets = Workbook.ReadSheets(Path.Combine(folder, "Out", "三月.xls"))
+        Assert.Equal(0, sheets.Single(Function(s) s.TableName = "YS_版面数据$").Rows.Count)
+        Assert.Equal(1, sheets.Single(Function(s) s.TableName = "YS_广告数据$").Rows.Count)
+    End Sub
+
+    <Fact>
+    Public Sub AnExportBesideARenamedSheetOfTheSameDataWritesItsOwnSheet()
+        Dim folder As String = OpenAsAdministrator()
+        For Each t In {"ys_叠版数据", "ys_版面数据", "ys_广告数据"}
+            TestProject.Sql("insert into " & t & " (区域, 媒体名称, 日期, 面积) values (@p0, @p1, @p2, 1)", "广州", "羊城晚报", #3/2/2010#)
+        Next
+        Directory.CreateDirectory(Path.Combine(folder, "Out"))
+        Dim book As New XLS.Book()
+        book.Sheets(0).Name = "YS_广告数据旧"
+        book.Save(Path.Combine(folder, "Out", "三月.xls"))
+        ExportMarch()
+        Dim sheets = Workbook.ReadSheets(Path.Combine(folder, "Out", "三月.xls"))
+        Assert.Equal(1, sheets.Single(Function(s) s.TableName = "YS_广告数据$").Rows.Count)
+        Assert.Contains(sheets, Function(s) s.TableName = "YS_广告数据旧$")
+    End Sub
+
+    <Runtime.InteropServices.DllImport("libc")>
+    Private Shared Function readlink(ByVal path As String, ByVal buf() As Byte, ByVal size As IntPtr) As IntPtr
+    End Function
+
+    ''' <summary>How many times the program holds the database file open now.</summary>
+    Private Shared Function DatabaseOpenings(ByVal folder As String) As Integer
+        Dim db As String = Path.Combine(folder, "监测数据库.db")
+        Return Directory.GetFiles("/proc/self/fd").Count(Function(fd)
+                                                              Dim buf(4095) As Byte
+                                                              Dim n As Integer = CInt(readlink(fd, buf, New IntPtr(buf.Length)))
+                                                              Return n > 0 AndAlso Text.Encoding.UTF8.GetString(buf, 0, n) = db
+                                                          End Function)
+    End Function
+
+    <Fact>
+    Public Sub AMergeConditionIsCheckedWithoutHoldingTheDatabaseOpen()
+        Dim folder As String = TestProject.Open()
+        TestProject.Sql("insert into ys_广告数据 (日期, 品牌) values (@p0, @p1)", #3/2/2010#, "甲牌")
+        TestProject.Sql("insert into 采集_媒体列表 (区域, 媒体名称) values (@p0, @p1); insert into 采集_价格体系 (区域, 媒体名称, 起, 止) values (@p0, @p1, @p2, @p3)",
+                        "广州", "羊城晚报", #1/1/2010#, #12/31/2010#)
+        LoginTests.LogIn()
+        C("主窗口", "DateTimePicker1").Value = #3/4/2010#
+        C("主窗口", "ComboBox1").Value = "广州"
+        C("主窗口", "ComboBox2").Value = "羊城晚报"
+        Click("主窗口", "Button_c1555b9f")
+        Click("主窗口", "Button_cbe5a44f")
+        C("数据合并", "TextBox1").Value = "品牌='甲牌'"
+        Dim before As Integer = DatabaseOpenings(folder)
+        Click("数据合并", "Button_86a7803a")
+        Assert.Equal(1, Tables("数据合并_Table1").Rows.Count)
+        Assert.Equal(before, DatabaseOpenings(folder))
+    End Sub
+
     <Fact>
     Public Sub ChosenAdsAreMergedIntoTheEntryTableAndExported()
         Dim folder As String = TestProject.Open()

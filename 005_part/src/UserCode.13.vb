@@ -34,7 +34,7 @@ Partial Public Module UserCode
             For i = 0 To book.Sheets.Count - 1
                 sheetnames &= "," & book.Sheets(i).Name
             Next
-            If sheetnames.Contains(Args(2)) = False Then
+            If (sheetnames & ",").Contains("," & Args(2) & ",") = False Then
                 sheet = book.Sheets.Add(Args(2))
             Else
 
@@ -108,7 +108,7 @@ Partial Public Module UserCode
         t.AutoSizeCols(2)
         t.CreateSheetHeader(sheet, r, 0, True)
         For Each col As Col In t.Cols
-            If m.Contains("," & col.Name) Then
+            If (m & ",").Contains("," & col.Name & ",") Then
                 col.Visible = True
             Else
                 col.Visible = False
@@ -168,7 +168,7 @@ Partial Public Module UserCode
         ' The summary row is the last row already written. Its first three cells are merged under
         ' the label, and the "febl" flag sums fill columns 3 onward in the order the columns were
         ' chosen. Zero sums are left empty.
-        If CStr(t(t.Rows.Count - 1, 0)) = "最高份额客户数量" Then
+        If t.Rows.Count > 0 AndAlso CStr(t(t.Rows.Count - 1, 0)) = "最高份额客户数量" Then
             r = sheet.Rows.Count - 1
             For i = 0 To a.Length - 1
                 sheet(r, i).Style = styles(0)

@@ -41,7 +41,7 @@ Partial Public Module UserCode
 			.SpaceAfterSubtitle = CInt(Strings(15).Substring(Strings(15).IndexOf("=") + 1))
 			.PrintTitle = CBool(Strings(16).Substring(Strings(16).IndexOf("=") + 1))
 			.OnlyPrintTitleOnFirstPage = CBool(Strings(17).Substring(Strings(17).IndexOf("=") + 1))
-			.RepeatFixedRows = CBool(Strings(18).Substring(Strings(18).IndexOf("=") + 1))
+			.RepeatFixedRows = Not CBool(Strings(18).Substring(Strings(18).IndexOf("=") + 1))
 			.PageHeader = Strings(19).Substring(Strings(19).IndexOf("=") + 1) & "|" & _
 						  Strings(20).Substring(Strings(20).IndexOf("=") + 1) & "|" & _
 						  Strings(21).Substring(Strings(21).IndexOf("=") + 1)
@@ -108,6 +108,10 @@ Partial Public Module UserCode
 					Else
 						s = s & " and " & c.Name & "='" & CStr(r.Item(c.Name) & "").Replace("'", "''") & "'"
 					End If
+				ElseIf r.IsNull(c.Name) Then
+					s = s & " and " & c.Name & " Is Null"
+				ElseIf c.DataCol.IsDate Then
+					s = s & " and " & c.Name & "='" & r.Item(c.Name) & "'"
 				Else
 					s = s & " and " & c.Name & "=" & r.Item(c.Name)
 				End If
@@ -166,6 +170,10 @@ Partial Public Module UserCode
 			If c.Visible Then
 				If c.DataCol.IsString Then
 					s = s & "," & c.Name & "='" & CStr(r.Item(c.Name) & "").Replace("'", "''") & "'"
+				ElseIf r.IsNull(c.Name) Then
+					s = s & "," & c.Name & "=Null"
+				ElseIf c.DataCol.IsDate Then
+					s = s & "," & c.Name & "='" & r.Item(c.Name) & "'"
 				Else
 					s = s & "," & c.Name & "=" & r.Item(c.Name)
 				End If
@@ -195,6 +203,8 @@ Partial Public Module UserCode
 		Catch ex As Exception
 			MessageBox.Show("查询条件有误, 请重新设置! ", "信息提示", MessageBoxButtons.OK, MessageBoxIcon.Warning)
 			Return "NO"
+		Finally
+			cnn.Close()
 		End Try
 	End Function
 	Public Function ASTRFILTER(ByVal ParamArray Args() As Object)
