@@ -84,6 +84,8 @@ Public Class GlobalFunctionsTests
         Assert.Equal(9, info.PaperKind)
         Assert.Equal(25.4, info.LeftMargin)
         Assert.True(info.OnlySelectedRows)
+        ' 仅首页打印列标题=True: the column headers are not repeated on each page.
+        Assert.False(info.RepeatFixedRows)
     End Sub
 
     <Fact>

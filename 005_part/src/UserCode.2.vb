@@ -323,11 +323,11 @@ Partial Public Module UserCode
         ' Each margin setting is multiplied by 2.845 to get points, so a setting of 10 becomes
         ' 28.45.
         SetupBook.LeftMargin = CDbl(sArray(4).Substring(sArray(4).IndexOf("=") + 1)) * 2.845 '左边距
-        SetupBook.RightMargin = CDbl(sArray(5).Substring(sArray(4).IndexOf("=") + 1)) * 2.845 '右边距
-        SetupBook.TopMargin = CDbl(sArray(6).Substring(sArray(4).IndexOf("=") + 1)) * 2.845 '上边距
-        SetupBook.BottomMargin = CDbl(sArray(7).Substring(sArray(4).IndexOf("=") + 1)) * 2.845 '下边距
+        SetupBook.RightMargin = CDbl(sArray(5).Substring(sArray(5).IndexOf("=") + 1)) * 2.845 '右边距
+        SetupBook.TopMargin = CDbl(sArray(6).Substring(sArray(6).IndexOf("=") + 1)) * 2.845 '上边距
+        SetupBook.BottomMargin = CDbl(sArray(7).Substring(sArray(7).IndexOf("=") + 1)) * 2.845 '下边距
         '固定表头
-        If CBool(sArray(18).Substring(sArray(18).IndexOf("=") + 1)) Then
+        If Not CBool(sArray(18).Substring(sArray(18).IndexOf("=") + 1)) Then
             SetupBook.PrintTitleRows = objSheet.Rows(1).Address
         End If
         '页眉
