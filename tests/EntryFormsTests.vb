@@ -147,6 +147,15 @@ Public Class EntryFormsTests
         Assert.Equal(1L, TestProject.Scalar("select count(*) from ys_商品名称 where 商品名称='双门冰箱'"))
     End Sub
 
+    ''' <summary>The sizes' list is searched by height: a height typed with its unit is left out of the search.</summary>
+    <Fact>
+    Public Sub AHeightTypedWithItsUnitLeavesTheSizesListed()
+        Seed()
+        Dim e As WinForm.Form = OpenEntry()
+        Pick(e, "TextBox11", ",,2厘米", Keys.None)
+        Assert.Equal({"半版"}, Tb("录入窗口_Table1").Rows.Select(Function(r) r("规格")))
+    End Sub
+
     <Fact>
     Public Sub ABrandWithAdsIsKeptUnlessConfirmed()
         Seed()
