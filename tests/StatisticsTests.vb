@@ -86,6 +86,22 @@ Public Class StatisticsTests
     End Sub
 
     <Fact>
+    Public Sub AReportChartOfOneRowWithTwoColumnsPlottedByRowsIsExported()
+        Dim folder As String = TestProject.Open()
+        SeedAds()
+        Execute("Print_Setup")
+        Execute("Tj_fz", "统计ㄉ区域;区域;ㄉ推算费用;推算额;合计|面积;面积;合计ㄉ区域='深圳'ㄉFalseㄉFalseㄉFalseㄉFalseㄉFalseㄉFalseㄉㄉ")
+        GlobalProperties.CurrentTable = GlobalProperties.Tables("输出_Table1")
+        GlobalProperties.Tables("_查询")(0, "M") = "导出"
+        Directory.CreateDirectory(Path.Combine(folder, "Images"))
+        Dim file As String = Path.Combine(folder, "报表.xls")
+        Dialogs.Reset("=" & file)
+        ' 系列按列 unticked: each row is a series.
+        Execute("App_ToExcel", "1ㄉ1ㄉFalseㄉFalseㄉ柱形图ㄉ簇状柱形图ㄉFalseㄉFalseㄉ(1)推算额,(2)面积ㄉ(1)推算额,(2)面积ㄉㄉㄉFalseㄉㄉFalseㄉFalseㄉFalseㄉㄉFalseㄉFalseㄉ(0)区域ㄉFalseㄉㄉFalseㄉㄉFalseㄉFalse")
+        Assert.Equal("深圳", Workbook.ReadSheets(file).Single().Rows(0)("区域"))
+    End Sub
+
+    <Fact>
     Public Sub ColumnLettersAndChartTypes()
         TestProject.Open()
         Assert.Equal("A", Execute("App_ColChr", 1))

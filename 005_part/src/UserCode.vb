@@ -128,10 +128,8 @@ Partial Public Module UserCode
         chartobject = WorkSheet.ChartObjects.Add(xrk.Left, xrk.Top, chartwidth, chartheight)
 
 
-        ' Index 1 is the sheet's first drawing object. It is the new chart only if the sheet held
-        ' none before.
-        WorkSheet.DrawingObjects(1).Shadow = xszt
-        WorkSheet.DrawingObjects(1).RoundedCorners = yjxs
+        chartobject.Shadow = xszt
+        chartobject.RoundedCorners = yjxs
 
         tu = chartobject.Chart
 
@@ -188,7 +186,9 @@ Partial Public Module UserCode
             ' takes the next three slots: 16–18, then 19–21, and so on.
             Dim yslk As Integer = 15
 
-            For i = 1 To wxrgs.Length
+            ' Only series by columns are the listed columns; series by rows are left as the
+            ' chart gives them.
+            For i = 1 To If(xlzl, wxrgs.Length, 0)
                 ' Series i is paired with token i-1, so the series order must match the token
                 ' order.
                 yarrys = tu.SeriesCollection(i)
