@@ -225,7 +225,8 @@ Partial Public Module UserCode
 
             '删除分解成本值
             For iGrp As Integer = 0 To arrCity1.Length - 3
-                For Each tmpcol As Col In Obj1.Cols
+                For iDel As Integer = Obj1.Cols.Count - 1 To 0 Step -1
+                    Dim tmpcol As Col = Obj1.Cols(iDel)
                     If tmpcol.Name.Contains(arrCity1(iGrp) + "gpr") Then
                         Obj1.Cols.Remove(tmpcol.Name)
                     End If
