@@ -161,11 +161,12 @@ Partial Public Module UserCode
                 End If
                 ch.Enabled = True '主扇面在边后启用
                 ss = css.Split(",") '将多选择的数据转换成组
-                ' The trailing comma lets the last secondary name match as "name,". Every value
-                ' column also picked for the secondary axis is skipped here, so it is drawn once.
-                Dim s3 As String = css2 & ","  '主扇面序行前先寻找是否有排除的
+                ' The commas around each name let a secondary name match only whole, as ",name,".
+                ' Every value column also picked for the secondary axis is skipped here, so it is
+                ' drawn once.
+                Dim s3 As String = "," & css2 & ","  '主扇面序行前先寻找是否有排除的
                 For Each r As String In ss
-                    If Not s3.Contains(r & ",") Then
+                    If Not s3.Contains("," & r & ",") Then
                         Dim cSeries As Foxtable.WinForm.ChartSeries = ch.SeriesList.Add   '增加系列
                         cSeries.Text = r '图例
                         cSeries.Length = t.Rows.Count    '设置一组多少
@@ -223,6 +224,8 @@ Partial Public Module UserCode
                 If fmt <> "" Then
                     If f.Controls("CheckBox6").Checked = True Then
                         ch.AxisX.DateType = True
+                    Else
+                        ch.AxisX.DateType = False
                     End If
                     ch.AxisX.AnnoFormatString = fmt
                 End If

@@ -127,7 +127,7 @@ Partial Public Module UserCode
             FileSys.WriteAllText(ProjectPath & "Net\" & Args(0), vbCr & str, True)
             addlist = FileSys.ReadAllText(ProjectPath & "Net\" & Args(0))
         Else
-            addlist = list.Replace(strq, str)
+            addlist = (list & vbCr).Replace(vbCr & strq & vbCr, vbCr & str & vbCr).TrimEnd(vbCr)
         End If
         addlist = EncryptFunction.EncryptText(addlist, "YOUR_KEY_1", "YOUR_KEY_2")
         FileSys.WriteAllText(ProjectPath & "Net\" & Args(0), addlist, False)
