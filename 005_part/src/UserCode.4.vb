@@ -64,10 +64,9 @@ Partial Public Module UserCode
         i = 0
         For Each p In slFilter
             If i < slColName.Count Then
-                ' A numeric column gets a condition only when the value starts with a digit and is
-                ' a number, and the value is written unquoted. Other values for numeric columns
-                ' are ignored.
-                If Print.Cols(slColName(i)).DataCol.IsNumeric = True And Trim(p).Length > 0 And Char.IsNumber(CChar(p)) = True And IsNumeric(p) Then  '数字列对应的筛选值
+                ' A numeric column gets a condition only when the value is a number, and the value
+                ' is written unquoted. Other values for numeric columns are ignored.
+                If Print.Cols(slColName(i)).DataCol.IsNumeric = True And Trim(p).Length > 0 And IsNumeric(p) Then  '数字列对应的筛选值
                     Str = Str & " and " & slColName(i) & " = " & p
                     FilterCols = FilterCols & "," & slColName(i)
                 ElseIf Print.Cols(slColName(i)).DataCol.IsString = True And p <> "" Then  '字符列对应的筛选值

@@ -63,9 +63,10 @@ Public Module UserCode
                         e.SelectedText = "Ⅸ"
                     Case Keys.D0
                         e.SelectedText = "Ⅹ"
+                    Case Else
+                        Exit Sub
                 End Select
-                ' Cancelled for every Ctrl key in a text column, so only the digit keys produce
-                ' output.
+                ' Cancelled for the Ctrl+digit keys, so only the numeral is typed.
                 e.Cancel = True
             End If
         End If
