@@ -324,6 +324,29 @@ Public Class MaintenanceFormsTests
     End Sub
 
     <Fact>
+    Public Sub TheHistoryOfAnOrConditionIsUpdatedButForTheFirstRowWhenItIsSpared()
+        TestProject.Open()
+        TestProject.Sql("insert into ys_广告数据 (ID, 日期, 品牌) values (1, @p0, '甲品牌'), (2, @p0, '乙品牌')", #3/2/2010#)
+        LoginTests.LogIn()
+        Dialogs.Reset()
+        Dialogs.Act(Sub()
+                        Click("候选值", "Button_0c3a8e69")
+                        GlobalProperties.Forms("候选值").Close()
+                    End Sub)
+        Dialogs.Act(Sub()
+                        C("部门人员", "TextBox1").Value = "汽车部"
+                        C("部门人员", "TextBox4").Value = "品牌='甲品牌' or 品牌='乙品牌'"
+                        C("部门人员", "CheckBox1").Checked = True
+                        Click("部门人员", "Button_d9b58320")
+                        GlobalProperties.Forms("部门人员").Close()
+                    End Sub)
+        Dialogs.Answers.Enqueue("OK")
+        Dialogs.Answers.Enqueue("OK")
+        Press("Sjlr/Khzl/Khzl/Bmry")
+        Assert.Equal("1:,2:汽车部", TestProject.Scalar("select group_concat(ID || ':' || ifnull(一级部门, ''), ',') from (select * from ys_广告数据 order by ID)"))
+    End Sub
+
+    <Fact>
     Public Sub PictureSettingsAreSavedAndReadBackByTheQueryWindowsPictureColumn()
         Dim folder As String = TestProject.Open()
         Dim col As DataCol = GlobalProperties.DataTables("查询窗口_Table1").DataCols("原稿图片")

@@ -316,13 +316,20 @@ Public Class QueryReportFormsTests
         o.Controls("ComboBox2").Value = "下边"
         Assert.Equal(CompassEnum.South, ch.LegendCompass)
         Dim title As String = ""
+        Dim typed As Exception = Nothing
         Dialogs.Act(Sub()
                         title = Forms("图系").Text
                         Forms("图系").Controls("TextBox_db3e6059").Value = "推算额(元)"
+                        Try
+                            Forms("图系").Controls("TextBox_79eca0cb").Value = "-"
+                        Catch ex As Exception
+                            typed = ex
+                        End Try
                         Forms("图系").Close()
                     End Sub)
         Invoke(ch.BaseControl, "OnMouseDown", New MouseEventArgs(MouseButtons.Left, 1, 20, 100, 0))
         Assert.Equal("图系【(1)推算额】设置窗口", title)
+        Assert.Null(typed)
         Dim file = Path.Combine(folder, "图表.wmf")
         Dialogs.Reset("=" & file)
         Press(o, "Button_6e0a2cfb")

@@ -126,6 +126,14 @@ Public Class UsersAndExchangeTests
         C(Manager, "ListBox1").SelectedIndex = 0
         Raise(C(Manager, "ListBox1"), "OnDoubleClick")
         Assert.Equal("http://127.0.0.1/", C("Start", "WebBrowser1").Address)
+        Item("Sys/Tool/Web").PerformClick()
+        Click(Manager, "Button_0d2c3233")
+        C("编辑网址", "TextBox1").Value = "文档"
+        C("编辑网址", "TextBox2").Value = "127.0.0.1/Docs/Page?Id=AbC"
+        Click("编辑网址", "Button_670f074d")
+        C(Manager, "ListBox1").SelectedIndex = 1
+        Raise(C(Manager, "ListBox1"), "OnDoubleClick")
+        Assert.Equal("http://127.0.0.1/Docs/Page?Id=AbC", C("Start", "WebBrowser1").Address)
         Click("Start", "Button_c9a9b055")
         Assert.False(C("Start", "SplitContainer2").Visible)
         Dialogs.Reset()
@@ -174,6 +182,17 @@ Public Class UsersAndExchangeTests
         recipients.Value = recipients.Items(1)
         Raise(recipients, "OnLeave")
         Assert.Equal("zhang@example.com", recipients.Value)
+        ' Of two attachments, one whose name is part of the other's, the one removed goes alone.
+        Dim sheets() As String = {Path.Combine(folder, "week.xls"), Path.Combine(folder, "week.xlsx")}
+        Dim attached As Object = C(Sender, "ListBox1")
+        For Each sheet In sheets
+            File.WriteAllText(sheet, "")
+            Click(Sender, "Button_66c55141", "=" & sheet)
+        Next
+        attached.SelectedIndex = 0
+        Dialogs.Reset("OK")
+        Raise(attached, "OnDoubleClick")
+        Assert.Equal(sheets(1), attached.ComboList)
         Dim report As String = Path.Combine(folder, "report.txt")
         File.WriteAllText(report, "weekly")
         Click(Sender, "Button_66c55141", "=" & report)

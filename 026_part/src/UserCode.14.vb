@@ -133,7 +133,7 @@ Partial Public Module UserCode
             Dim ss As New SQLCommand
             ss.ConnectionName = "监测数据库"
             For Each s As String In {"黑白", "套红", "彩色", "豪华"}
-                ss.CommandText = "select case when sum(面积)=0 then 0 else sum(" & s & ")/sum(面积) end as dj from (" & str & " and " & s & ">0) A,(" & str1 & ") B where A.规格=B.规格 and A.尺寸=B.尺寸"
+                ss.CommandText = "select case when IsNull(sum(面积),0)=0 then 0 else sum(" & s & ")/sum(面积) end as dj from (" & str & " and " & s & ">0) A,(" & str1 & ") B where A.规格=B.规格 and A.尺寸=B.尺寸"
                 Tables("刊例价格_Table1").Current(s) = IIf(r.Item("广告条数") > 1, Math.Round((ss.ExecuteScalar * r.Item("面积")) / r.Item("广告条数"), 0), Math.Round(ss.ExecuteScalar * r.Item("面积"), 0))
             Next
         End If

@@ -103,8 +103,8 @@ Partial Public Module UserCode
 
     Public Sub Click_670f074d(ByVal e As Foxtable.ControlEventArgs)
         If e.Form.Controls("TextBox1").Value <> "" And e.Form.Controls("TextBox2").Value <> "" Then '网址及名称不能为空!
-            Dim str As String = e.Form.Controls("TextBox2").Value.ToLower.Trim
-            If Not str.StartsWith("http://") AndAlso Not str.StartsWith("https://") Then
+            Dim str As String = e.Form.Controls("TextBox2").Value.Trim
+            If Not str.ToLower.StartsWith("http://") AndAlso Not str.ToLower.StartsWith("https://") Then
                 str = "http://" & str
             End If
 

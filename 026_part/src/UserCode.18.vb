@@ -251,7 +251,7 @@ Partial Public Module UserCode
 			Vars("s2").FitType = FitTypeEnum.Smooth
 		ElseIf e.Sender.Value = "贝塞尔曲线" Then
 			Vars("s1").FitType = FitTypeEnum.Bezier
-			Vars("s2").FitType = FitTypeEnum.Smooth
+			Vars("s2").FitType = FitTypeEnum.Bezier
 		End If
 	End Sub
 

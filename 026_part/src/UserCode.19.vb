@@ -90,9 +90,9 @@ Partial Public Module UserCode
     ' 警告!!! 不要修改或删除下面的代码行 ！******************
     <Global.System.Diagnostics.CodeAnalysis.SuppressMessageAttribute("Microsoft.VisualBasic.CompilerServices.UsageRule", "CA1801:ReviewUnusedParameters", MessageId:="e")> Public Sub TextChanged_79eca0cb(ByVal e As Foxtable.ControlEventArgs)
 
-        ' Only a non-empty value above zero is applied. s1 and s2 always get the same offset, so
+        ' Only a number above zero is applied. s1 and s2 always get the same offset, so
         ' they stay in step.
-        If e.Sender.Text <> "" AndAlso e.Sender.Text > 0 Then
+        If IsNumeric(e.Sender.Text) AndAlso e.Sender.Text > 0 Then
             Vars.Var("s1").Offset = e.Sender.Text
             Vars.Var("s2").Offset = e.Sender.Text
         End If
@@ -224,15 +224,18 @@ Partial Public Module UserCode
         Dim str() As String = FileSys.ReadAllText(url, Text.Encoding.Default).Split("§")
         ' Both functions are added before the single Complie call, so they are compiled together
         ' before Zdy runs.
-        Functions.Add("Yjbb", str(3))
-        Functions.Add("Zdy", str(0))
-        Functions.Complie()
-        Functions.Execute("Zdy")
-        ' Removing both names afterwards frees them, so the next click can add them again from the
-        ' file as it is then.
-        Functions.Remove("Yjbb")
-        Functions.Remove("Zdy")
-        RibbonMenu.StatusBar.Reset()
+        Try
+            Functions.Add("Yjbb", str(3))
+            Functions.Add("Zdy", str(0))
+            Functions.Complie()
+            Functions.Execute("Zdy")
+        Finally
+            ' Removing both names afterwards, even when the code fails, frees them, so the next
+            ' click can add them again from the file as it is then.
+            Functions.Remove("Yjbb")
+            Functions.Remove("Zdy")
+            RibbonMenu.StatusBar.Reset()
+        End Try
 
     End Sub
 

@@ -99,9 +99,8 @@ Partial Public Module UserCode
 
             If Connections.Contains("lssj") Then
                 Connections.Delete("lssj")
-            Else
-                Connections.Add("lssj", "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & frmOFD.FileName & ";Extended Properties=""EXCEL 8.0;HDR=YES;IMEX=1""")
             End If
+            Connections.Add("lssj", "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & frmOFD.FileName & ";Extended Properties=""EXCEL 8.0;HDR=YES;IMEX=1""")
             ' Jet lists worksheets with a trailing "$".
             If Not GetTableNamesFromConnection("lssj").Contains("叠版数据$") Then
                 Connections.Delete("lssj")

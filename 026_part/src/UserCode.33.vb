@@ -129,7 +129,7 @@ Partial Public Module UserCode
 
         ' The attachment list is changed only when the user confirms with OK.
         If MR = DialogResult.OK Then
-            e.Form.Controls("ListBox1").ComboList = e.Form.Controls("ListBox1").ComboList.Replace(s, "")
+            e.Form.Controls("ListBox1").Items.Remove(s)
         End If
     End Sub
 

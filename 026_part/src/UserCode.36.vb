@@ -14,7 +14,7 @@ Partial Public Module UserCode
                 Application.DoEvents()
 
                 If e.Form.Controls("CheckBox1").Checked Then
-                    str1 = str1 & " and ID<>1"
+                    str1 = "(" & str1 & ") and ID<>1"
                 End If
                 str3 = "来源地='" & ("" & e.Form.Controls("ComboBox1").Value).Replace("'", "''") & "',一级部门='" & ("" & e.Form.Controls("TextBox1").Value).Replace("'", "''") & "',二级部门='" & ("" & e.Form.Controls("TextBox2").Value).Replace("'", "''") & "',三级部门='" & ("" & e.Form.Controls("TextBox3").Value).Replace("'", "''") & "'"
                 str2 = "update ys_广告数据 set " & str3 & " where " & str1
