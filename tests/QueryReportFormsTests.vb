@@ -207,6 +207,18 @@ Public Class QueryReportFormsTests
         Click(Forms("输出").Controls("TreeView1").Nodes("fz").Nodes(0), 2)
         Press(f, "Button1")
         Assert.Equal(first, columns())
+        ' A second item saved and the first deleted: the second reopens from the list file.
+        f.Close()
+        f = NewStatistic("fz", "分组统计_Table1;媒体名称;媒体;", "分组统计_Table2;面积;面积;合计")
+        f.Controls("TextBox3").Value = "媒体面积"
+        Refused("信息提示|当前设置保存成功! ", Sub() Press(f, "Button4"))
+        f.Close()
+        Dim tv As WinForm.TreeView = Forms("输出").Controls("TreeView1")
+        tv.SelectedNode = tv.Nodes("fz").Nodes(0)
+        Dialogs.Reset("OK")
+        Press(Forms("输出"), "Button_6e9501c9")
+        Click(tv.Nodes("fz").Nodes(0), 2)
+        Assert.Equal("媒体面积", f.Controls("TextBox3").Value)
     End Sub
 
     <Fact>

@@ -45,12 +45,12 @@ Partial Public Module UserCode
 					' unreadable on the next load.
 					FileContext = FileSys.ReadAllText(ProjectPath & "Net\" & FileName)
 
-					FileContext = EncryptFunction.DecryptText(FileContext,"KEY_PLACEHOLDER","SALT_PLACEHOLDER")
+					FileContext = EncryptFunction.DecryptText(FileContext,"YOUR_KEY_1","YOUR_KEY_2")
 					' Entries are separated by a carriage return, so the entry for this node index
 					' is removed together with the CR in front of it. Every identical occurrence
 					' is removed, not just the first.
 					FileContext = FileContext.Replace(ChrW(13)&Functions.Execute("MailStr",TreeView1.SelectedNode.Index,FileName),"")
-					FileContext = EncryptFunction.EncryptText(FileContext,"KEY_PLACEHOLDER","SALT_PLACEHOLDER")
+					FileContext = EncryptFunction.EncryptText(FileContext,"YOUR_KEY_1","YOUR_KEY_2")
 					' The false argument overwrites the file instead of appending to it.
 					FileSys.WriteAllText(ProjectPath & "Net\" & FileName,FileContext,false)
 					' The tree node is removed only after the file is written, so the tree and the
