@@ -192,7 +192,7 @@ Partial Public Module UserCode
             tjb2.Filter = Vars.Var("Rqqx") & " and " & Vars.Var("Mtqx") & " and " & Vars.Var("Hyqx") & " and " & Vars.Var("Bmqx")
         Else
             ' The extra filter is appended only when it is not empty.
-            tjb2.Filter = Vars.Var("Rqqx") & " and " & Vars.Var("Mtqx") & " and " & Vars.Var("Hyqx") & " and " & Vars.Var("Bmqx") & " and " & str_sql
+            tjb2.Filter = Vars.Var("Rqqx") & " and " & Vars.Var("Mtqx") & " and " & Vars.Var("Hyqx") & " and " & Vars.Var("Bmqx") & " and (" & str_sql & ")"
         End If
 
         tjb2.GroupProportion = CBool(strArgs(4))

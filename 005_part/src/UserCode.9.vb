@@ -121,7 +121,7 @@ Partial Public Module UserCode
                 TableBuilder.Filter = Vars.Var("Rqqx") & " and " & Vars.Var("Mtqx") & " and " & Vars.Var("Hyqx") & " and " & Vars.Var("Bmqx")
 
             Case Else
-                TableBuilder.Filter = Vars.Var("Rqqx") & " and " & Vars.Var("Mtqx") & " and " & Vars.Var("Hyqx") & " and " & Vars.Var("Bmqx") & " and " & DCLArr(4)
+                TableBuilder.Filter = Vars.Var("Rqqx") & " and " & Vars.Var("Mtqx") & " and " & Vars.Var("Hyqx") & " and " & Vars.Var("Bmqx") & " and (" & DCLArr(4) & ")"
         End Select
         TableBuilder.HorizontalTotal = DCLArr(5)
         TableBuilder.VerticalTotal = DCLArr(6)

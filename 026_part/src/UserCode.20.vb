@@ -202,7 +202,7 @@ Partial Public Module UserCode
             Exit Sub
         End If
 
-        TJ = TJ & " and " & Vars("Rqqx") & " and " & Vars("Mtqx") & " and " & Vars("Hyqx") & " and " & Vars("Bmqx")
+        TJ = "(" & TJ & ") and " & Vars("Rqqx") & " and " & Vars("Mtqx") & " and " & Vars("Hyqx") & " and " & Vars("Bmqx")
 
         Dt = Functions.Execute("Data", "select count(*) as A from ys_广告数据 where " & TJ)
 
@@ -244,7 +244,7 @@ Partial Public Module UserCode
     ''' <param name="e">事件参数</param>
     Public Sub ValueChanged_886bb1b1(ByVal e As Foxtable.ControlEventArgs)
 
-        Dim Out As String
+        Dim Out As String = ""
 
         Dim Vals As String = e.Sender.Value
 

@@ -15,7 +15,7 @@ Partial Public Module UserCode
             Exit Sub
         End If
 
-        Filter = Filter & " and " & Foxtable.GlobalProperties.Vars("Rqqx") & " and " & Foxtable.GlobalProperties.Vars("Mtqx") & " and " & Foxtable.GlobalProperties.Vars("Hyqx") & " and " & Foxtable.GlobalProperties.Vars("Bmqx")
+        Filter = "(" & Filter & ") and " & Foxtable.GlobalProperties.Vars("Rqqx") & " and " & Foxtable.GlobalProperties.Vars("Mtqx") & " and " & Foxtable.GlobalProperties.Vars("Hyqx") & " and " & Foxtable.GlobalProperties.Vars("Bmqx")
         Dim Dt As Foxtable.DataTable
         Dt = Foxtable.GlobalProperties.Functions.Execute("Data", "select count(*) as A from ys_广告数据 where " + Filter)
 

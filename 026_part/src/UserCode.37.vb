@@ -31,7 +31,7 @@ Partial Public Module UserCode
         If strWhere = "" Then
             strWhere = GlobalProperties.Vars.Var("Rqqx") & " and " & GlobalProperties.Vars.Var("Mtqx") & " and " & GlobalProperties.Vars.Var("Hyqx") & " and " & GlobalProperties.Vars.Var("Bmqx")
         Else
-            strWhere = strWhere & " and " & GlobalProperties.Vars.Var("Rqqx") & " and " & GlobalProperties.Vars.Var("Mtqx") & " and " & GlobalProperties.Vars.Var("Hyqx") & " and " & GlobalProperties.Vars.Var("Bmqx")
+            strWhere = "(" & strWhere & ") and " & GlobalProperties.Vars.Var("Rqqx") & " and " & GlobalProperties.Vars.Var("Mtqx") & " and " & GlobalProperties.Vars.Var("Hyqx") & " and " & GlobalProperties.Vars.Var("Bmqx")
             If (GlobalProperties.Functions.Execute("SQL", strWhere) = "NO") Then
                 Exit Sub
             End If

@@ -18,7 +18,7 @@ Partial Public Module UserCode
         Else
             If Functions.Execute("SQL", Tx) = "NO" Then
             Else
-                Tx = Tx & " and " & Var("Rqqx") & " and " & Var("Mtqx") & " and " & Var("Hyqx") & " and " & Var("Bmqx")
+                Tx = "(" & Tx & ") and " & Var("Rqqx") & " and " & Var("Mtqx") & " and " & Var("Hyqx") & " and " & Var("Bmqx")
                 RibbonMenu.StatusBar.Message2 = "正在执行查询, 请稍候...".PadLeft(30)
                 Application.DoEvents()
                 dt = Functions.Execute("Data", "select count(*) as A from ys_广告数据 where " & Tx)
