@@ -261,10 +261,12 @@ Public Class EntryFormsTests
         For i As Integer = 1 To 25
             Ins("ys_广告数据", "区域,日期,品牌,备注", "广州", #3/2/2010#, "品牌" & i, "备注" & i)
         Next
+        ' An ad after the user's date range, that an Or in the condition does not bring in.
+        Ins("ys_广告数据", "区域,日期,品牌,备注", "深圳", #3/2/2012#, "品牌26", "备注26")
         LoginTests.LogIn()
         Rb("Edit/Bjsh/Bjsh")
         Dim w As WinForm.Form = F("编辑审核主窗口")
-        w.Controls("TextBox1").Value = "区域='广州'"
+        w.Controls("TextBox1").Value = "区域='深圳' or 区域='广州'"
         w.Controls("Button_91c7540b").PerformClick()
         Pick(w, "NumericComboBox1", "5", Keys.None)
         Dialogs.Reset("OK")
@@ -276,6 +278,10 @@ Public Class EntryFormsTests
         Dim t As Table = Tb("编辑审核主窗口_Table1")
         Assert.Equal("品牌11", t(0, "品牌"))
         w.Controls("Button_4c98b881").PerformClick()
+        Assert.Equal(5, t.Count)
+        Dialogs.Reset("OK")
+        w.Controls("Button_4c98b881").PerformClick()
+        Assert.Equal("信息提示|已经到了最后一页! ", Dialogs.Seen.Single())
         Assert.Equal(5, t.Count)
         t.Rows(0).Checked = True
         Dialogs.Reset("OK")
