@@ -257,6 +257,29 @@ Public Class MaintenanceFormsTests
         Assert.Equal({"信息提示|起止日期至少要输入一项! ", "信息提示|请先勾选需要调整的数据记录! "}, {Dialogs.Seen.First(), Dialogs.Seen.Last()})
     End Sub
 
+    ''' <summary>Two rows of one brand and department, of two third-level industries, moved to another department.</summary>
+    <Fact>
+    Public Sub BrandsMovedTogetherToADepartmentKeepOneLink()
+        TestProject.Open()
+        TestProject.Sql("insert into 采集_行业列表 (一级行业, 二级行业, 三级行业) values ('房地产', '住宅', '楼盘'), ('房地产', '住宅', '别墅')")
+        TestProject.Sql("insert into ys_客户资料 (客户类型, 品牌, 一级行业, 二级行业, 三级行业, 广告主) values " &
+                        "('非代理', '甲品牌', '房地产', '住宅', '楼盘', '甲公司'), ('非代理', '甲品牌', '房地产', '住宅', '别墅', '甲公司')")
+        TestProject.Sql("insert into ys_品牌部门 (品牌, 一级行业, 二级行业, 来源地, 一级部门) values ('甲品牌', '房地产', '住宅', '广州', '地产部')")
+        TestProject.Sql("insert into 采集_部门 (来源地, 一级部门) values ('广州', '地产部'), ('广州', '汽车部')")
+        LoginTests.LogIn()
+        Press("Sjlr/Ppgl/Hygl")
+        C("品牌管理", "TreeView1").Nodes("房地产").Checked = True
+        Click("品牌管理", "Button_7932a6ab")
+        For Each r As Row In Tb("品牌管理_Table1").Rows
+            r.Checked = True
+        Next
+        Dialogs.Reset("OK", "OK")
+        Click("品牌管理", "Button_c3fda4cf")
+        Tb("批量调整_Table1").Position = Tb("批量调整_Table1").FindRow("一级部门='汽车部'")
+        Click("批量调整", "Button_b8a775d9")
+        Assert.Equal("广州汽车部", TestProject.Scalar("select group_concat(来源地 || 一级部门) from ys_品牌部门"))
+    End Sub
+
     <Fact>
     Public Sub ACustomerIsAddedWithItsDepartmentAndEditedAndADepartmentGetsItsStaff()
         Dim folder As String = TestProject.Open()

@@ -59,10 +59,10 @@ Partial Public Module UserCode
                     Dim sumField As String = IIf(kh(2) = "True", "刊例费用", "推算费用") '设置金额
                     Dim s1 As String = Vars.Var("Rqqx") & " and " & Vars.Var("Mtqx") & " and " & Vars.Var("Hyqx") & " and " & Vars.Var("Bmqx") & " and " & khField & "<>'未监测' and " & sumField & ">0 and 区域='" & Replace(tt(0), "'", "''") & "' and 广告类型 in (" & InListText(tt(1)) & ") And 日期>='" & rq(0) & "' and 日期<='" & rq(1) & "'"
                     Dim DbSourceStr As String = "(select 区域,媒体名称,一级行业 as 行业," & khField & " as 客户,sum(面积) As 面积,sum(刊例费用) As 刊例费用,sum(推算费用) As 推算费用 from YS_广告数据 where " & s1 & " group by 区域,媒体名称,一级行业," & khField & ") A"
-                    ' The comparison filter is made by swapping the statistic-period date literals
-                    ' in s1 for the comparison-period ones, so every other condition stays the
+                    ' The comparison filter is made by swapping the statistic-period date range
+                    ' in s1 for the comparison-period one, so every other condition stays the
                     ' same as in s1.
-                    Dim s2 As String = s1.Replace(rq(0), rq(2)).Replace(rq(1), rq(3))
+                    Dim s2 As String = s1.Replace("日期>='" & rq(0) & "' and 日期<='" & rq(1) & "'", "日期>='" & rq(2) & "' and 日期<='" & rq(3) & "'")
                     ' s1 appears verbatim inside DbSourceStr, so this gives the same per-customer
                     ' aggregation over the comparison period.
                     Dim DbSourceStr2 As String = DbSourceStr.Replace(s1, s2)

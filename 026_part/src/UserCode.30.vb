@@ -95,12 +95,13 @@ Partial Public Module UserCode
                 bh = Functions.Execute("StrFilter", row, "品牌,一级行业,二级行业,来源地,一级部门,二级部门,三级部门")
                 SQL3 = "select * from ys_品牌部门 where " & bh
                 dt3 = Functions.Execute("Data", SQL3)
-                ' Update the existing link if there is one; otherwise insert a new one. This gives
-                ' at most one link per matching brand and industry without a duplicate insert.
+                ' Update the existing link if there is one; otherwise insert a new one, unless an
+                ' earlier checked row of the same brand and industry already moved the link to the
+                ' target department. This gives at most one link per brand and industry.
                 If dt3.DataRows.Count > 0 Then
                     sql = "update ys_品牌部门 set 来源地='" & CStr(CurrentRow("来源地") & "").Replace("'", "''") & "',一级部门='" & CStr(CurrentRow("一级部门") & "").Replace("'", "''") & "',二级部门='" & CStr(CurrentRow("二级部门") & "").Replace("'", "''") & "',三级部门='" & CStr(CurrentRow("三级部门") & "").Replace("'", "''") & "' where " & bh
                     Functions.Execute("Command", sql)
-                Else
+                ElseIf Functions.Execute("Data", "select * from ys_品牌部门 where " & Functions.Execute("StrFilter", row, "品牌,一级行业,二级行业") & " and " & Functions.Execute("StrFilter", CurrentRow, "来源地,一级部门,二级部门,三级部门")).DataRows.Count = 0 Then
                     ' The industry comes from the checked row, because department mode never
                     ' changes it. The department comes from the target row.
                     sql = "insert into ys_品牌部门(品牌,一级行业,二级行业,来源地,一级部门,二级部门,三级部门) Values('" & CStr(row("品牌") & "").Replace("'", "''") &

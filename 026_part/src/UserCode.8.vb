@@ -66,7 +66,7 @@ Partial Public Module UserCode
 
     Public Sub SelectedIndexChanged_2f7a382c(ByVal e As Foxtable.ControlEventArgs)
         If e.Sender.SelectedIndex = 1 Then
-            Dim dt1, dt2 As String
+            Dim dt1 As String = "", dt2 As String = ""
             For Each n As Foxtable.Col In Tables("输出_Table1").Cols
                 If n.Visible Then
                     If n.DataCol.IsNumeric Then
