@@ -112,6 +112,44 @@ Public Class QueryReportFormsTests
         Assert.Equal({"A", "A"}, Tables("查询窗口_Table1").Rows.Select(Function(r) r("品牌")))
     End Sub
 
+    ''' <summary>D's ad lies after the user's date range: an Or in a typed condition does not bring it in.</summary>
+    <Fact>
+    Public Sub AConditionWithOrKeepsToTheUsersDatesInQueriesAndStatistics()
+        Start()
+        TestProject.Sql("insert into ys_广告数据 (区域, 媒体名称, 日期, 品牌, 推算费用) values (@p0, @p1, @p2, 'D', 10)", "广州", "新快报", #3/2/2012#)
+        Press("Cxtj/Cx/Ggcx")
+        Dim q = Shown("查询窗口")
+        q.Controls("TextBox3").Value = "品牌='D' or 品牌='A'"
+        Press(q, "Button_e08b4b3a")
+        Assert.Equal({"A", "A"}, Tables("查询窗口_Table1").Rows.Select(Function(r) r("品牌")))
+        Dim f = NewStatistic("fz", "分组统计_Table1;媒体名称;媒体;", "分组统计_Table2;推算费用;推算额;合计")
+        f.Controls("TextBox1").Value = "品牌='A' or 品牌='D'"
+        Press(f, "Button1")
+        Assert.Equal({"羊城晚报"}, Tables("输出_Table1").Rows.Select(Function(r) r("媒体")))
+        f = NewStatistic("jc", "交叉统计_Table1;媒体名称;媒体;", "交叉统计_Table2;品牌;品牌;", "交叉统计_Table3;推算费用;推算额;累计值")
+        f.Controls("TextBox1").Value = "品牌='A' or 品牌='D'"
+        Press(f, "Button1")
+        Assert.Equal({"羊城晚报"}, Tables("输出_Table1").Rows.Select(Function(r) r("媒体")))
+    End Sub
+
+    <Fact>
+    Public Sub TheDetailQueryStopsAtItsLastPage()
+        Start()
+        For i As Integer = 1 To 10
+            TestProject.Sql("insert into ys_广告数据 (区域, 媒体名称, 日期, 品牌) values (@p0, @p1, @p2, 'A')", "广州", "羊城晚报", #3/4/2010#)
+        Next
+        Press("Cxtj/Cx/Ggcx")
+        Dim q = Shown("查询窗口")
+        q.Controls("TextBox3").Value = "品牌='A'"
+        Press(q, "Button_e08b4b3a")
+        q.Controls("NumericComboBox1").Focus()
+        q.Controls("NumericComboBox1").Value = 10
+        q.Controls("NumericComboBox2").Focus()
+        q.Controls("NumericComboBox2").Value = 2
+        Refused("信息提示|已经到了最后一页! ", Sub() Press(q, "Button_624e0078"))
+        Assert.Equal(2, Tables("查询窗口_Table1").Rows.Count)
+    End Sub
+
     <Fact>
     Public Sub AColumnViewIsSavedByNameAndApplied()
         Dim folder = Start()
@@ -255,6 +293,23 @@ Public Class QueryReportFormsTests
         Assert.Equal(0, Tables("客户明细_Table7").Rows.Count)
     End Sub
 
+    <Fact>
+    Public Sub CustomersOfASingleDayAreComparedOverTheWholeComparisonPeriod()
+        Start()
+        TestProject.Sql("update ys_广告数据 set 广告类型='普通'")
+        Press("Cxtj/Tj/Tjfx")
+        Dim kh As WinForm.TreeNode = Shown("输出").Controls("TreeView1").Nodes("kh")
+        Click(kh.Nodes("kh0"), 2)
+        Dim f = Forms("统计设置")
+        Sets(f, "ComboBox1", "广州", "CheckedComboBox1", "普通", "DateTimePicker1", #3/2/2010#, "DateTimePicker2", #3/2/2010#, "DateTimePicker3", #1/1/2011#, "DateTimePicker4", #2/28/2011#)
+        f.Controls("RadioButton1").Checked = True
+        Press(f, "Button_9fee89f0")
+        Click(kh.Nodes("kh2"), 2)
+        Dim t = Tables("输出_Table1")
+        Dim r = t.Rows(t.FindRow("媒体名称='羊城晚报' and 行业类别='小计'"))
+        Assert.Equal({"1", "0"}, {"稳定客户_客户数_值", "新增客户_客户数_值"}.Select(Function(c) CStr(r(c))))
+    End Sub
+
     ''' <summary>The key customers' settings list is numbered and grown from its menu; the shares are drawn as percentages.</summary>
     <Fact>
     Public Sub KeyCustomersAreSetThroughTheListsMenuAndShownAsShares()
@@ -328,6 +383,55 @@ Public Class QueryReportFormsTests
         Press(o, "Button_6e0a2cfb")
         Assert.True(IO.File.Exists(file))
         Assert.Equal("推算额(元)", o.Controls("Chart2").SeriesList(0).Text)
+    End Sub
+
+    <Fact>
+    Public Sub TheChartTabTakesAnOutputViewWithoutNumbers()
+        Start()
+        Press(NewStatistic("fz", "分组统计_Table1;媒体名称;媒体;", "分组统计_Table2;推算费用;推算额;合计"), "Button1")
+        Dim o = Forms("输出")
+        Press(o, "Button_3143c4fc")
+        Dim m = Forms("交流管理窗口")
+        Press(m, "Button_0d2c3233")
+        Dim v = Forms("视图")
+        v.Controls("TextBox1").Value = "媒体"
+        Press(v, "Button_cb16d974")
+        Tables("视图_Table1").Rows(0)("显示") = True
+        Press(v, "Button_8acac327")
+        Dim list As WinForm.ListBox = m.Controls("ListBox1")
+        list.SelectedIndex = 0
+        Invoke(list.BaseControl, "OnDoubleClick", EventArgs.Empty)
+        o.Controls("TabControl1").SelectedIndex = 1
+        Assert.Equal("", o.Controls("CheckedComboBox1").ComboList)
+        o.Controls("ComboBox1").Value = "(0)媒体"
+        Assert.Equal("", o.Controls("CheckedComboBox1").ComboList)
+    End Sub
+
+    ''' <summary>The look of 推算额, on the secondary axis, is saved before the series itself is.</summary>
+    <Fact>
+    Public Sub ASeriesWhoseLookWasSavedFirstOpensAgainAndIsExported()
+        Dim folder = Start()
+        Press(NewStatistic("fz", "分组统计_Table1;媒体名称;媒体;", "分组统计_Table2;推算费用;推算额;合计", "分组统计_Table2;面积;面积;合计"), "Button1")
+        Press("Cxtj/Tj/Tbsz")
+        Dim s = Forms("图表设置")
+        Sets(s, "ComboBox1", "柱形图", "CheckedComboBox1", "(1)推算额,(2)面积", "CheckedComboBox3", "(1)推算额", "CheckBox10", True)
+        Press(s, "Button_0a3c20eb")
+        Dim list As WinForm.ListBox = s.Controls("ListBox2")
+        list.SelectedIndex = 0
+        Invoke(list.BaseControl, "OnDoubleClick", EventArgs.Empty)
+        Press(Forms("图表数据系列"), "Button_1d7d9bfa")
+        Press(Forms("图表外观"), "Button_a3a54d97")
+        Forms("图表数据系列").Close()
+        Invoke(list.BaseControl, "OnDoubleClick", EventArgs.Empty)
+        Assert.Equal("推算额", Forms("图表数据系列").Controls("TextBox1").Value)
+        Forms("图表数据系列").Close()
+        For Each type In {"柱形图", "饼图"}
+            s.Controls("ComboBox1").Value = type
+            Press(s, "Button_0a3c20eb")
+            Dialogs.Reset("=" & Path.Combine(folder, type & ".xls"))
+            Press(s, "Button8")
+            Assert.True(File.Exists(Path.Combine(folder, type & ".xls")))
+        Next
     End Sub
 
     <Fact>

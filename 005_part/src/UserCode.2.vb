@@ -197,9 +197,10 @@ Partial Public Module UserCode
         Dim strWgszInfoA As String() = strWgszInfo(1).Split(",")
 
         Dim UsedLeft As String = "N"
-        If strWgszInfoA(2) = True Or strWgszInfoA(3) = True Or strWgszInfoA(4) = True Then '文字标注
+        If strWgszInfo(1) > "" AndAlso (strWgszInfoA(2) = True Or strWgszInfoA(3) = True Or strWgszInfoA(4) = True) Then '文字标注
             ' Field 2 maps to ShowCategoryName, 3 to ShowValue and 4 to ShowPercentage. The file
-            ' needs at least two "ㄉ" parts and nine comma fields in the second.
+            ' needs at least two "ㄉ" parts and, unless the second is still empty, nine comma
+            ' fields in it.
             bSerie.ApplyDataLabels(Excel.XlDataLabelsType.xlDataLabelsShowValue, , True, , , strWgszInfoA(2), strWgszInfoA(3), strWgszInfoA(4))
             If strWgszInfoA(3) = True And strWgszInfoA(5) > "" Then
                 ' Inserts the current format after each "]0" and appends it as the last section.
@@ -215,13 +216,14 @@ Partial Public Module UserCode
         ' The name passed on starts with "Y" when labels were applied and with "N" otherwise.
         GlobalProperties.Functions.Execute("App_Wgsz", UsedLeft & "数据系列_" & bSerie.Name, vBook, bSerie, Args(3), Args(4), Args(5))
 
-        If strWgszInfoA(6) = True Then '系列分割
+        If strWgszInfo(1) > "" AndAlso strWgszInfoA(6) = True Then '系列分割
             ' The parent is the series' chart group, and field 7 becomes its split value.
             bSerie.Parent.SplitValue = strWgszInfoA(7)
         End If
 
-        ' Always set, unlike the split value, which is set only when field 6 is true.
-        bSerie.Parent.VaryByCategories = strWgszInfoA(8)
+        ' Set whenever the second part is saved, unlike the split value, which is set only when
+        ' field 6 is true.
+        If strWgszInfo(1) > "" Then bSerie.Parent.VaryByCategories = strWgszInfoA(8)
 
     End Function
 

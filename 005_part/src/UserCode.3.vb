@@ -75,7 +75,7 @@ Partial Public Module UserCode
     If Args(0).Contains("数据系列") Then
       Dim SL() As String = FileSys.ReadAllText(WJADD).Split("ㄉ")
       SL = SL(1).Split(",")
-      If SL(1) = 4 Or SL(1) = 63 Or SL(1) = 64 Or SL(1) = 65 Or SL(1) = 66 Or SL(1) = 67 Then
+      If SL.Length > 1 AndAlso (SL(1) = 4 Or SL(1) = 63 Or SL(1) = 64 Or SL(1) = 65 Or SL(1) = 66 Or SL(1) = 67) Then
         KJ.Border.ColorIndex = Args(5)
         XS = "N"
       End If

@@ -213,10 +213,10 @@ Partial Public Module UserCode
                     yarrys.ChartType = zf
                 Else
                     yarrys.AxisGroup = Excel.XlAxisGroup.xlSecondary
-                    If FileSys.FileExists(xlfxlss) Then
+                    If FileSys.FileExists(xlfxlss) AndAlso Not FileSys.ReadAllText(xlfxlss).EndsWith("ㄉ") Then
                         ' In the saved file, the second "ㄉ" part is a comma list whose item 1 is
-                        ' the chart type code. If there is no file, the series keeps the main
-                        ' chart type.
+                        ' the chart type code. If there is no file, or that part is still empty,
+                        ' the series keeps the main chart type.
                         wjnr = FileSys.ReadAllText(xlfxlss).Split("ㄉ")
                         hanghangsxt = wjnr(1).Split(",")
                         zf = hanghangsxt(1)
@@ -230,7 +230,7 @@ Partial Public Module UserCode
             xlfxlss = ProjectPath & "Net\Chart\数据系列_" & wxrgs(0).Substring(wxrgs(0).LastIndexOf(")") + 1) & ".txt"
             yarrys = tu.SeriesCollection(1)
 
-            If FileSys.FileExists(xlfxlss) Then
+            If FileSys.FileExists(xlfxlss) AndAlso Not FileSys.ReadAllText(xlfxlss).EndsWith("ㄉ") Then
                 bingtunr = FileSys.ReadAllText(xlfxlss).Split("ㄉ")
                 ' Items 2–4 switch on category, value and percentage labels; item 6 enables the
                 ' split and item 7 is its value.

@@ -298,7 +298,9 @@ Partial Public Module UserCode
         Dim strT As String
         strT = ProjectPath + "Net\Chart\数据系列_" + Name + ".txt"
         Dim values As String
-        If FileSys.FileExists(strT) Then
+        ' A file whose section after ㄉ is still empty (the look was saved before the series)
+        ' is taken as no file.
+        If FileSys.FileExists(strT) AndAlso Not FileSys.ReadAllText(strT).EndsWith("ㄉ") Then
             values = FileSys.ReadAllText(strT)
             Dim strSerials() As String
             strSerials = values.Split("ㄉ")
