@@ -81,7 +81,7 @@ Partial Public Module UserCode
         Dim t As Foxtable.DataTable
         t = GlobalProperties.DataTables("编辑审核主窗口_Table1")'Table1代表主窗口上的表格名称
         Dim p As Integer = e.Form.Controls("NumericComboBox2").Value
-        If p = t.TotalPages Then
+        If p = t.TotalPages + 1.0 Then
             e.Cancel = True  '取消数据更新
             MessageBox.Show("已经到了最后一页! ", "信息提示", MessageBoxButtons.OK, MessageBoxIcon.Warning)
         Else

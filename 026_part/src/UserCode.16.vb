@@ -167,8 +167,8 @@ Partial Public Module UserCode
     Public Sub Click_624e0078(ByVal e As Foxtable.ControlEventArgs)
         Dim dt As Foxtable.DataTable = DataTables("查询窗口_Table1")
         Dim currentpa As Integer = e.Form.Controls("NumericComboBox2").Value
-        ' Paging stops once the displayed number reaches TotalPages, the last page.
-        If currentpa = dt.TotalPages Then
+        ' Paging stops once the displayed number reaches TotalPages + 1.
+        If currentpa = dt.TotalPages + 1 Then
             e.Cancel = True
             MessageBox.Show("已经到了最后一页! ", "信息提示", MessageBoxButtons.OK, MessageBoxIcon.Warning)
             Exit Sub

@@ -283,7 +283,7 @@ Partial Public Module UserCode
 	Sub Validating_f6fdc2b9(ByVal e As ControlEventArgs)
 
 		Dim t As DataTable = Datatables("编辑审核主窗口_Table1")
-		If e.Sender.Value<1 Or e.Sender.Value>t.TotalPages Then
+		If e.Sender.Value<1 Or e.Sender.Value>t.TotalPages+1 Then
 			e.Cancel = True
 			MessageBox.Show("您刚才输入的页码已经超出数据范围! ","信息提示",MessageBoxButtons.OK,MessageBoxIcon.Exclamation)
 		Else

@@ -80,12 +80,12 @@ Namespace Foxtable
         ''' <summary>The grid styles: only the colours the code sets are held.</summary>
         Public ReadOnly Property SysStyles As New StyleCollection
         Public Property LoadPage As Integer
-        ''' <summary>For a table loaded a page at a time (LoadTop rows a page): the number of pages.</summary>
+        ''' <summary>For a table loaded a page at a time (LoadTop rows a page): the number of pages less one.</summary>
         Public ReadOnly Property TotalPages As Integer
             Get
                 If SourceName = "" OrElse PageRows <= 0 Then Return 0
                 Dim n As Integer = CInt(SqlLayer.Query(SourceName, "select count(*) from [" & SourceTable & "]" & If(LoadFilter <> "", " where " & LoadFilter, "")).Rows(0)(0))
-                Return (n + PageRows - 1) \ PageRows
+                Return Math.Max(0, (n - 1) \ PageRows)
             End Get
         End Property
 
