@@ -290,25 +290,6 @@ Public Class UsersAndExchangeTests
     End Function
 
     <Fact>
-    Public Sub AMergeConditionIsCheckedWithoutHoldingTheDatabaseOpen()
-        Dim folder As String = TestProject.Open()
-        TestProject.Sql("insert into ys_广告数据 (日期, 品牌) values (@p0, @p1)", #3/2/2010#, "甲牌")
-        TestProject.Sql("insert into 采集_媒体列表 (区域, 媒体名称) values (@p0, @p1); insert into 采集_价格体系 (区域, 媒体名称, 起, 止) values (@p0, @p1, @p2, @p3)",
-                        "广州", "羊城晚报", #1/1/2010#, #12/31/2010#)
-        LoginTests.LogIn()
-        C("主窗口", "DateTimePicker1").Value = #3/4/2010#
-        C("主窗口", "ComboBox1").Value = "广州"
-        C("主窗口", "ComboBox2").Value = "羊城晚报"
-        Click("主窗口", "Button_c1555b9f")
-        Click("主窗口", "Button_cbe5a44f")
-        C("数据合并", "TextBox1").Value = "品牌='甲牌'"
-        Dim before As Integer = DatabaseOpenings(folder)
-        Click("数据合并", "Button_86a7803a")
-        Assert.Equal(1, Tables("数据合并_Table1").Rows.Count)
-        Assert.Equal(before, DatabaseOpenings(folder))
-    End Sub
-
-    <Fact>
     Public Sub ChosenAdsAreMergedIntoTheEntryTableAndExported()
         Dim folder As String = TestProject.Open()
         TestProject.Sql("insert into ys_广告数据 (日期, 品牌) values (@p0, @p1), (@p2, @p3), (@p4, @p5)", #3/2/2010#, "甲牌", #3/3/2010#, "乙牌", #3/2/2012#, "丙牌")
@@ -322,9 +303,12 @@ Public Class UsersAndExchangeTests
         Click("主窗口", "Button_cbe5a44f")
         Assert.Equal("警告|请先设置合并条件! ", Click("数据合并", "Button_86a7803a"))
         ' 丙牌's ad lies after the user's date range: an Or in the condition does not bring it in.
+        ' The condition is checked without holding the database open.
         C("数据合并", "TextBox1").Value = "品牌='丙牌' or 品牌='甲牌'"
+        Dim before As Integer = DatabaseOpenings(folder)
         Click("数据合并", "Button_86a7803a")
         Assert.Equal({"甲牌"}, Tables("数据合并_Table1").Rows.Select(Function(r) r("品牌")))
+        Assert.Equal(before, DatabaseOpenings(folder))
         Click("数据合并", "Button_b8bb9dce")
         C("查询条件", "TextBox4").Value = "甲牌"
         Click("查询条件", "Button_ff698bba")
