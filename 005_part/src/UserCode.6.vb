@@ -145,10 +145,9 @@ Partial Public Module UserCode
                     End Select
                     contextmenu = ContextMenus.Items(sName)
                     For Each mItem As Object In contextmenu.Items
-                        ' This is also a substring test, so an item is enabled when its text
-                        ' appears anywhere in the second field. Fields after the second are
-                        ' ignored.
-                        If strItemArray(1).Contains(mItem.Text) Then
+                        ' An item is enabled when its whole text is the second field. Fields
+                        ' after the second are ignored.
+                        If strItemArray(1) = mItem.Text Then
                             Functions.Execute("Menu_YM", mItem, True)
                         End If
                     Next

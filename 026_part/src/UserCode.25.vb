@@ -49,7 +49,7 @@ Partial Public Module UserCode
                     For i As Integer = 0 To 3
                         rq(i) = Replace(tjqj(i), "'", "''")
                     Next
-                    Dim kh(4) As String '客户设置: 广告主, 刊例费用, 推算费用, 台台统计
+                    Dim kh(4) As String '客户设置: 品牌, 广告主, 刊例费用, 推算费用
                     For i As Integer = 0 To 3
                         kh(i) = t(i + 6)
                     Next
