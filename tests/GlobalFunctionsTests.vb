@@ -32,13 +32,12 @@ Public Class GlobalFunctionsTests
         Assert.False(tabs("Cxtj").Enabled)
         Assert.True(GlobalProperties.Forms("主窗口").Controls("Button1").Enabled)
         Assert.False(GlobalProperties.Forms("主窗口").Controls("Button13").Enabled)
-        GlobalProperties.Vars("Yjqx") = "单元格;复制|单元格;排序筛选开关"
+        GlobalProperties.Vars("Yjqx") = "单元格;复制|单元格;筛选"
         Execute("Menu_YJ")
         Dim cell = GlobalProperties.ContextMenus("Cell")
         Assert.True(cell("Copy").Enabled)
         Assert.False(cell("Cut").Enabled)
-        Assert.True(cell("ToggleSortAndFilter").Enabled)
-        Assert.False(cell("Filter")("Equal").Enabled)
+        Assert.True(cell("Filter")("Equal").Enabled)
         Assert.False(GlobalProperties.ContextMenus("Row")("Copy").Enabled)
     End Sub
 
