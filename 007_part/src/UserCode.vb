@@ -1582,9 +1582,9 @@ Public Module UserCode
         Book = New XLS.Book
         If FileSys.FileExists(dlg.FileName) Then
             Book = New XLS.Book(dlg.FileName)
-            For k As Integer = 0 To Book.Sheets.Count - 1
+            For i As Integer = 0 To Book.Sheets.Count - 1
                 ' Sheet names are collected with a leading comma, for example ",Sheet1,录入".
-                SheetNames = SheetNames & "," & Book.Sheets(k).Name
+                SheetNames = SheetNames & "," & Book.Sheets(i).Name
             Next
         End If
         If Not FileSys.FileExists(dlg.FileName) Then
@@ -1597,8 +1597,8 @@ Public Module UserCode
             If MessageBox.Show("目标文件中存在和当前表名完全相同的工作表, 确定覆盖吗? ", "信息提示", MessageBoxButtons.OKCancel, MessageBoxIcon.Question) = DialogResult.OK Then
                 ' Rows are removed from the last one back, so the indexes still to be visited do
                 ' not shift.
-                For l As Integer = Sheet.Rows.Count - 1 To 0 Step -1
-                    Sheet.Rows.RemoveAt(l)
+                For i As Integer = Sheet.Rows.Count - 1 To 0 Step -1
+                    Sheet.Rows.RemoveAt(i)
                 Next
             Else
                 Exit Sub
@@ -1609,16 +1609,16 @@ Public Module UserCode
         ' Style 0 is the plain gray-bordered cell. Style 1 is two-decimal numbers, style 2 is
         ' percentages, and style 3 is dates. All four share the same thin border.
         Styles = New XLS.Style(3) {}
-        For m As Integer = 0 To 3
-            Styles(m) = Book.NewStyle()
-            Styles(m).BorderTop = XLS.LineStyleEnum.Thin
-            Styles(m).BorderBottom = XLS.LineStyleEnum.Thin
-            Styles(m).BorderLeft = XLS.LineStyleEnum.Thin
-            Styles(m).BorderRight = XLS.LineStyleEnum.Thin
-            Styles(m).BorderColorTop = Color.Gray
-            Styles(m).BorderColorBottom = Color.Gray
-            Styles(m).BorderColorLeft = Color.Gray
-            Styles(m).BorderColorRight = Color.Gray
+        For i As Integer = 0 To 3
+            Styles(i) = Book.NewStyle()
+            Styles(i).BorderTop = XLS.LineStyleEnum.Thin
+            Styles(i).BorderBottom = XLS.LineStyleEnum.Thin
+            Styles(i).BorderLeft = XLS.LineStyleEnum.Thin
+            Styles(i).BorderRight = XLS.LineStyleEnum.Thin
+            Styles(i).BorderColorTop = Color.Gray
+            Styles(i).BorderColorBottom = Color.Gray
+            Styles(i).BorderColorLeft = Color.Gray
+            Styles(i).BorderColorRight = Color.Gray
         Next
         Styles(1).Format = Format("0.00")
         Styles(1).AlignHorz = XLS.AlignHorzEnum.Right
@@ -1626,25 +1626,25 @@ Public Module UserCode
         Styles(2).AlignHorz = XLS.AlignHorzEnum.Right
         Styles(3).Format = Format("yyyy-MM-dd")
         Tb.CreateSheetHeader(Sheet, 1, 1, True)
-        For n As Integer = 0 To Fields.Length - 1
+        For i As Integer = 0 To Fields.Length - 1
             ' Header rows run from 1 to HeaderRows. Row 0 and column 0 are kept free for the
             ' template markers set below.
-            For o As Integer = 1 To Tb.HeaderRows
-                Sheet(o, n + 1).Style = Styles(0)
+            For r As Integer = 1 To Tb.HeaderRows
+                Sheet(r, i + 1).Style = Styles(0)
             Next
             ' The detail row holds "[field]" placeholders for the report builder to fill, one
             ' column per field starting at column 1.
-            Sheet(Tb.HeaderRows + 1, n + 1).Value = "[" & Fields(n) & "]"
-            Sheet(Tb.HeaderRows + 1, n + 1).Style = Styles(0)
-            If Tb.Cols(Fields(n)).DataCol.IsDate Then
-                Sheet(Tb.HeaderRows + 1, n + 1).Style = Styles(3)
-            ElseIf Tb.Cols(Fields(n)).DataCol.IsNumeric Then
+            Sheet(Tb.HeaderRows + 1, i + 1).Value = "[" & Fields(i) & "]"
+            Sheet(Tb.HeaderRows + 1, i + 1).Style = Styles(0)
+            If Tb.Cols(Fields(i)).DataCol.IsDate Then
+                Sheet(Tb.HeaderRows + 1, i + 1).Style = Styles(3)
+            ElseIf Tb.Cols(Fields(i)).DataCol.IsNumeric Then
                 ' VB's And binds tighter than Or. A name containing 率 gets percent format unless
                 ' it also contains 扣率. The other codes listed get percent format on their own.
-                If Fields(n).Contains("stp") Or Fields(n).Contains("cle") Or Fields(n).Contains("gpr") Or Fields(n).Contains("gdr") Or Fields(n).Contains("hp") Or Fields(n).Contains("vp") Or Fields(n).Contains("率") And Not Fields(n).Contains("扣率") Or Fields(n).Contains("jgbl") Or Fields(n).Contains("febl") Then
-                    Sheet(Tb.HeaderRows + 1, n + 1).Style = Styles(2)
-                ElseIf Not Tb.Cols(Fields(n)).DataCol.DataType.Name.Contains("Int") Then
-                    Sheet(Tb.HeaderRows + 1, n + 1).Style = Styles(1)
+                If Fields(i).Contains("stp") Or Fields(i).Contains("cle") Or Fields(i).Contains("gpr") Or Fields(i).Contains("gdr") Or Fields(i).Contains("hp") Or Fields(i).Contains("vp") Or Fields(i).Contains("率") And Not Fields(i).Contains("扣率") Or Fields(i).Contains("jgbl") Or Fields(i).Contains("febl") Then
+                    Sheet(Tb.HeaderRows + 1, i + 1).Style = Styles(2)
+                ElseIf Not Tb.Cols(Fields(i)).DataCol.DataType.Name.Contains("Int") Then
+                    Sheet(Tb.HeaderRows + 1, i + 1).Style = Styles(1)
                 End If
             End If
         Next
