@@ -12,7 +12,7 @@ Partial Public Module UserCode
         Dim style_Normal As XLS.Style  '文本样式
         Dim style_Sin_Complex As XLS.Style '小数复杂格式
         Dim style_Sin_Number As XLS.Style '小数常规格式
-        Dim sql As SQLCommand
+        Dim cmd As SQLCommand
         Dim dt, dt2 As DataTable
         Dim chart, chart2, chart3, chart4, chart5, chart6, chart7, chart8, chart9, chart10, chart11, chart12 As ChartBuilder
         Dim Stsdate, Etsdate, Stsdate2, Etsdate2, Stsdate3, Etsdate3 As Date '开始
@@ -518,10 +518,10 @@ Partial Public Module UserCode
         dtb = Tables("电子报告_Table7")
         dtb.Redraw = False
         tblA = "(select 区域,媒体名称,一级行业,品牌 as 客户,sum(广告条数) as 广告条数,Round(sum(面积)/840,2) as 占版数,round(sum(刊例费用)/10000,2) as 刊例费用,round(sum(推算费用)/10000,2) as 推算费用 from YS_广告数据 where " & filtr & " group by 区域,媒体名称,一级行业,品牌) A"
-        sql = New SQLCommand
-        sql.ConnectionName = "cx"
-        sql.CommandText = "Select distinct 区域,媒体名称 from YS_广告数据 where " & filtr
-        dt = sql.ExecuteReader
+        cmd = New SQLCommand
+        cmd.ConnectionName = "cx"
+        cmd.CommandText = "Select distinct 区域,媒体名称 from YS_广告数据 where " & filtr
+        dt = cmd.ExecuteReader
         For Each dr As DataRow In dt.DataRows
             region = dr("区域")
             media = dr("媒体名称")
@@ -535,8 +535,8 @@ Partial Public Module UserCode
             joinA = "(SELECT Z.一级行业,count(distinct Z.客户) AS A1,sum(Z.占版数) AS A2,sum(Z.推算费用) as A3 from (" & joinStr & " ON Z.客户=Y.客户 AND Z.一级行业=Y.一级行业) where Y.客户 is not null and Y.一级行业 is not null GROUP BY Z.一级行业) A on H.一级行业=A.一级行业 left join "
             joinB = "(SELECT Z.一级行业,count(distinct Z.客户) AS B1,sum(Z.占版数) AS B2,sum(Z.推算费用) as B3 from (" & joinStr & " ON Z.客户=Y.客户 AND Z.一级行业=Y.一级行业) where Y.客户 is null and Y.一级行业 is null GROUP BY Z.一级行业) B on H.一级行业=B.一级行业 left join "
             joinC = "(SELECT Y.一级行业,count(distinct Y.客户) AS C1,sum(Y.占版数) AS C2,sum(Y.推算费用) as C3 from (" & joinStr.Replace("LEFT", "RIGHT") & " ON Z.客户=Y.客户 AND Z.一级行业=Y.一级行业) where Z.客户 is null and Z.一级行业 is null GROUP BY Y.一级行业) C on H.一级行业=C.一级行业 order by 客户总量_客户数 desc"
-            sql.CommandText = sel1 & sel2 & sel3 & sel4 & fromH & fromZ & joinA & joinB & joinC
-            dt2 = sql.ExecuteReader
+            cmd.CommandText = sel1 & sel2 & sel3 & sel4 & fromH & fromZ & joinA & joinB & joinC
+            dt2 = cmd.ExecuteReader
             strCols = {"区域", "媒体名称", "行业类别", "客户总量_客户数", "客户总量_占版数", "客户总量_广告额", "重叠客户_客户数_值", "重叠客户_占版数_值", "重叠客户_广告额_值", "独家客户_客户数_值", "独家客户_占版数_值", "独家客户_广告额_值", "缺少客户_客户数", "缺少客户_占版数", "缺少客户_广告额"}
             For Each dr2 As DataRow In dt2.DataRows
                 dtb.AddNew()
@@ -591,8 +591,8 @@ Partial Public Module UserCode
         dtb.Redraw = False
         tblB = "(select 区域,媒体名称,一级行业,品牌 as 客户,sum(广告条数) as 广告条数,Round(sum(面积)/840,2) as 占版数,round(sum(刊例费用)/10000,2) as 刊例费用,round(sum(推算费用)/10000,2) as 推算费用 from YS_广告数据 where " & datestr & " group by 区域,媒体名称,一级行业,品牌) A"
         tblB2 = tblB.Replace(datestr, datestr2)
-        sql.CommandText = "Select distinct 区域,媒体名称 from YS_广告数据 where " & datestr
-        dt = sql.ExecuteReader
+        cmd.CommandText = "Select distinct 区域,媒体名称 from YS_广告数据 where " & datestr
+        dt = cmd.ExecuteReader
         For Each dr As DataRow In dt.DataRows
             region = dr("区域")
             media = dr("媒体名称")
@@ -607,8 +607,8 @@ Partial Public Module UserCode
             joinB = "(SELECT Z.一级行业,count(distinct Z.客户) AS B1,sum(Z.占版数) AS B2,sum(Z.推算费用) as B3 from (" & joinStr & " ON Z.客户=Y.客户 AND Z.一级行业=Y.一级行业) where Y.客户 is null and Y.一级行业 is null GROUP BY Z.一级行业) B on H.一级行业=B.一级行业 left join "
             joinC = "(SELECT Y.一级行业,count(distinct Y.客户) AS C1 from (" & joinStr.Replace("LEFT", "RIGHT") & " ON Z.客户=Y.客户 AND Z.一级行业=Y.一级行业) where Z.客户 is null and Z.一级行业 is null GROUP BY Y.一级行业) C on H.一级行业=C.一级行业 left join "
             joinD = "(SELECT A.一级行业,count(distinct B.客户) AS D1 from ((select Y.一级行业 as 一级行业,Y.客户 as 客户 from (" & joinStr.Replace("LEFT", "RIGHT") & " ON Z.客户=Y.客户 AND Z.一级行业=Y.一级行业) where Z.客户 is null and Z.一级行业 is null) A LEFT OUTER JOIN (SELECT * FROM " & tblB & " where 区域='" & region & "' and 媒体名称<>'" & media & "') B ON A.客户=B.客户 AND A.一级行业=B.一级行业) where B.客户 is not null and B.一级行业 is not null GROUP BY A.一级行业) D on H.一级行业=D.一级行业 order by 客户总量_客户数 desc"
-            sql.CommandText = sel1 & sel2 & sel3 & sel4 & fromH & fromZ & joinA & joinB & joinC & joinD
-            dt2 = sql.ExecuteReader
+            cmd.CommandText = sel1 & sel2 & sel3 & sel4 & fromH & fromZ & joinA & joinB & joinC & joinD
+            dt2 = cmd.ExecuteReader
             strCols = {"区域", "媒体名称", "行业类别", "客户总量_客户数", "客户总量_占版数", "客户总量_广告额", "稳定客户_客户数_值", "稳定客户_占版数_值", "稳定客户_广告额_值", "新增客户_客户数_值", "新增客户_占版数_值", "新增客户_广告额_值", "流失客户_客户数", "流失客户_转投客户_客户数", "流失客户_自然流失客户_客户数"}
             For Each dr2 As DataRow In dt2.DataRows
                 dtb.AddNew()
@@ -630,10 +630,10 @@ Partial Public Module UserCode
         Next
         dtb.Redraw = True
 
-        Dim sada As String() = {"广州", "深圳", "东莞", "佛山", "中山", "惠州", "珠海", "江门", "顺德"}
+        Dim regions As String() = {"广州", "深圳", "东莞", "佛山", "中山", "惠州", "珠海", "江门", "顺德"}
 
-        For di As Integer = 0 To sada.Length - 1
-            e.Form.Controls("Label4").Text = "正在生成 [" & sada(di) & "篇] ..."
+        For di As Integer = 0 To regions.Length - 1
+            e.Form.Controls("Label4").Text = "正在生成 [" & regions(di) & "篇] ..."
             Application.DoEvents()
             Select Case di
 
@@ -667,12 +667,12 @@ Partial Public Module UserCode
             End Select
             pageN = pageN + 1
             sheet.MergeCell(pageN, 0, 1, 9)
-            sheet(pageN, 0).Value = ss & "  " & sada(di) & "篇"
+            sheet(pageN, 0).Value = ss & "  " & regions(di) & "篇"
             sheet(pageN, 0).Style = style_title1
             '同期条件
-            datestr = "[日期]>='" & Stsdate & "' and [日期]<='" & Etsdate & "' and 区域='" & sada(di) & "'"
-            datestr2 = "[日期]>='" & Stsdate2 & "' and [日期]<='" & Etsdate2 & "' and 区域='" & sada(di) & "'"
-            datestr3 = "[日期]>='" & Stsdate3 & "' and [日期]<='" & Etsdate3 & "' and 区域='" & sada(di) & "'"
+            datestr = "[日期]>='" & Stsdate & "' and [日期]<='" & Etsdate & "' and 区域='" & regions(di) & "'"
+            datestr2 = "[日期]>='" & Stsdate2 & "' and [日期]<='" & Etsdate2 & "' and 区域='" & regions(di) & "'"
+            datestr3 = "[日期]>='" & Stsdate3 & "' and [日期]<='" & Etsdate3 & "' and 区域='" & regions(di) & "'"
 
             pageN = pageN + 2
             sheet.MergeCell(pageN, 0, 1, 9)
@@ -680,7 +680,7 @@ Partial Public Module UserCode
             sheet(pageN, 0).Style = style_title2
             '写入媒体
             TB1 = Tables("电子报告_Table1")
-            TB1.Filter = "A2='" & sada(di) & "'"
+            TB1.Filter = "A2='" & regions(di) & "'"
             TB1.Sort = "A6 Desc"
 
             colStr = {"A1", "A1", "A1", "A3", "A4", "A5", "A6", "A10", "A12"}
@@ -862,7 +862,7 @@ Partial Public Module UserCode
             ctb = New SQlCrossTableBuilder("tjb", "YS_广告数据")
             ctb.ConnectionName = "cx"
             '写入条件
-            ctb.Filter = datestr & IIf(sada(di) = "深圳", " and 媒体名称<>'新快报'", "")
+            ctb.Filter = datestr & IIf(regions(di) = "深圳", " and 媒体名称<>'新快报'", "")
             '行
             ctb.HGroups.AddDef("一级行业")
             '列
@@ -956,7 +956,7 @@ Partial Public Module UserCode
             ctb = New SQlCrossTableBuilder("tjb", "YS_广告数据")
             ctb.ConnectionName = "cx"
             '写入条件
-            ctb.Filter = datestr & IIf(sada(di) = "深圳", " and 媒体名称<>'新快报'", "")
+            ctb.Filter = datestr & IIf(regions(di) = "深圳", " and 媒体名称<>'新快报'", "")
             '行
             ctb.HGroups.AddDef("一级行业")
             '列
@@ -1050,7 +1050,7 @@ Partial Public Module UserCode
             ctb = New SQlCrossTableBuilder("tjb", "YS_广告数据")
             ctb.ConnectionName = "cx"
             '写入条件
-            ctb.Filter = datestr & " and 品牌<>'未监测' and 品牌<>'其它' and 品牌 <> '启事' and 推算费用>0" & IIf(sada(di) = "深圳", " and 媒体名称<>'新快报'", "") '只查询整合投版
+            ctb.Filter = datestr & " and 品牌<>'未监测' and 品牌<>'其它' and 品牌 <> '启事' and 推算费用>0" & IIf(regions(di) = "深圳", " and 媒体名称<>'新快报'", "") '只查询整合投版
             '行
             ctb.HGroups.AddDef("品牌")
             '列
@@ -1146,7 +1146,7 @@ Partial Public Module UserCode
             ctb = New SQlCrossTableBuilder("tjb", "YS_广告数据")
             ctb.ConnectionName = "cx"
             '写入条件
-            ctb.Filter = datestr & " and 品牌<>'未监测' and 品牌<>'其它' and 品牌 <> '启事' and 推算费用>0" & IIf(sada(di) = "深圳", " and 媒体名称<>'新快报'", "") '只查询整合投版
+            ctb.Filter = datestr & " and 品牌<>'未监测' and 品牌<>'其它' and 品牌 <> '启事' and 推算费用>0" & IIf(regions(di) = "深圳", " and 媒体名称<>'新快报'", "") '只查询整合投版
             '行
             ctb.HGroups.AddDef("品牌")
             '列
@@ -1242,7 +1242,7 @@ Partial Public Module UserCode
             sheet(pageN, 0).Style = style_title2
             chart7 = New ChartBuilder
             chart7.DataSource = "电子报告_Table7"
-            chart7.DataFilter = "区域='" & sada(di) & "' and 行业类别='小计'"
+            chart7.DataFilter = "区域='" & regions(di) & "' and 行业类别='小计'"
             chart7.ChartType = ChartTypeEnum.Bar : chart7.SeriesList.Clear()
             strb = "媒体名称,缺少客户_客户数,独家客户_客户数_值,重叠客户_客户数_值"
             colStr = strb.Split(",")
@@ -1266,7 +1266,7 @@ Partial Public Module UserCode
             sheet(pageN, 0).Style = style_title2
             chart8 = New ChartBuilder
             chart8.DataSource = "电子报告_Table8"
-            chart8.DataFilter = "区域='" & sada(di) & "' and 行业类别='小计'"
+            chart8.DataFilter = "区域='" & regions(di) & "' and 行业类别='小计'"
             chart8.ChartType = ChartTypeEnum.Bar : chart8.SeriesList.Clear()
             strb = "媒体名称,流失客户_客户数,新增客户_客户数_值,稳定客户_客户数_值"
             colStr = strb.Split(",")

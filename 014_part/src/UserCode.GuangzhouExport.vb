@@ -41,13 +41,13 @@ Partial Public Module UserCode
     End Sub
 
     Public Sub AfterLoad_31c17b0b(ByVal e As Foxtable.FormEventArgs)
-        Dim cn As New SQLCommand
+        Dim cmd As New SQLCommand
         Dim dt As DataTable
         Dim strtv As String
 
         If Forms("导出广州数据").Opened Then
             strtv = Forms("导出广州数据").Controls("TextBox1").Value
-            cn.ConnectionName = "gz"
+            cmd.ConnectionName = "gz"
         Else
             If Forms("导出珠三角数据").Opened Then
                 strtv = Forms("导出珠三角数据").Controls("TextBox1").Value
@@ -58,10 +58,10 @@ Partial Public Module UserCode
             If Forms("导出图库").Opened Then
                 strtv = Forms("导出图库").Controls("TextBox1").Value
             End If
-            cn.ConnectionName = "zsj"
+            cmd.ConnectionName = "zsj"
         End If
-        cn.CommandText = "Select * from 采集_媒体列表"
-        dt = cn.ExecuteReader
+        cmd.CommandText = "Select * from 采集_媒体列表"
+        dt = cmd.ExecuteReader
 
         e.Form.Controls("TreeView1").BuildDataTree(dt, "", "区域", "媒体名称")
         '把历史的树传回到窗体控件中

@@ -35,15 +35,15 @@ Partial Public Module UserCode
 
     Public Sub Click_a088c6cb(ByVal e As Foxtable.ControlEventArgs)
         Dim book As XLS.Book
-        Dim strms As DateTime
-        Dim strme As DateTime
+        Dim startDate As DateTime
+        Dim endDate As DateTime
         Dim strsql As String
         Dim strsavepath As String
         Dim Tableb As Table = Tables("媒体图片_Table1")
-        strms = e.Form.Controls("DateTimePicker1").Value
-        strme = e.Form.Controls("DateTimePicker2").Value
+        startDate = e.Form.Controls("DateTimePicker1").Value
+        endDate = e.Form.Controls("DateTimePicker2").Value
         strsavepath = e.Form.Controls("TextBox1").Value & ""
-        strsql = "select 日期,区域,媒体名称,版数,推算收入,'" & strsavepath.Replace("'", "''") & "\'+图片 as 图片 from {图库} where 日期>=#" & strms & "# And 日期<=#" & strme & "#"
+        strsql = "select 日期,区域,媒体名称,版数,推算收入,'" & strsavepath.Replace("'", "''") & "\'+图片 as 图片 from {图库} where 日期>=#" & startDate & "# And 日期<=#" & endDate & "#"
         Tableb.Fill(strsql, True)
         book = New XLS.Book(ProjectPath & "图库输出模板.xls")
         book.Build(1) '生成数据
