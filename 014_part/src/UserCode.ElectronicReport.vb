@@ -115,8 +115,8 @@ Partial Public Module UserCode
         For i As Integer = 1 To 8
             sheet.Cols(i).Width = 66
         Next
-        Stsdate = CType(e.Form.Controls("DateTimePicker1").Value, Date)
-        Etsdate = CType(e.Form.Controls("DateTimePicker2").Value, Date)
+        Stsdate = e.Form.Controls("DateTimePicker1").Value
+        Etsdate = e.Form.Controls("DateTimePicker2").Value
         cyc = DateDiff("m", Stsdate, Etsdate)
         If cyc = 0 Then
             Stsdate2 = Stsdate.AddMonths(-1)
