@@ -942,7 +942,7 @@ Partial Public Module UserCode
             chart3.InVerted = True
             chart3.Stacked = True '堆叠
             chart3.LegendVisible = True
-            chart3.LegendCompass = CType(2, CompassEnum)
+            chart3.LegendCompass = CompassEnum.East
             chart3.PrintWidth = 162
             chart3.PrintHeight = 100
             pageN = pageN + 1
@@ -1036,7 +1036,7 @@ Partial Public Module UserCode
             chart4.InVerted = True
             chart4.Stacked = True '堆叠
             chart4.LegendVisible = True
-            chart4.LegendCompass = CType(2, CompassEnum)
+            chart4.LegendCompass = CompassEnum.East
             chart4.PrintWidth = 162
             chart4.PrintHeight = 100
             pageN = pageN + 1
@@ -1132,7 +1132,7 @@ Partial Public Module UserCode
             chart5.InVerted = True
             chart5.Stacked = True '堆叠
             chart5.LegendVisible = True
-            chart5.LegendCompass = CType(2, CompassEnum)
+            chart5.LegendCompass = CompassEnum.East
             chart5.PrintWidth = 162
             chart5.PrintHeight = 100
             pageN = pageN + 1
@@ -1228,7 +1228,7 @@ Partial Public Module UserCode
             chart6.InVerted = True
             chart6.Stacked = True '堆叠
             chart6.LegendVisible = True
-            chart6.LegendCompass = CType(2, CompassEnum)
+            chart6.LegendCompass = CompassEnum.East
             chart6.PrintWidth = 162
             chart6.PrintHeight = 100
             pageN = pageN + 1
@@ -1255,7 +1255,7 @@ Partial Public Module UserCode
                 End If
             Next
             chart7.AxisX.AnnoRotation = -25 : chart7.Stacked = True '堆叠
-            chart7.LegendVisible = True : chart7.LegendCompass = CType(1, CompassEnum) '图例
+            chart7.LegendVisible = True : chart7.LegendCompass = CompassEnum.South '图例
             chart7.PrintWidth = 162 : chart7.PrintHeight = 100 '设置打印的大小
             sheet(pageN + 1, 0).Value = New XLS.Picture(chart7.GetImage())
             pageN = pageN + 25
@@ -1279,7 +1279,7 @@ Partial Public Module UserCode
                 End If
             Next
             chart8.AxisX.AnnoRotation = -25 : chart8.Stacked = True '堆叠
-            chart8.LegendVisible = True : chart8.LegendCompass = CType(1, CompassEnum) '图例
+            chart8.LegendVisible = True : chart8.LegendCompass = CompassEnum.South '图例
             chart8.PrintWidth = 162 : chart8.PrintHeight = 100 '设置打印的大小
             sheet(pageN + 1, 0).Value = New XLS.Picture(chart8.GetImage())
             pageN = pageN + 25
