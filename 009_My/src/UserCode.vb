@@ -9,9 +9,8 @@ Public Module UserCode
     Public Sub CurrentChanged(ByVal e As Foxtable.TableEventArgs)
         '状态指示
         If Not e.Table.Current Is Nothing And e.Table.Position >= 0 Then
-            Dim Rowcount As Integer = e.Table.Rows.Count
             ' Index is zero-based, so the first of 5 rows shows 1/5.
-            Forms("输出").Controls("Label1").Text = "数据记录: " & CStr(e.Table.Current.Index + 1) & "/" & CStr(Rowcount) & " 条"
+            Forms("输出").Controls("Label1").Text = "数据记录: " & (e.Table.Current.Index + 1) & "/" & e.Table.Rows.Count & " 条"
         Else
             Forms("输出").Controls("Label1").Text = "数据记录为空"
         End If
