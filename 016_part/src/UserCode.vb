@@ -100,7 +100,7 @@ Public Module UserCode
     End Sub
 
     Sub DataColChanged(ByVal e As DataColEventArgs)
-        Dim s, tj, mm As String, pp As Integer, row, mdtable As Foxtable.DataTable
+        Dim s, tj, dateCode As String, serial As Integer, lookup, industryList As Foxtable.DataTable
         Dim dr As Foxtable.DataRow = e.DataRow
         Select Case e.DataCol.Name
             Case "是否地区版", "纸质", "ID"
@@ -118,27 +118,27 @@ Public Module UserCode
                         tj &= " and (" & col & "='' or " & col & " is null)"
                     End If
                 Next
-                row = Functions.Execute("Data", "Select top 1 * from 采集_行业设置 where " & Vars.Var("Filter") & " and 价格体系='" & Vars.Var("Price") & "'" & tj)
-                If row.DataRows.Count > 0 Then
-                    dr("扣率") = row.DataRows(0)("扣率")
-                    If row.DataRows(0)("图片") = True Then
-                        mm = Format(e.DataRow("日期"), "yyyyMMdd")
+                lookup = Functions.Execute("Data", "Select top 1 * from 采集_行业设置 where " & Vars.Var("Filter") & " and 价格体系='" & Vars.Var("Price") & "'" & tj)
+                If lookup.DataRows.Count > 0 Then
+                    dr("扣率") = lookup.DataRows(0)("扣率")
+                    If lookup.DataRows(0)("图片") = True Then
+                        dateCode = Format(e.DataRow("日期"), "yyyyMMdd")
                         ' The serial is one more than the rows of the same date that already have
                         ' an image code. This row's code was cleared above, so it is not counted.
                         ' With 3 such rows the code ends in _4.
-                        pp = e.DataTable.Compute("Count(原稿图片)", "日期='" & e.DataRow("日期") & "' and " & Vars.Var("Filter")) + 1
+                        serial = e.DataTable.Compute("Count(原稿图片)", "日期='" & e.DataRow("日期") & "' and " & Vars.Var("Filter")) + 1
                         ' Remove(0, 4) drops the leading " and" so the conditions can follow where
                         ' directly, e.g. " and 一级行业='X'" becomes " 一级行业='X'".
-                        mdtable = Functions.Execute("Data", "select top 1 * from 采集_行业列表 where " & tj.Remove(0, 4))
-                        If mdtable.DataRows.Count > 0 Then s = mdtable.DataRows(0)("代码")
-                        dr("原稿图片") = Vars.Var("Mdc") & "_" & s & "_" & mm & "_" & pp
+                        industryList = Functions.Execute("Data", "select top 1 * from 采集_行业列表 where " & tj.Remove(0, 4))
+                        If industryList.DataRows.Count > 0 Then s = industryList.DataRows(0)("代码")
+                        dr("原稿图片") = Vars.Var("Mdc") & "_" & s & "_" & dateCode & "_" & serial
                     End If
                 End If
-                Dim fff As String = ProjectPath & "Net\PriceChanger.Ini"
+                Dim iniPath As String = ProjectPath & "Net\PriceChanger.Ini"
                 ' The file overrides the discount only for 工商广告 rows. Lines without "=" are
                 ' skipped.
-                If FileSys.FileExists(fff) And dr("广告类型") = "工商广告" Then
-                    Dim filedata As String = FileSys.ReadAllText(fff)
+                If FileSys.FileExists(iniPath) And dr("广告类型") = "工商广告" Then
+                    Dim filedata As String = FileSys.ReadAllText(iniPath)
                     Dim mylist() As String = filedata.Split(vbCr)
                     For Each fs As String In mylist
                         If fs.IndexOf("=") > -1 Then
@@ -167,12 +167,12 @@ Public Module UserCode
                 s = "Select top 1 * from 采集_刊例价格 where " & Vars.Var("Filter") & " and 价格体系='" & Vars.Var("Price") & "'" _
                 & " and 广告类型='" & SqlText(dr("广告类型")) & "' and 计价版位='" & SqlText(dr("计价版位")) & "'" _
                 & " and 规格='" & SqlText(dr("规格")) & "' and 尺寸='" & SqlText(dr("尺寸")) & "' and 适应周期 like '%" & SqlText(dr("计价周期")) & "%'"
-                row = Functions.Execute("Data", s)
-                If row.DataRows.Count > 0 Then
+                lookup = Functions.Execute("Data", s)
+                If lookup.DataRows.Count > 0 Then
                     ' The colour value is used as the price column name. Any other value leaves
                     ' 刊例费用 unchanged, e.g. 2 ads × 彩色 1500 = 3000.
                     If dr("套色") = "黑白" Or dr("套色") = "套红" Or dr("套色") = "彩色" Or dr("套色") = "豪华" Then
-                        dr("刊例费用") = Math.Round(dr("广告条数") * row.DataRows(0).Item(dr("套色")), 2)
+                        dr("刊例费用") = Math.Round(dr("广告条数") * lookup.DataRows(0).Item(dr("套色")), 2)
                     End If
                     ' Always recalculated, even when the colour did not match, e.g. 3000 × 0.6 × 1
                     ' = 1800.
