@@ -16,7 +16,6 @@ Public Module UserCode
 
     Sub PrepareEdit(ByVal e As RowColEventArgs)
         If e.IsFocusCell Then
-            Dim row As Row = e.Row
             If "计价版位,商品名称,关联信息".Contains(e.Col.Name) Then
                 Dim Sql As String
                 Select Case e.Col.Name
