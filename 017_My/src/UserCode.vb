@@ -17,12 +17,12 @@ Public Module UserCode
     Public Sub DataRowAdded(ByVal e As Foxtable.DataRowEventArgs)
 
         ' Label4 text such as "【区域-名称】" loses its brackets and is split on "-"; without a hyphen,
-        ' sTemp(1) throws.
-        Dim sTemp As String() = Forms("选择维护窗口").Controls("Label4").Text.TrimStart("【").TrimEnd("】").Split("-")
+        ' sParts(1) throws.
+        Dim sParts As String() = Forms("选择维护窗口").Controls("Label4").Text.TrimStart("【").TrimEnd("】").Split("-")
         Dim r As Foxtable.DataRow = e.DataRow
 
-        r("区域") = Trim(sTemp(0))
-        r("媒体名称") = Trim(sTemp(1))
+        r("区域") = Trim(sParts(0))
+        r("媒体名称") = Trim(sParts(1))
 
         '智能起止时间
         If e.DataTable.DataCols.Contains("起") And e.DataTable.DataCols.Contains("止") Then
