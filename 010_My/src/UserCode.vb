@@ -59,12 +59,12 @@ Public Module UserCode
         ' Label2 must read like "【A - B - C - D】". The brackets are stripped, the text is split on
         ' "-", and the parts are trimmed into region, media, price system and ad type. Fewer than
         ' four parts throws.
-        Dim strArr() As String = Forms("价格体系管理").Controls("Label2").Text.TrimStart("【").TrimEnd("】").Split("-")
+        Dim strParts() As String = Forms("价格体系管理").Controls("Label2").Text.TrimStart("【").TrimEnd("】").Split("-")
         With e.DataRow
-            .Item("区域") = Trim(strArr(0))
-            .Item("媒体名称") = Trim(strArr(1))
-            .Item("价格体系") = Trim(strArr(2))
-            .Item("广告类型") = Trim(strArr(3))
+            .Item("区域") = Trim(strParts(0))
+            .Item("媒体名称") = Trim(strParts(1))
+            .Item("价格体系") = Trim(strParts(2))
+            .Item("广告类型") = Trim(strParts(3))
         End With
 
     End Sub
