@@ -17,8 +17,8 @@ Public Module UserCode
                 Col.DataCol.ExtendType = ExtendTypeEnum.数据缓存
                 ' Doubling single quotes keeps a region name containing an apostrophe inside the
                 ' SQL literal; the stored filter is appended as an extra condition.
-                Dim sql$ = "Query", parms$() = {"Select distinct 媒体名称 from 采集_媒体列表 where 区域='" & e.Row("A").ToString().Replace("'", "''") & "' and " & Vars("Mtqx"), "媒体名称"}
-                Functions.Execute(sql, parms)
+                Dim parms$() = {"Select distinct 媒体名称 from 采集_媒体列表 where 区域='" & e.Row("A").ToString().Replace("'", "''") & "' and " & Vars("Mtqx"), "媒体名称"}
+                Functions.Execute("Query", parms)
                 Col.AllowDirectType = False
                 Col.ComboList = Vars("List")
             End If
@@ -31,8 +31,8 @@ Public Module UserCode
             If R("A") IsNot Nothing Then
                 Dim Col As Col = e.Table.Cols("B")
                 Col.DataCol.ExtendType = ExtendTypeEnum.数据缓存
-                Dim sql$ = "Query", parms$() = {"Select distinct 媒体名称 from 采集_媒体列表 where 区域='" & R("A").ToString().Replace("'", "''") & "' and " & Vars("Mtqx"), "媒体名称"}
-                Functions.Execute(sql, parms)
+                Dim parms$() = {"Select distinct 媒体名称 from 采集_媒体列表 where 区域='" & R("A").ToString().Replace("'", "''") & "' and " & Vars("Mtqx"), "媒体名称"}
+                Functions.Execute("Query", parms)
                 Col.AllowDirectType = False
                 Col.ComboList = Vars("List")
             End If
