@@ -16,15 +16,15 @@ Partial Public Module UserCode
                     dr("面积")=Math.Round(dr("广告条数")*dr("高")*dr("宽"),2)
                 End If
             
-                Dim wq,where,js as String
+                Dim sql,where,priceSystem as String
                 where="区域='"&SqlValue(dr("区域"))&"' and 媒体名称='"&SqlValue(dr("媒体名称"))&"'"	'定义条件
-                wq="Select top 1 * from 采集_价格体系 where "& where & " and 起<='"&SqlValue(dr("日期"))&"' and 止>='"&SqlValue(dr("日期"))&"'"
-                Dim dt as Datatable=Functions.Execute("Data",wq)		'返回符合条件的价格体系表
+                sql="Select top 1 * from 采集_价格体系 where "& where & " and 起<='"&SqlValue(dr("日期"))&"' and 止>='"&SqlValue(dr("日期"))&"'"
+                Dim dt as Datatable=Functions.Execute("Data",sql)		'返回符合条件的价格体系表
                 ' Prices are looked up only when a price system covers the row's date.
                 if dt.DataRows.Count =1 then			'如果有唯一的价格体系符合查询结果
-                    js=dt.DataRows(0)("价格体系")				'当前的价格体系是唯一符合条件的结果
-                    wq="Select top 1 * from 采集_刊例价格 where "& where & " and 价格体系='"&SqlValue(js)&"' and 广告类型='"&SqlValue(dr("广告类型"))&"' and 计价版位='"&SqlValue(dr("计价版位"))&"' and 规格='"&SqlValue(dr("规格"))&"' and 尺寸='"&SqlValue(dr("尺寸"))&"' and 适应周期 like '%"&SqlValue(dr("计价周期"))&"%'"  '将条件增加到下一步的条件中
-                    dt=Functions.Execute("Data",wq)
+                    priceSystem=dt.DataRows(0)("价格体系")				'当前的价格体系是唯一符合条件的结果
+                    sql="Select top 1 * from 采集_刊例价格 where "& where & " and 价格体系='"&SqlValue(priceSystem)&"' and 广告类型='"&SqlValue(dr("广告类型"))&"' and 计价版位='"&SqlValue(dr("计价版位"))&"' and 规格='"&SqlValue(dr("规格"))&"' and 尺寸='"&SqlValue(dr("尺寸"))&"' and 适应周期 like '%"&SqlValue(dr("计价周期"))&"%'"  '将条件增加到下一步的条件中
+                    dt=Functions.Execute("Data",sql)
                     if dt.DataRows.Count>0 then		'如果下一步结果有1条符合的记录
                         ' Other 套色 values leave 刊例费用 as it was, and 推算费用 below still uses it.
                         IF dr("套色")="黑白" OR dr("套色")="套红" OR dr("套色")="彩色" OR dr("套色")="豪华" Then
