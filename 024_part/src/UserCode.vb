@@ -62,7 +62,7 @@ Public Module UserCode
         Dim [type] As String = Args(0)
         Dim mytable As Table = Args(4)
         Dim tables() As String
-        Dim eltable As String
+        Dim exportSql As String
         Dim conditionsql, name, date1, date2, file As String
         date1 = Args(1)
         date2 = Args(2)
@@ -79,10 +79,10 @@ Public Module UserCode
         GlobalProperties.Connections.Add("lssj", _
                                  "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & Foxtable.GlobalProperties.ProjectPath & "行业对照.xls;" & _
                                  "Extended Properties=""EXCEL 8.0;HDR=YES;IMEX=1""")
-        Dim _Command2 As SQLCommand = New SQLCommand
-        _Command2.ConnectionName = "lssj"
-        _Command2.CommandText = "select * from [" & Args(5) & "$]"
-        Dim hyTable As DataTable = If(Args(5) = "", Nothing, _Command2.ExecuteReader())
+        Dim _command As SQLCommand = New SQLCommand
+        _command.ConnectionName = "lssj"
+        _command.CommandText = "select * from [" & Args(5) & "$]"
+        Dim hyTable As DataTable = If(Args(5) = "", Nothing, _command.ExecuteReader())
         file = GlobalProperties.ProjectPath & "Out\" & IIf(file.ToLower.EndsWith(".xls"), file, file & ".xls")
         conditionsql = GlobalProperties.Functions.Execute("Media", [type]) & " and 日期>='" & Replace(date1, "'", "''") _
                                    & "' and 日期<='" & Replace(date2, "'", "''") & "'"
@@ -93,19 +93,19 @@ Public Module UserCode
             name = "gz"
         End If
         tables = New String() {"YS_叠版数据", "YS_版面数据", "YS_广告数据"}
-        For Each ds As String In tables
+        For Each tableName As String In tables
 
-            Select Case ds
+            Select Case tableName
                 Case "YS_叠版数据"
 
-                    eltable = "select 媒体名称,区域,日期,版面叠次,叠次名称,报型,版别,版面通称,版面名称,纸质,是否地区版," & _
+                    exportSql = "select 媒体名称,区域,日期,版面叠次,叠次名称,报型,版别,版面通称,版面名称,纸质,是否地区版," & _
                             "广告条数,面积 from YS_叠版数据 where " & conditionsql
-                    mytable.Fill(eltable, name, True)
+                    mytable.Fill(exportSql, name, True)
 
                 Case "YS_版面数据"
-                    eltable = "select 媒体名称,区域,日期,版面叠次,叠次名称,报型,版数," & _
+                    exportSql = "select 媒体名称,区域,日期,版面叠次,叠次名称,报型,版数," & _
                             "叠头版,叠尾版,面积 from YS_版面数据 where " & conditionsql
-                    mytable.Fill(eltable, name, True)
+                    mytable.Fill(exportSql, name, True)
 
                 Case "YS_广告数据"
                     Dim Allcase As String
@@ -133,14 +133,14 @@ Public Module UserCode
                         Dim casesql2 As String
                         casesql2 = "case when 品牌 in ('电影文娱','大市场','食行天下','讣告','个人祝贺广告') or 品牌 like '%*%' or 一级行业='分类' then '未监测'" &
                         " when 二级行业='公益' or 二级行业='自身宣传' then 媒体名称 else "
-                        eltable = "select 媒体名称,区域,日期,星期,版面叠次,叠次名称,报型,版面名称,版面通称,版别,纸质,是否地区版,广告类型,计价版位,计价周期,发布形式," &
+                        exportSql = "select 媒体名称,区域,日期,星期,版面叠次,叠次名称,报型,版面名称,版面通称,版别,纸质,是否地区版,广告类型,计价版位,计价周期,发布形式," &
                         casesql2 & "品牌 end as 品牌,case " & Allcase & " end as 一级行业,case " & Allcase2 & " end as 二级行业,'' as 三级行业," _
                         & casesql2 & "广告主 end as 广告主,商品名称,来源地,"
-                        eltable = eltable & "套色,规格,高,宽,尺寸,面积,刊例费用,case when 区域<>来源地 then 0 else 扣率 end as 扣率,价格系数," &
+                        exportSql = exportSql & "套色,规格,高,宽,尺寸,面积,刊例费用,case when 区域<>来源地 then 0 else 扣率 end as 扣率,价格系数," &
                         "广告条数,case when 区域<>来源地 then 0 else 推算费用 end as 推算费用,'' as 关联信息,主题词,原稿图片,"
-                        eltable = eltable & "'' as 代理机构,'' as 一级部门,'' as 二级部门,'' as 三级部门,'' as 人员 from " _
+                        exportSql = exportSql & "'' as 代理机构,'' as 一级部门,'' as 二级部门,'' as 三级部门,'' as 人员 from " _
                             & "ys_广告数据 where " & conditionsql
-                        mytable.Fill(eltable, "zsj", True)
+                        mytable.Fill(exportSql, "zsj", True)
 
 
                     Else
@@ -166,7 +166,7 @@ Public Module UserCode
                                         dr("二级行业") & "' and 三级行业='" & dr("三级行业") & "' then '" & dr("新细类") & "'"
 
                             Next
-                            eltable = "select 媒体名称,区域,日期,星期,版面叠次,叠次名称,报型,版面名称,版面通称,版别,纸质," _
+                            exportSql = "select 媒体名称,区域,日期,星期,版面叠次,叠次名称,报型,版面名称,版面通称,版别,纸质," _
                                 & "是否地区版,广告类型,计价版位,计价周期,发布形式,品牌," _
                                  & "case " & casesql & " end as 一级行业,case " & casesql2 & " end as 二级行业,'' as 三级行业," _
                                  & "广告主,商品名称,来源地,套色,规格,高,宽,尺寸,面积,刊例费用,扣率,价格系数,广告条数," _
@@ -175,7 +175,7 @@ Public Module UserCode
 
                         Else
 
-                            eltable = "select 媒体名称,区域,日期,星期,版面叠次,叠次名称,报型,版面名称,版面通称," _
+                            exportSql = "select 媒体名称,区域,日期,星期,版面叠次,叠次名称,报型,版面名称,版面通称," _
                                 & "版别,广告类型,计价版位,计价周期,发布形式,品牌" & _
                                 ",一级行业,二级行业,三级行业,广告主," _
                                 & "case when 商品名称='' or 商品名称 is null then 三级行业 else 商品名称 end as 商品名称," _
@@ -184,7 +184,7 @@ Public Module UserCode
                             & " from ys_广告数据 where " & conditionsql
                         End If
 
-                        mytable.Fill(eltable, "gz", True)
+                        mytable.Fill(exportSql, "gz", True)
 
                     End If
 
@@ -194,7 +194,7 @@ Public Module UserCode
                 TitleText = TitleText + "," + c.Caption
             Next
             TitleText = TitleText.Trim(",")
-            GlobalProperties.Functions.Execute("ToExcel", mytable, TitleText, ds, file, True)
+            GlobalProperties.Functions.Execute("ToExcel", mytable, TitleText, tableName, file, True)
         Next
         Foxtable.GlobalProperties.Connections.Delete("lssj")
     End Function
@@ -202,7 +202,7 @@ Public Module UserCode
 
         Dim xlsfile As String = Args(0)
         Dim sql As String = Args(1)
-        Dim CN As Foxtable.SQLCommand
+        Dim cmd As Foxtable.SQLCommand
         Dim DT As Foxtable.DataTable
         Dim index As Integer
         Dim colnames() As String
@@ -216,10 +216,10 @@ Public Module UserCode
                                       "Extended Properties=""EXCEL 8.0;HDR=YES;IMEX=1""")
 
 
-        CN = New SQLCommand
-        CN.ConnectionName = "lssj"
-        CN.CommandText = sql & " where 1=2"
-        DT = CN.ExecuteReader()
+        cmd = New SQLCommand
+        cmd.ConnectionName = "lssj"
+        cmd.CommandText = sql & " where 1=2"
+        DT = cmd.ExecuteReader()
         colnames = Args(3).Split(",")
         For Each _colname As String In colnames
             If Not DT.DataCols.Contains(_colname) Then
@@ -233,9 +233,9 @@ Public Module UserCode
         RibbonMenu.StatusBar.Message1 = "数据导入中"
         Application.DoEvents()
         RibbonMenu.StatusBar.ProgressBar.Visible = True
-        CN.CommandText = sql
+        cmd.CommandText = sql
 
-        DT = CN.ExecuteReader
+        DT = cmd.ExecuteReader
         '逐行复制
         index = 0
         Dim _datatable As DataTable = Args(2)
@@ -253,9 +253,9 @@ Public Module UserCode
                         newDataRow(chcolname) = sourceRow(colname)
                     End If
                 ElseIf _datatable.DataCols(chcolname).IsString Then
-                    Dim tt As Byte()
-                    tt = Encoding.Default.GetBytes(sourceRow(colname))
-                    If tt.Length() > _datatable.DataCols(chcolname).MaxLength Then
+                    Dim bytes As Byte()
+                    bytes = Encoding.Default.GetBytes(sourceRow(colname))
+                    If bytes.Length() > _datatable.DataCols(chcolname).MaxLength Then
                         newDataRow(chcolname) = Nothing
                     Else
                         newDataRow(chcolname) = sourceRow(colname)
@@ -281,7 +281,7 @@ Public Module UserCode
     Function AMEDIA(ByVal Args() As Object)
         Dim mystr As String
         Dim strall, location, medianame As String
-        Dim montharr() As String
+        Dim parts() As String
 
         If Args(0) = "" Then
             AMEDIA = "1=1"
@@ -291,11 +291,11 @@ Public Module UserCode
             location = ""
             strall = ""
             medianame = ""
-            montharr = t.Split(";")
+            parts = t.Split(";")
 
-            For i As Integer = 0 To montharr.Length - 1
+            For i As Integer = 0 To parts.Length - 1
 
-                For Each value As String In montharr(i).Split(",")
+                For Each value As String In parts(i).Split(",")
 
 
                     Select Case i
