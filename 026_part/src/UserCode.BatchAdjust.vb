@@ -51,18 +51,18 @@ Partial Public Module UserCode
                 ' These filters are built from the checked row's current values, so the row must
                 ' only be overwritten after the SQL below has run.
                 bh = Functions.Execute("StrFilter", row, "品牌,一级行业,二级行业,三级行业,广告主")
-                sql = "update ys_客户资料 set 一级行业='" & CStr(CurrentRow("一级行业") & "").Replace("'", "''") & "',二级行业='" & CStr(CurrentRow("二级行业") & "").Replace("'", "''") & "',三级行业='" & CStr(CurrentRow("三级行业") & "").Replace("'", "''") & "' where 客户类型='非代理' and " & bh
+                sql = "update ys_客户资料 set 一级行业='" & (CurrentRow("一级行业") & "").Replace("'", "''") & "',二级行业='" & (CurrentRow("二级行业") & "").Replace("'", "''") & "',三级行业='" & (CurrentRow("三级行业") & "").Replace("'", "''") & "' where 客户类型='非代理' and " & bh
                 Functions.Execute("Command", sql)
                 If e.Form.Controls("CheckBox1").Checked Then
                     ' Ad records are changed only when the date box is ticked. Client records and
                     ' brand-department links are always changed.
-                    sql = "update ys_广告数据 set 一级行业='" & CStr(CurrentRow("一级行业") & "").Replace("'", "''") & "',二级行业='" & CStr(CurrentRow("二级行业") & "").Replace("'", "''") & "',三级行业='" & CStr(CurrentRow("三级行业") & "").Replace("'", "''") & "' where " & shuju & " and " & bh
+                    sql = "update ys_广告数据 set 一级行业='" & (CurrentRow("一级行业") & "").Replace("'", "''") & "',二级行业='" & (CurrentRow("二级行业") & "").Replace("'", "''") & "',三级行业='" & (CurrentRow("三级行业") & "").Replace("'", "''") & "' where " & shuju & " and " & bh
                     Functions.Execute("Command", sql)
                 End If
                 ' Brand-department links are matched on brand and the first two industry levels
                 ' only, because that table has no third level or advertiser column.
                 bh = Functions.Execute("StrFilter", row, "品牌,一级行业,二级行业")
-                sql = "update ys_品牌部门 set 一级行业='" & CStr(CurrentRow("一级行业") & "").Replace("'", "''") & "',二级行业='" & CStr(CurrentRow("二级行业") & "").Replace("'", "''") & "' where " & bh
+                sql = "update ys_品牌部门 set 一级行业='" & (CurrentRow("一级行业") & "").Replace("'", "''") & "',二级行业='" & (CurrentRow("二级行业") & "").Replace("'", "''") & "' where " & bh
                 Functions.Execute("Command", sql)
                 ' The grid row is updated last. Updating it sooner would make the filters above
                 ' look for the new values, and they would match nothing.
@@ -89,7 +89,7 @@ Partial Public Module UserCode
                     ' The filter includes the old department values. It must be built before the
                     ' row is overwritten.
                     bh = Functions.Execute("StrFilter", row, "品牌,一级行业,二级行业,三级行业,广告主,来源地,一级部门,二级部门,三级部门")
-                    sql = "update ys_广告数据 set 来源地='" & CStr(CurrentRow("来源地") & "").Replace("'", "''") & "',一级部门='" & CStr(CurrentRow("一级部门") & "").Replace("'", "''") & "',二级部门='" & CStr(CurrentRow("二级部门") & "").Replace("'", "''") & "',三级部门='" & CStr(CurrentRow("三级部门") & "").Replace("'", "''") & "' where " & shuju & " and " & bh
+                    sql = "update ys_广告数据 set 来源地='" & (CurrentRow("来源地") & "").Replace("'", "''") & "',一级部门='" & (CurrentRow("一级部门") & "").Replace("'", "''") & "',二级部门='" & (CurrentRow("二级部门") & "").Replace("'", "''") & "',三级部门='" & (CurrentRow("三级部门") & "").Replace("'", "''") & "' where " & shuju & " and " & bh
                     Functions.Execute("Command", sql)
                 End If
                 bh = Functions.Execute("StrFilter", row, "品牌,一级行业,二级行业,来源地,一级部门,二级部门,三级部门")
@@ -99,14 +99,14 @@ Partial Public Module UserCode
                 ' earlier checked row of the same brand and industry already moved the link to the
                 ' target department. This gives at most one link per brand and industry.
                 If dt3.DataRows.Count > 0 Then
-                    sql = "update ys_品牌部门 set 来源地='" & CStr(CurrentRow("来源地") & "").Replace("'", "''") & "',一级部门='" & CStr(CurrentRow("一级部门") & "").Replace("'", "''") & "',二级部门='" & CStr(CurrentRow("二级部门") & "").Replace("'", "''") & "',三级部门='" & CStr(CurrentRow("三级部门") & "").Replace("'", "''") & "' where " & bh
+                    sql = "update ys_品牌部门 set 来源地='" & (CurrentRow("来源地") & "").Replace("'", "''") & "',一级部门='" & (CurrentRow("一级部门") & "").Replace("'", "''") & "',二级部门='" & (CurrentRow("二级部门") & "").Replace("'", "''") & "',三级部门='" & (CurrentRow("三级部门") & "").Replace("'", "''") & "' where " & bh
                     Functions.Execute("Command", sql)
                 ElseIf Functions.Execute("Data", "select * from ys_品牌部门 where " & Functions.Execute("StrFilter", row, "品牌,一级行业,二级行业") & " and " & Functions.Execute("StrFilter", CurrentRow, "来源地,一级部门,二级部门,三级部门")).DataRows.Count = 0 Then
                     ' The industry comes from the checked row, because department mode never
                     ' changes it. The department comes from the target row.
-                    sql = "insert into ys_品牌部门(品牌,一级行业,二级行业,来源地,一级部门,二级部门,三级部门) Values('" & CStr(row("品牌") & "").Replace("'", "''") &
-                            "','" & CStr(row("一级行业") & "").Replace("'", "''") & "','" & CStr(row("二级行业") & "").Replace("'", "''") & "','" & CStr(CurrentRow("来源地") & "").Replace("'", "''") & "','" & CStr(CurrentRow("一级部门") & "").Replace("'", "''") &
-                            "','" & CStr(CurrentRow("二级部门") & "").Replace("'", "''") & "','" & CStr(CurrentRow("三级部门") & "").Replace("'", "''") & "')"
+                    sql = "insert into ys_品牌部门(品牌,一级行业,二级行业,来源地,一级部门,二级部门,三级部门) Values('" & (row("品牌") & "").Replace("'", "''") &
+                            "','" & (row("一级行业") & "").Replace("'", "''") & "','" & (row("二级行业") & "").Replace("'", "''") & "','" & (CurrentRow("来源地") & "").Replace("'", "''") & "','" & (CurrentRow("一级部门") & "").Replace("'", "''") &
+                            "','" & (CurrentRow("二级部门") & "").Replace("'", "''") & "','" & (CurrentRow("三级部门") & "").Replace("'", "''") & "')"
                     Functions.Execute("Command", sql)
                 End If
                 row("来源地") = CurrentRow("来源地")

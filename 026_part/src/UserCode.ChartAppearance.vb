@@ -30,12 +30,12 @@ Partial Public Module UserCode
         Dim LineType, AreaFillType, AreaCloth As Integer
         Dim LineWidth As Integer
 
-        FontType = CStr(e.Form.Controls("TextBox1").Font.Name)
+        FontType = e.Form.Controls("TextBox1").Font.Name
         ' The FontStyle flags are stored as their combined integer value.
-        FontStyle = CInt(e.Form.Controls("TextBox1").Font.Style)
-        FontSize = CInt(e.Form.Controls("TextBox1").Font.Size)
+        FontStyle = e.Form.Controls("TextBox1").Font.Style
+        FontSize = e.Form.Controls("TextBox1").Font.Size
 
-        FontColor = CType(e.Form.Controls("TextBox1").ForeColor, System.Drawing.Color)
+        FontColor = e.Form.Controls("TextBox1").ForeColor
         R = FontColor.R
         G = FontColor.G
         B = FontColor.B
@@ -57,7 +57,7 @@ Partial Public Module UserCode
                 LineType = 5
         End Select
 
-        LineColor = CType(e.Form.Controls("ColorLabel1").BackColor, System.Drawing.Color)
+        LineColor = e.Form.Controls("ColorLabel1").BackColor
         LineR = LineColor.R
         LineG = LineColor.G
         LineB = LineColor.B
@@ -73,7 +73,7 @@ Partial Public Module UserCode
                 LineWidth = 4
         End Select
 
-        AreaColor = CType(e.Form.Controls("ColorLabel2").BackColor, System.Drawing.Color)
+        AreaColor = e.Form.Controls("ColorLabel2").BackColor
         AreaR = AreaColor.R
         AreaG = AreaColor.G
         AreaB = AreaColor.B

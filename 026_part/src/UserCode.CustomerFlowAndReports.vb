@@ -9,7 +9,7 @@ Partial Public Module UserCode
             ' in G2.
             Tables("_查询")(0, "G2") = ""
             Dim Index As Integer = e.Node.Index
-            Select Case CType(e.Node.ParentNode, CustomTreeNodeProperty).Name
+            Select Case e.Node.ParentNode.Name
                 Case "fz"
                     ProjectConfig.SaveConfigValue("tjly", Functions.Execute("MailStr", Index, "FztjList.Txt"))
                     Forms("分组统计").Open()
@@ -20,7 +20,7 @@ Partial Public Module UserCode
                     ProjectConfig.SaveConfigValue("tjly", Functions.Execute("MailStr", Index, "XltjList.Txt"))
                     Forms("序列统计").Open()
                 Case "kh"
-                    If CType(e.Node, CustomTreeNodeProperty).Name = "kh0" Then
+                    If e.Node.Name = "kh0" Then
                         Forms("统计设置").Open()
                         Exit Sub
                     End If
@@ -68,11 +68,11 @@ Partial Public Module UserCode
                     Dim DbSourceStr2 As String = DbSourceStr.Replace(s1, s2)
                     ' G2 holds four §-separated parts: node text, customer field, statistic
                     ' filter, comparison filter.
-                    Tables("_查询")(0, "G2") = CType(e.Node, CustomTreeNodeProperty).Text & "§" & khField & "§" & s1 & "§" & s2
+                    Tables("_查询")(0, "G2") = e.Node.Text & "§" & khField & "§" & s1 & "§" & s2
                     ' Retention analysis compares this outlet against itself across periods and
                     ' cannot run without both comparison dates. Flow analysis (kh1) compares
                     ' outlets within one period.
-                    If CType(e.Node, CustomTreeNodeProperty).Name = "kh2" And (tjqj(2) = "" Or tjqj(3) = "") Then
+                    If e.Node.Name = "kh2" And (tjqj(2) = "" Or tjqj(3) = "") Then
                         MessageBox.Show("客户管理分析必须设置数据对比区间! ", "信息提示", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                         Exit Sub
                     End If
@@ -90,7 +90,7 @@ Partial Public Module UserCode
                     Dim t0 As Table = Tables("输出_Table1")
                     ' Pairs with ResumeRedraw after the loop.
                     t0.StopRedraw()
-                    CType(e, Foxtable.ControlEventArgs).Form.Controls("Label16").Text = "【客户流向分析】 统计区间: " & tjqj(0) & " 至 " & tjqj(1) & IIf(CType(e.Node, CustomTreeNodeProperty).Name = "kh1", "", "  对比区间: " & tjqj(2) & " 至 " & tjqj(3))
+                    e.Form.Controls("Label16").Text = "【客户流向分析】 统计区间: " & tjqj(0) & " 至 " & tjqj(1) & IIf(e.Node.Name = "kh1", "", "  对比区间: " & tjqj(2) & " 至 " & tjqj(3))
 
                     Dim DbDest1, DbDest2 As String '目的地sql语句
                     For j As Integer = 0 To dt.DataRows.Count - 1
@@ -107,7 +107,7 @@ Partial Public Module UserCode
                         ' other outlets in the same period. A holds customers found in both
                         ' (overlap), B those only in Z (exclusive), and C those only in Y
                         ' (missing).
-                        If CType(e.Node, CustomTreeNodeProperty).Name = "kh1" Then
+                        If e.Node.Name = "kh1" Then
                             ' DbDest1 ends at the alias Y with no ON clause; each use appends ON,
                             ' and Replace("LEFT","RIGHT") flips it to keep the Y-only rows.
                             DbDest1 = "(SELECT * FROM " & DbSourceStr & " where 区域='" & aa & "' and 媒体名称='" & bb & "') Z LEFT JOIN (SELECT 行业,客户,sum(面积) as 面积,sum(刊例费用) as 刊例费用,sum(推算费用) as 推算费用 FROM " & DbSourceStr & " WHERE 区域='" & aa & "' and 媒体名称<>'" & bb & "' group by 行业,客户) Y"
@@ -148,17 +148,17 @@ Partial Public Module UserCode
                     Functions.Execute("Format", t0)
                     t0.DataTable.Save()
                     t0.ResumeRedraw()
-                    CType(e, Foxtable.ControlEventArgs).Form.Controls("TabControl1").SelectedIndex = 0
-                    CType(e, Foxtable.ControlEventArgs).Form.Controls("TabControl1").Visible = True
+                    e.Form.Controls("TabControl1").SelectedIndex = 0
+                    e.Form.Controls("TabControl1").Visible = True
                     Functions.Execute("Menu_CX")
                     Functions.Execute("Menu_PT")
                     RibbonMenu.StatusBar.Reset()
             End Select
         End If
         ' Level-2 children are named gskh*, so they also enter this branch.
-        If e.Node.Level > 0 And CType(e.Node, CustomTreeNodeProperty).Name.StartsWith("gs") Then
+        If e.Node.Level > 0 And e.Node.Name.StartsWith("gs") Then
             Dim s() As String = Tables("_查询")(0, "G1").Split("§") '读取统计设置
-            If CType(e.Node, CustomTreeNodeProperty).Name = "gs0" Then
+            If e.Node.Name = "gs0" Then
                 Forms("统计区间设置").Open() '打开设置窗体
                 Exit Sub
             ElseIf s.Length <> 2 Then
@@ -188,16 +188,16 @@ Partial Public Module UserCode
                 s4 = s4 & " and " & s5
             End If
             If e.Node.Level = 1 Then
-                Select Case CType(e.Node, CustomTreeNodeProperty).Name
+                Select Case e.Node.Name
                     Case "gs1", "gs2", "gs3", "gs4"
                         RibbonMenu.StatusBar.Message2 = "正在统计, 请稍候...".PadLeft(30)
                         System.Windows.Forms.Application.DoEvents()
                         Dim tjfz() As String
-                        If CType(e.Node, CustomTreeNodeProperty).Name = "gs1" Then
+                        If e.Node.Name = "gs1" Then
                             tjfz = {"月份"}
-                        ElseIf CType(e.Node, CustomTreeNodeProperty).Name = "gs2" Then
+                        ElseIf e.Node.Name = "gs2" Then
                             tjfz = {"区域"}
-                        ElseIf CType(e.Node, CustomTreeNodeProperty).Name = "gs3" Then
+                        ElseIf e.Node.Name = "gs3" Then
                             tjfz = {"媒体名称"}
                         Else
                             tjfz = {"媒体名称", "版面叠次"}
@@ -207,13 +207,13 @@ Partial Public Module UserCode
                         RibbonMenu.StatusBar.Message2 = "正在统计, 请稍候...".PadLeft(30)
                         System.Windows.Forms.Application.DoEvents()
                         Dim tjfz() As String
-                        If CType(e.Node, CustomTreeNodeProperty).Name = "gs5" Then
+                        If e.Node.Name = "gs5" Then
                             tjfz = {"区域"}
-                        ElseIf CType(e.Node, CustomTreeNodeProperty).Name = "gs6" Then
+                        ElseIf e.Node.Name = "gs6" Then
                             tjfz = {"媒体名称"}
-                        ElseIf CType(e.Node, CustomTreeNodeProperty).Name = "gs7" Then
+                        ElseIf e.Node.Name = "gs7" Then
                             tjfz = {"一级行业"}
-                        ElseIf CType(e.Node, CustomTreeNodeProperty).Name = "gs8" Then
+                        ElseIf e.Node.Name = "gs8" Then
                             tjfz = {"一级行业", "媒体名称"}
                         Else
                             tjfz = {"媒体名称", "一级行业"}
@@ -257,12 +257,12 @@ Partial Public Module UserCode
                 Dim nodeIndex As Integer = e.Node.Index
                 Functions.Execute("Tj_kh", tjkh(nodeIndex), t(12), t(5), t(7), t(9), t(4), t(10), t(11), s1, s2)
             End If
-            If CType(e.Node, CustomTreeNodeProperty).Name <> "gs10" Then Functions.Execute("Format", Tables("输出_Table1"))
+            If e.Node.Name <> "gs10" Then Functions.Execute("Format", Tables("输出_Table1"))
             ' For a level-2 node, the parent text names the report and the node text fills the
             ' region slot.
-            CType(e, Foxtable.ControlEventArgs).Form.Controls("Label16").Text = "【常用格式报表-" & IIf(e.Node.Level = 1, CType(e.Node, CustomTreeNodeProperty).Text, CType(e.Node.ParentNode, CustomTreeNodeProperty).Text) & "】 统计地区:" & IIf(e.Node.Level = 1, t(2), CType(e.Node, CustomTreeNodeProperty).Text) & " 统计区间:" & tj(0) & "至" & tj(1)
-            CType(e, Foxtable.ControlEventArgs).Form.Controls("TabControl1").SelectedIndex = 0
-            CType(e, Foxtable.ControlEventArgs).Form.Controls("TabControl1").Visible = True
+            e.Form.Controls("Label16").Text = "【常用格式报表-" & IIf(e.Node.Level = 1, e.Node.Text, e.Node.ParentNode.Text) & "】 统计地区:" & IIf(e.Node.Level = 1, t(2), e.Node.Text) & " 统计区间:" & tj(0) & "至" & tj(1)
+            e.Form.Controls("TabControl1").SelectedIndex = 0
+            e.Form.Controls("TabControl1").Visible = True
             Functions.Execute("Menu_PT")
             Functions.Execute("Menu_Cx")
             RibbonMenu.StatusBar.Reset()

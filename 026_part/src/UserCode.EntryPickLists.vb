@@ -74,7 +74,7 @@ Partial Public Module UserCode
     ''' 按下键盘
     ''' </summary>
     Public Sub KeyDown_c6133fbc(ByVal e As Foxtable.ControlKeyEventArgs)
-        If CType(e, System.Windows.Forms.KeyEventArgs).KeyCode = System.Windows.Forms.Keys.Enter Then
+        If e.KeyCode = System.Windows.Forms.Keys.Enter Then
             Dim CurrTable As Foxtable.Table = Foxtable.GlobalProperties.Tables("_录入")
             Dim t As Foxtable.Table = Foxtable.GlobalProperties.Tables("录入窗口_Table1")  '获取listtree的明细表
 
@@ -153,13 +153,13 @@ Partial Public Module UserCode
     ''' 按下键盘
     ''' </summary>
     Public Sub KeyDown_c7e93faf(ByVal e As Foxtable.ControlKeyEventArgs)
-        If CType(e, System.Windows.Forms.KeyEventArgs).KeyCode = System.Windows.Forms.Keys.Up Then
+        If e.KeyCode = System.Windows.Forms.Keys.Up Then
 
             e.Form.Controls("CheckBox4").Select()
 
         End If
 
-        If CType(e, System.Windows.Forms.KeyEventArgs).KeyCode = System.Windows.Forms.Keys.Enter Then
+        If e.KeyCode = System.Windows.Forms.Keys.Enter Then
             Dim CurrTable As Foxtable.Table = Foxtable.GlobalProperties.Tables("_录入")
             Dim t As Foxtable.Table = Foxtable.GlobalProperties.Tables("录入窗口_Table1")  '获取listtree的明细表
 
@@ -255,13 +255,13 @@ Partial Public Module UserCode
     ''' 按下键盘
     ''' </summary>
     Public Sub KeyDown_c8ac5d4d(ByVal e As Foxtable.ControlKeyEventArgs)
-        If CType(e, System.Windows.Forms.KeyEventArgs).KeyCode = System.Windows.Forms.Keys.Up Then
+        If e.KeyCode = System.Windows.Forms.Keys.Up Then
 
             e.Form.Controls("TextBox1").Select()
 
         End If
 
-        If CType(e, System.Windows.Forms.KeyEventArgs).KeyCode = System.Windows.Forms.Keys.Enter Then
+        If e.KeyCode = System.Windows.Forms.Keys.Enter Then
             Dim CurrTable As Foxtable.Table = Foxtable.GlobalProperties.Tables("_录入")
             Dim t As Foxtable.Table = Foxtable.GlobalProperties.Tables("录入窗口_Table1")  '获取listtree的明细表
 

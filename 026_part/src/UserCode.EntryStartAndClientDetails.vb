@@ -21,7 +21,7 @@ Partial Public Module UserCode
             e.Form.Controls("Label3").Text="【"&d &"("&e.Form.Controls("TextBox1").Value &"), "&Vars.Var("Dq")& "-"&Vars.Var("Media")&"】"
             ' Quotes are doubled so a region or media name containing an apostrophe stays inside
             ' the SQL literal.
-            Vars.Var("Filter")="区域='"& CStr(Vars.Var("Dq") & "").Replace("'", "''") &"' and 媒体名称='"& CStr(Vars.Var("Media") & "").Replace("'", "''") &"'"
+            Vars.Var("Filter")="区域='"& (Vars.Var("Dq") & "").Replace("'", "''") &"' and 媒体名称='"& (Vars.Var("Media") & "").Replace("'", "''") &"'"
             Dim Str as String ="Select top 1 * from 采集_媒体列表 where " & Vars.Var("Filter")
             Dim dt As DataTable = Functions.Execute("Data", Str)
             If dt.DataRows.Count=0 Then
@@ -107,7 +107,7 @@ Partial Public Module UserCode
             If  dr(col)="" Then
                 str = str + " and ("& col & "='' or "& col & " is null)"
             Else
-                str = str + " and "&col & "='" & CStr(dr(col) & "").Replace("'", "''") & "'"
+                str = str + " and "&col & "='" & (dr(col) & "").Replace("'", "''") & "'"
             End If    
         Next
         Tables("修改资料_Table1").Fill("select top 1 * from ys_客户资料 where 客户类型='非代理'"& str , "监测数据库", False)   

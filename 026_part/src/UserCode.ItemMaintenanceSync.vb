@@ -145,7 +145,7 @@ Partial Public Module UserCode
     End Sub
 
     Public Sub KeyDown_b727d766(ByVal e As ControlKeyEventArgs)
-        If CType(e, System.Windows.Forms.KeyEventArgs).KeyCode = Keys.Up Then
+        If e.KeyCode = Keys.Up Then
             e.Form.Controls("NumericComboBox4").Select()
         End If
     End Sub

@@ -219,7 +219,7 @@ Partial Public Module UserCode
 					s = "1=2"
 				Else
 					Dim arr() As String = s.Split("ㄉ")
-					s = Cstr(arr(0).Replace("'*","'%").Replace("*'","%'"))
+					s = arr(0).Replace("'*","'%").Replace("*'","%'")
 					str2 = arr(1)
 				End If
 			End If
@@ -248,7 +248,7 @@ Partial Public Module UserCode
 				s = "1=2"
 			Else
 				Dim arr() As String = s.Split("ㄉ")
-				s = Cstr(arr(0).Replace("'*","'%").Replace("*'","%'"))
+				s = arr(0).Replace("'*","'%").Replace("*'","%'")
 				str2 = arr(1)
 			End If
 			t.Fill("Select * From YS_客户资料 where 客户类型='非代理' and " & s, "监测数据库")

@@ -35,7 +35,7 @@ Partial Module UserCode
             Exit Sub
         End If
         Dim str As String = "Select top 1 * from 采集_刊例价格 where " & Vars("Filter") & " and 价格体系='" & SqlText(Vars("Price")) & "' and 广告类型='" & SqlText(r("广告类型")) & "' and 计价版位='" & SqlText(r("计价版位")) & "' and 规格='" & SqlText(r("规格")) & "' and 尺寸='" & SqlText(r("尺寸")) & "' and 适应周期 like '%" & SqlText(r("计价周期")) & "%'" '筛选广告价格体系中相应的广告类型,计价版位,规格,尺寸,适应周期是否存在,如果不存在提示添加,存在直接打开
-        Dim dt As Foxtable.DataTable = CType(Functions.Execute("Data", str), Foxtable.DataTable)
+        Dim dt As Foxtable.DataTable = Functions.Execute("Data", str)
         If dt.DataRows.Count = 0 Then
             If MessageBox.Show("数据库中没有找到与当前信息相对应的广告价格, 是否需要在价格体系中自动增加一条? ", "信息提示", MessageBoxButtons.YesNo, MessageBoxIcon.Question) = DialogResult.No Then Exit Sub
             Dim sql As String = "insert into 采集_刊例价格(区域,媒体名称,价格体系,广告类型,计价版位,规格,尺寸,适应周期) Values('" & SqlText(Vars("Dq")) & "','" & SqlText(Vars("Media")) & "','" & SqlText(Vars("Price")) & "','" & SqlText(r("广告类型")) & "','" & SqlText(r("计价版位")) & "','" & SqlText(r("规格")) & "','" & SqlText(r("尺寸")) & "','" & SqlText(r("计价周期")) & "')"

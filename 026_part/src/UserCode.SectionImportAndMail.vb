@@ -233,7 +233,7 @@ Partial Public Module UserCode
             If arr1.Length = 0 Then
                 sender.To = mailTo
             Else
-                For i = 0 To CInt(arr1.Length) - 1
+                For i = 0 To arr1.Length - 1
                     sender.AddReceiver(arr1(i))
                 Next
             End If
@@ -243,7 +243,7 @@ Partial Public Module UserCode
                 For i = 0 To lbx.Items.Count - 1
                     ' Blank list entries are not attached.
                     If lbx.Items(i).Length > 0 Then
-                        sender.AddAttachments(CType(lbx.Items(i), String))
+                        sender.AddAttachments(lbx.Items(i))
                     End If
                 Next
             End If
