@@ -98,21 +98,21 @@ Partial Public Module UserCode
         With CType(e.Form.Controls("TreeView1"), Foxtable.WinForm.TreeView)
             .Nodes.Clear()
             n11 = .Nodes.Add("fz", "分组统计", "MergeMode.ico")
-            p1 = Functions.Execute("MailList", "FztjList.Txt").Split(Chr(13))
+            p1 = Functions.Execute("MailList", "FztjList.Txt").Split(ControlChars.Cr)
             If p1.Length > 0 Then
                 For i1 = 1 To p1.Length - 1
                     n11.Nodes.Add("fz" & i1, p1(i1), "DataType.ico")
                 Next
             End If
             n12 = .Nodes.Add("jc", "交叉统计", "CrossTable.ico")
-            p2 = Functions.Execute("MailList", "jctjList.Txt").Split(Chr(13))
+            p2 = Functions.Execute("MailList", "jctjList.Txt").Split(ControlChars.Cr)
             If p2.Length > 0 Then
                 For i2 = 1 To p2.Length - 1
                     n12.Nodes.Add("jc" & i2, p2(i2), "DataType.ico")
                 Next
             End If
             n13 = .Nodes.Add("xl", "时间序列统计", "Chart.ico")
-            p3 = Functions.Execute("MailList", "xltjList.Txt").Split(Chr(13))
+            p3 = Functions.Execute("MailList", "xltjList.Txt").Split(ControlChars.Cr)
             If p3.Length > 0 Then
                 For i3 = 1 To p3.Length - 1
                     n13.Nodes.Add("xl" & i3, p3(i3), "DataType.ico")

@@ -226,7 +226,7 @@ Partial Public Module UserCode
 
             Fscontent = FileSys.ReadAllText(ProjectPath + "Net\" & Fn)
             Fscontent = EncryptFunction.DecryptText(Fscontent, "YOUR_KEY_1", "YOUR_KEY_2")
-            Fscontent = Fscontent.Replace(Chr(13) & Functions.Execute("MailStr", e.Form.Controls("ListBox1").SelectedIndex, Fn), "")
+            Fscontent = Fscontent.Replace(ControlChars.Cr & Functions.Execute("MailStr", e.Form.Controls("ListBox1").SelectedIndex, Fn), "")
             Fscontent = EncryptFunction.EncryptText(Fscontent, "YOUR_KEY_1", "YOUR_KEY_2")
             FileSys.WriteAllText(ProjectPath + "Net\" & Fn, Fscontent, False)
 
