@@ -10,14 +10,14 @@ Public Module UserCode
     End Sub
 
     Public Sub DataRowAdded(ByVal e As DataRowEventArgs)
-        Dim temp() As String
+        Dim nameParts() As String
         '拆分新增行的名称，区域、媒体名称、价格体系、广告类型
-        temp = GlobalProperties.Forms("价格体系管理").Controls("Label2").Text.TrimStart("【").TrimEnd("】").Split("-")
+        nameParts = GlobalProperties.Forms("价格体系管理").Controls("Label2").Text.TrimStart("【").TrimEnd("】").Split("-")
         With e.DataRow
-            .Item("区域") = Trim(temp(0))
-            .Item("媒体名称") = Trim(temp(1))
-            .Item("价格体系") = Trim(temp(2))
-            .Item("广告类型") = Trim(temp(3))
+            .Item("区域") = Trim(nameParts(0))
+            .Item("媒体名称") = Trim(nameParts(1))
+            .Item("价格体系") = Trim(nameParts(2))
+            .Item("广告类型") = Trim(nameParts(3))
         End With
     End Sub
 
