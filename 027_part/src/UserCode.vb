@@ -29,9 +29,9 @@ Public Module UserCode
 	 End Sub
 
 	Public Sub BeforeAddDataRow(ByVal e As Foxtable.DataRowEventArgs)
-		Dim rate As Foxtable.Row = Tables("用户管理_Table2").Current
-		If rate Is Nothing Then Exit Sub
-		If rate("用户名") = "" or rate("密码") = "" Then
+		Dim userRow As Foxtable.Row = Tables("用户管理_Table2").Current
+		If userRow Is Nothing Then Exit Sub
+		If userRow("用户名") = "" or userRow("密码") = "" Then
 			e.Cancel = true
 			MessageBox.Show("用户名和密码不得为空! ","信息提示",MessageBoxButtons.OK,MessageBoxIcon.Warning)
 		End If
