@@ -10,13 +10,13 @@ Public Module UserCode
     ''' <param name="e">包含事件数据的<see cref="Foxtable.TableEventArgs Class|TableEventArgs"/>对象。</param>
     Public Sub CurrentChanged(ByVal e As TableEventArgs)
         Dim dr As Row = e.Table.Current
-        Dim isEdit As Boolean
+        Dim isLinked As Boolean
         ' With no current row, nothing is loaded and the detail table keeps its previous rows.
         If Not dr Is Nothing Then
-            isEdit = GlobalProperties.Forms("查询窗口").Controls("CheckBox1").Checked
-            If isEdit Then
-                Dim str As String = "select * from ys_叠版数据 where 区域='" & SqlText(dr("区域")) & "' and 媒体名称='" & SqlText(dr("媒体名称")) & "' and 日期='" & SqlText(dr("日期")) & "' and 版面叠次='" & SqlText(dr("版面叠次")) & "' and 叠次名称='" & SqlText(dr("叠次名称")) & "' and 报型='" & SqlText(dr("报型")) & "'"
-                GlobalProperties.Tables("查询窗口_Table3").Fill(str, "监测数据库", True)
+            isLinked = GlobalProperties.Forms("查询窗口").Controls("CheckBox1").Checked
+            If isLinked Then
+                Dim sql As String = "select * from ys_叠版数据 where 区域='" & SqlText(dr("区域")) & "' and 媒体名称='" & SqlText(dr("媒体名称")) & "' and 日期='" & SqlText(dr("日期")) & "' and 版面叠次='" & SqlText(dr("版面叠次")) & "' and 叠次名称='" & SqlText(dr("叠次名称")) & "' and 报型='" & SqlText(dr("报型")) & "'"
+                GlobalProperties.Tables("查询窗口_Table3").Fill(sql, "监测数据库", True)
                 GlobalProperties.Functions.Execute("Format", GlobalProperties.Tables("查询窗口_Table3"))
 
             End If
