@@ -20,7 +20,7 @@ Partial Public Module UserCode
         Application.DoEvents()
         RibbonMenu.StatusBar.ProgressBar.Visible = True
         RibbonMenu.StatusBar.ProgressBar.Maximum = rows.Count
-        Dim shuju As String
+        Dim dateFilter As String
         Dim ksrq As String
         Dim jsrq As String
         Dim bh As String
@@ -28,19 +28,19 @@ Partial Public Module UserCode
             ksrq = e.Form.Controls("DateTimePicker1").Value
             jsrq = e.Form.Controls("DateTimePicker2").Value
             If ksrq <> "" Then
-                shuju = " and 日期>='" & ksrq & "'"
+                dateFilter = " and 日期>='" & ksrq & "'"
             End If
             If jsrq <> "" Then
-                shuju = shuju & " and 日期<='" & jsrq & "'"
+                dateFilter = dateFilter & " and 日期<='" & jsrq & "'"
             End If
         End If
         ' Each date clause starts with " and ", so removing 5 characters strips only the leading
         ' one. With both dates set, " and 日期>='a' and 日期<='b'" becomes "日期>='a' and 日期<='b'". With
         ' no date, "1=1" keeps "where 1=1 and ..." valid.
-        If shuju = "" Then
-            shuju = "1=1"
+        If dateFilter = "" Then
+            dateFilter = "1=1"
         Else
-            shuju = shuju.Remove(0, 5)
+            dateFilter = dateFilter.Remove(0, 5)
         End If
         ' If YN1 names neither mode, nothing is changed, but the success message still shows and
         ' the form closes.
@@ -56,7 +56,7 @@ Partial Public Module UserCode
                 If e.Form.Controls("CheckBox1").Checked Then
                     ' Ad records are changed only when the date box is ticked. Client records and
                     ' brand-department links are always changed.
-                    sql = "update ys_广告数据 set 一级行业='" & (CurrentRow("一级行业") & "").Replace("'", "''") & "',二级行业='" & (CurrentRow("二级行业") & "").Replace("'", "''") & "',三级行业='" & (CurrentRow("三级行业") & "").Replace("'", "''") & "' where " & shuju & " and " & bh
+                    sql = "update ys_广告数据 set 一级行业='" & (CurrentRow("一级行业") & "").Replace("'", "''") & "',二级行业='" & (CurrentRow("二级行业") & "").Replace("'", "''") & "',三级行业='" & (CurrentRow("三级行业") & "").Replace("'", "''") & "' where " & dateFilter & " and " & bh
                     Functions.Execute("Command", sql)
                 End If
                 ' Brand-department links are matched on brand and the first two industry levels
@@ -89,7 +89,7 @@ Partial Public Module UserCode
                     ' The filter includes the old department values. It must be built before the
                     ' row is overwritten.
                     bh = Functions.Execute("StrFilter", row, "品牌,一级行业,二级行业,三级行业,广告主,来源地,一级部门,二级部门,三级部门")
-                    sql = "update ys_广告数据 set 来源地='" & (CurrentRow("来源地") & "").Replace("'", "''") & "',一级部门='" & (CurrentRow("一级部门") & "").Replace("'", "''") & "',二级部门='" & (CurrentRow("二级部门") & "").Replace("'", "''") & "',三级部门='" & (CurrentRow("三级部门") & "").Replace("'", "''") & "' where " & shuju & " and " & bh
+                    sql = "update ys_广告数据 set 来源地='" & (CurrentRow("来源地") & "").Replace("'", "''") & "',一级部门='" & (CurrentRow("一级部门") & "").Replace("'", "''") & "',二级部门='" & (CurrentRow("二级部门") & "").Replace("'", "''") & "',三级部门='" & (CurrentRow("三级部门") & "").Replace("'", "''") & "' where " & dateFilter & " and " & bh
                     Functions.Execute("Command", sql)
                 End If
                 bh = Functions.Execute("StrFilter", row, "品牌,一级行业,二级行业,来源地,一级部门,二级部门,三级部门")
@@ -174,19 +174,19 @@ Partial Public Module UserCode
     End Sub
 
     Public Sub AfterLoad_bdb44398(e As Foxtable.FormEventArgs)
-        Dim clstr1, cllist1 As String
-        Dim ColList1 As Foxtable.Col
+        Dim colItems, checkedCols As String
+        Dim column As Foxtable.Col
 
-        For Each ColList1 In GlobalProperties.CurrentTable.Cols
-            If ColList1.Visible Then
-                clstr1 = clstr1 & "|(" & ColList1.Index & ")" & ColList1.Caption
-                cllist1 = cllist1 & ",(" & ColList1.Index & ")" & ColList1.Caption
+        For Each column In GlobalProperties.CurrentTable.Cols
+            If column.Visible Then
+                colItems = colItems & "|(" & column.Index & ")" & column.Caption
+                checkedCols = checkedCols & ",(" & column.Index & ")" & column.Caption
             End If
         Next
         ' Every item is prefixed with a separator, so trimming removes the leading one. Example:
         ' "|(0)品牌|(3)日期" becomes "(0)品牌|(3)日期". All visible columns start out checked.
-        e.Form.Controls("CheckedListBox1").Combolist = clstr1.Trim("|")
-        e.Form.Controls("CheckedListBox1").Value = cllist1.Trim(",")
+        e.Form.Controls("CheckedListBox1").Combolist = colItems.Trim("|")
+        e.Form.Controls("CheckedListBox1").Value = checkedCols.Trim(",")
     End Sub
 
     Public Sub AfterLoad_be689192(e As Foxtable.FormEventArgs)
@@ -224,31 +224,31 @@ Partial Public Module UserCode
     End Sub
 
     Public Sub Click_c0d4e091(e As Foxtable.ControlEventArgs)
-        Dim b1 As String, b2 As String, b5 As Date
-        Dim b0 As String
-        Dim fm1 As Foxtable.WinForm.Form
-        fm1 = GlobalProperties.Forms("主窗口")
-        b5 = fm1.Controls("DateTimePicker2").Value
-        b1 = fm1.Controls("ComboBox3").Value
-        b2 = fm1.Controls("ComboBox4").Value
+        Dim regionName As String, mediaName As String, entryDate As Date
+        Dim rowFilter As String
+        Dim mainForm As Foxtable.WinForm.Form
+        mainForm = GlobalProperties.Forms("主窗口")
+        entryDate = mainForm.Controls("DateTimePicker2").Value
+        regionName = mainForm.Controls("ComboBox3").Value
+        mediaName = mainForm.Controls("ComboBox4").Value
         ' One filter, with quotes doubled, is shared by both tables so that they show the same
         ' date, region and outlet.
-        b0 = "日期='" & b5 & "' and 区域='" & (b1 & "").Replace("'", "''") & "' and 媒体名称='" & (b2 & "").Replace("'", "''") & "'"
-        e.Form.Controls("Label1").Text = "【" & Format(b5, "yyyy年MM月dd日") & " - " & b1 & " - " & b2 & "】"
+        rowFilter = "日期='" & entryDate & "' and 区域='" & (regionName & "").Replace("'", "''") & "' and 媒体名称='" & (mediaName & "").Replace("'", "''") & "'"
+        e.Form.Controls("Label1").Text = "【" & Format(entryDate, "yyyy年MM月dd日") & " - " & regionName & " - " & mediaName & "】"
         ' Overlap processing runs only when the button itself has focus. Other calls to this
         ' handler just reload the data.
         If e.Form.Controls("Button1").Focused Then
-            Functions.Execute("DieBan", b5, b1, b2)
+            Functions.Execute("DieBan", entryDate, regionName, mediaName)
         End If
         Dim t1 As Foxtable.Table
         t1 = GlobalProperties.Tables("叠版数据窗口_Table1")
-        t1.DataTable.LoadFilter = b0
+        t1.DataTable.LoadFilter = rowFilter
         t1.DataTable.Load()
         t1.Sort = Functions.Execute("Sort", GlobalProperties.Tables("叠版数据窗口_Table1"))
 
         Dim t2 As Foxtable.Table
         t2 = GlobalProperties.Tables("叠版数据窗口_Table2")
-        t2.DataTable.LoadFilter = b0
+        t2.DataTable.LoadFilter = rowFilter
         t2.DataTable.Load()
         t2.Sort = Functions.Execute("Sort", GlobalProperties.Tables("叠版数据窗口_Table2"))
         If t2.DataTable.DataRows.Count = 0 Then

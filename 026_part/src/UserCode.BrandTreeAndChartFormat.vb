@@ -239,8 +239,8 @@ Partial Public Module UserCode
 
         ' Column K holds the toggle state: "T" means the next click checks all rows.
         If Tables("_查询")(0, "K", False) = "T" Then
-            For Row As Integer = 0 To T.Rows.Count - 1
-                T.Rows(Row).Checked = True
+            For i As Integer = 0 To T.Rows.Count - 1
+                T.Rows(i).Checked = True
             Next
             e.Sender.Image = Foxtable.GlobalProperties.GetImage("Reject.ico")
             Tables("_查询")(0, "K", False) = "F"

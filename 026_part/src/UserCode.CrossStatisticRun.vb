@@ -114,9 +114,9 @@ Partial Public Module UserCode
 
     End Sub
     Public Sub Click_dfd6f352(ByVal e As Foxtable.ControlEventArgs) '统计报表
-        Dim B As String = e.Form.Controls("DateTimePicker1").Value
-        Dim F As String = e.Form.Controls("DateTimePicker2").Value
-        If B = "" Or F = "" Then
+        Dim startDate As String = e.Form.Controls("DateTimePicker1").Value
+        Dim endDate As String = e.Form.Controls("DateTimePicker2").Value
+        If startDate = "" Or endDate = "" Then
             MessageBox.Show("统计报表必须输入起止日期! ", "信息提示", MessageBoxButtons.OK, MessageBoxIcon.Warning)
             Exit Sub
         End If

@@ -61,21 +61,21 @@ Partial Public Module UserCode
 
         Dim C1 As Foxtable.WinForm.Chart = e.Form.Controls("Chart1")
         Dim C2 As Foxtable.WinForm.Chart = e.Form.Controls("Chart2")
-        Dim I1, D1 As Integer
+        Dim pointIndex, seriesIndex As Integer
 
-        If C1.CoordToDataIndex(e.X, e.Y, D1, I1) Then
-            Vars.Var("s1") = C1.SeriesList(D1)
-            ' The same index D1 is used on Chart2, so both charts must list their series in the
+        If C1.CoordToDataIndex(e.X, e.Y, seriesIndex, pointIndex) Then
+            Vars.Var("s1") = C1.SeriesList(seriesIndex)
+            ' The same series index is used on Chart2, so both charts must list their series in the
             ' same order.
-            Vars.Var("s2") = C2.SeriesList(D1)
+            Vars.Var("s2") = C2.SeriesList(seriesIndex)
 
             Forms("图系").Open(Integer.MaxValue, Integer.MaxValue)
         End If
 
         ' The secondary axis is checked only for non-pie charts with CheckedComboBox2 set.
-        If (C1.ChartType <> ChartTypeEnum.Pie And e.Form.Controls("CheckedComboBox2").Value <> "") AndAlso C1.CoordToDataIndex2(e.X, e.Y, D1, I1) Then
-            Vars.Var("s1") = C1.SeriesList2(D1)
-            Vars.Var("s2") = C2.SeriesList2(D1)
+        If (C1.ChartType <> ChartTypeEnum.Pie And e.Form.Controls("CheckedComboBox2").Value <> "") AndAlso C1.CoordToDataIndex2(e.X, e.Y, seriesIndex, pointIndex) Then
+            Vars.Var("s1") = C1.SeriesList2(seriesIndex)
+            Vars.Var("s2") = C2.SeriesList2(seriesIndex)
 
             Forms("图系").Open(Integer.MaxValue, Integer.MaxValue)
         End If

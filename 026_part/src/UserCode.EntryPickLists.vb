@@ -96,23 +96,23 @@ Partial Public Module UserCode
     End Sub
     Public Sub ValueChanged_c6c22f7d(ByVal e As Foxtable.ControlEventArgs)
 
-        Dim strControl(), sCha As String
+        Dim chartTypes(), chartType As String
 
         Dim strAll As String = Foxtable.GlobalProperties.Functions.Execute("App_Charts", e.Sender.Value)
 
-        strControl = strAll.Split("|")
+        chartTypes = strAll.Split("|")
 
         strAll = ""
 
-        For Each sCha In strControl
-            If Not sCha.Contains("三维") Then
-                strAll &= "|" & sCha
+        For Each chartType In chartTypes
+            If Not chartType.Contains("三维") Then
+                strAll &= "|" & chartType
             End If
         Next
         strAll = strAll.Trim("|")
         e.Form.Controls("ComboBox2").ComboList = strAll
-        strControl = strAll.Split("|")
-        e.Form.Controls("ComboBox2").Value = strControl(0)
+        chartTypes = strAll.Split("|")
+        e.Form.Controls("ComboBox2").Value = chartTypes(0)
     End Sub
     Public Sub Click_c7615dbc(ByVal e As Foxtable.ControlEventArgs)
 
@@ -289,9 +289,9 @@ Partial Public Module UserCode
 
         Dim frm As Foxtable.WinForm.Form = Foxtable.GlobalProperties.Forms("主窗口")
         Dim ts As Date = frm.Controls("DateTimePicker2").Value
-        Dim mt As String = frm.Controls("ComboBox3").Value
-        Dim fjz As String = frm.Controls("ComboBox4").Value
-        Dim strFileName As String = Foxtable.GlobalProperties.ProjectPath & "Out\" & fjz & "【" & mt & "】" & Format(ts, "yyyyMMdd") & ".xls"
+        Dim regionName As String = frm.Controls("ComboBox3").Value
+        Dim mediaName As String = frm.Controls("ComboBox4").Value
+        Dim strFileName As String = Foxtable.GlobalProperties.ProjectPath & "Out\" & mediaName & "【" & regionName & "】" & Format(ts, "yyyyMMdd") & ".xls"
 
 
         Dim t As Foxtable.Table = Foxtable.GlobalProperties.Tables("叠版数据窗口_Table1")
@@ -340,20 +340,20 @@ Partial Public Module UserCode
 
         If e.Form.Controls("CheckBox1").checked = True And e.Form.Controls("TextBox1").Value <> "" Then  '判断是否需要继承
 
-            Dim ts, strTime As Date
-            Dim t, str As String
+            Dim startDate, endDate As Date
+            Dim sql, str As String
 
             str = e.Form.Controls("TextBox1").Value  '停用的价格体系
-            ts = e.Form.Controls("DateTimePicker1").Value '启用时间
-            strTime = e.Form.Controls("DateTimePicker2").Value '截止时间
+            startDate = e.Form.Controls("DateTimePicker1").Value '启用时间
+            endDate = e.Form.Controls("DateTimePicker2").Value '截止时间
 
-            t = "insert into 采集_价格体系(区域,媒体名称,价格体系,起,止) "
-            t &= "select distinct 区域,媒体名称,'" & str.Replace("'", "''") & "' as 价格体系,'" & ts & "' as 起,'" & strTime & "' as 止 from 采集_媒体列表 "
+            sql = "insert into 采集_价格体系(区域,媒体名称,价格体系,起,止) "
+            sql &= "select distinct 区域,媒体名称,'" & str.Replace("'", "''") & "' as 价格体系,'" & startDate & "' as 起,'" & endDate & "' as 止 from 采集_媒体列表 "
 
-            t &= "where 区域<>'' and 区域 is not null and 媒体名称<>'' and 媒体名称 is not null " '取下个媒体
-            t &= "and (not exists (select * from 采集_价格体系 where 价格体系='" & str.Replace("'", "''") & "' and 采集_价格体系.区域=采集_媒体列表.区域 and 采集_价格体系.媒体名称=采集_媒体列表.媒体名称))"
+            sql &= "where 区域<>'' and 区域 is not null and 媒体名称<>'' and 媒体名称 is not null " '取下个媒体
+            sql &= "and (not exists (select * from 采集_价格体系 where 价格体系='" & str.Replace("'", "''") & "' and 采集_价格体系.区域=采集_媒体列表.区域 and 采集_价格体系.媒体名称=采集_媒体列表.媒体名称))"
 
-            Foxtable.GlobalProperties.Functions.Execute("Command", t)
+            Foxtable.GlobalProperties.Functions.Execute("Command", sql)
 
         End If
 

@@ -193,23 +193,23 @@ Partial Public Module UserCode
 
     Public Sub Leave_ecb14171(ByVal e As ControlEventArgs)
 
-        Dim Q As Integer, W As String = Nothing
+        Dim commaPos As Integer, addresses As String = Nothing
         Dim DZ As String() = e.Form.Controls("CheckedComboBox1").Text.Split(";")
         If DZ.Length > 0 Then
             For I As Integer = 0 To DZ.Length - 1
                 ' Only the text after the first comma is kept, so "X,Y" becomes "Y". Items without
                 ' a comma are kept whole.
-                Q = DZ(I).IndexOf(",")
-                If Q = -1 Then
-                    W &= ";" & DZ(I)
+                commaPos = DZ(I).IndexOf(",")
+                If commaPos = -1 Then
+                    addresses &= ";" & DZ(I)
                 Else
-                    W &= ";" & DZ(I).Substring(Q + 1)
+                    addresses &= ";" & DZ(I).Substring(commaPos + 1)
                 End If
             Next
         End If
-        If W IsNot Nothing Then
+        If addresses IsNot Nothing Then
             ' Every item is prefixed with ";", so the first character is dropped.
-            e.Form.Controls("CheckedComboBox1").Value = W.Substring(1)
+            e.Form.Controls("CheckedComboBox1").Value = addresses.Substring(1)
         End If
 
     End Sub

@@ -82,11 +82,11 @@ Partial Public Module UserCode
 
     Public Sub Click_dbd4b1bb(ByVal e As Foxtable.ControlEventArgs)
 
-        Dim n1 As Foxtable.WinForm.TreeNode
-        Dim n11 As Foxtable.WinForm.TreeNode
-        Dim n12 As Foxtable.WinForm.TreeNode
-        Dim n13 As Foxtable.WinForm.TreeNode
-        Dim n14 As Foxtable.WinForm.TreeNode
+        Dim gsNode As Foxtable.WinForm.TreeNode
+        Dim fzNode As Foxtable.WinForm.TreeNode
+        Dim jcNode As Foxtable.WinForm.TreeNode
+        Dim xlNode As Foxtable.WinForm.TreeNode
+        Dim khNode As Foxtable.WinForm.TreeNode
         Dim i1 As Integer
         Dim i2 As Integer
         Dim i3 As Integer
@@ -97,43 +97,43 @@ Partial Public Module UserCode
 
         With CType(e.Form.Controls("TreeView1"), Foxtable.WinForm.TreeView)
             .Nodes.Clear()
-            n11 = .Nodes.Add("fz", "分组统计", "MergeMode.ico")
+            fzNode = .Nodes.Add("fz", "分组统计", "MergeMode.ico")
             p1 = Functions.Execute("MailList", "FztjList.Txt").Split(ControlChars.Cr)
             If p1.Length > 0 Then
                 For i1 = 1 To p1.Length - 1
-                    n11.Nodes.Add("fz" & i1, p1(i1), "DataType.ico")
+                    fzNode.Nodes.Add("fz" & i1, p1(i1), "DataType.ico")
                 Next
             End If
-            n12 = .Nodes.Add("jc", "交叉统计", "CrossTable.ico")
+            jcNode = .Nodes.Add("jc", "交叉统计", "CrossTable.ico")
             p2 = Functions.Execute("MailList", "jctjList.Txt").Split(ControlChars.Cr)
             If p2.Length > 0 Then
                 For i2 = 1 To p2.Length - 1
-                    n12.Nodes.Add("jc" & i2, p2(i2), "DataType.ico")
+                    jcNode.Nodes.Add("jc" & i2, p2(i2), "DataType.ico")
                 Next
             End If
-            n13 = .Nodes.Add("xl", "时间序列统计", "Chart.ico")
+            xlNode = .Nodes.Add("xl", "时间序列统计", "Chart.ico")
             p3 = Functions.Execute("MailList", "xltjList.Txt").Split(ControlChars.Cr)
             If p3.Length > 0 Then
                 For i3 = 1 To p3.Length - 1
-                    n13.Nodes.Add("xl" & i3, p3(i3), "DataType.ico")
+                    xlNode.Nodes.Add("xl" & i3, p3(i3), "DataType.ico")
                 Next
             End If
-            n14 = .Nodes.Add("kh", "客户流向统计", "Users.ico")
-            n14.Nodes.Add("kh0", "客户统计设置", "ToolBox.ico")
-            n14.Nodes.Add("kh1", "客户开发统计", "DataType.ico")
-            n14.Nodes.Add("kh2", "客户管理统计", "DataType.ico")
-            n1 = .Nodes.Add("gs", "常用格式报表", "Report.ico")
-            n1.Nodes.Add("gs0", "统计区间设置", "ToolBox.ico")
-            n1.Nodes.Add("gs1", "月度总体走势", "DataType.ico")
-            n1.Nodes.Add("gs2", "地区广告占版率", "DataType.ico")
-            n1.Nodes.Add("gs3", "媒体广告占版率", "DataType.ico")
-            n1.Nodes.Add("gs4", "媒体不同叠次广告占版率", "DataType.ico")
-            n1.Nodes.Add("gs5", "地区广告总量", "DataType.ico")
-            n1.Nodes.Add("gs6", "媒体广告总量", "DataType.ico")
-            n1.Nodes.Add("gs7", "行业广告总量", "DataType.ico")
-            n1.Nodes.Add("gs8", "行业广告投放媒体", "DataType.ico")
-            n1.Nodes.Add("gs9", "媒体内部行业构成", "DataType.ico")
-            n1.Nodes.Add("gs10", "重点客户投放媒体统计", "DataType.ico")
+            khNode = .Nodes.Add("kh", "客户流向统计", "Users.ico")
+            khNode.Nodes.Add("kh0", "客户统计设置", "ToolBox.ico")
+            khNode.Nodes.Add("kh1", "客户开发统计", "DataType.ico")
+            khNode.Nodes.Add("kh2", "客户管理统计", "DataType.ico")
+            gsNode = .Nodes.Add("gs", "常用格式报表", "Report.ico")
+            gsNode.Nodes.Add("gs0", "统计区间设置", "ToolBox.ico")
+            gsNode.Nodes.Add("gs1", "月度总体走势", "DataType.ico")
+            gsNode.Nodes.Add("gs2", "地区广告占版率", "DataType.ico")
+            gsNode.Nodes.Add("gs3", "媒体广告占版率", "DataType.ico")
+            gsNode.Nodes.Add("gs4", "媒体不同叠次广告占版率", "DataType.ico")
+            gsNode.Nodes.Add("gs5", "地区广告总量", "DataType.ico")
+            gsNode.Nodes.Add("gs6", "媒体广告总量", "DataType.ico")
+            gsNode.Nodes.Add("gs7", "行业广告总量", "DataType.ico")
+            gsNode.Nodes.Add("gs8", "行业广告投放媒体", "DataType.ico")
+            gsNode.Nodes.Add("gs9", "媒体内部行业构成", "DataType.ico")
+            gsNode.Nodes.Add("gs10", "重点客户投放媒体统计", "DataType.ico")
         End With
 
     End Sub
@@ -142,20 +142,20 @@ Partial Public Module UserCode
 
         Dim d1 As String
         Dim d2 As String
-        Dim s1 As String
-        Dim ss() As String
+        Dim fileName As String
+        Dim tableNames() As String
         Dim t1 As String
         Dim t2 As String
         Dim cc As Col
 
         d1 = e.Form.Controls("DateTimePicker1").Value
         d2 = e.Form.Controls("DateTimePicker2").Value
-        s1 = e.Form.Controls("TextBox1").Value
-        ss = New String() {"YS_叠版数据", "YS_版面数据", "YS_广告数据"}
+        fileName = e.Form.Controls("TextBox1").Value
+        tableNames = New String() {"YS_叠版数据", "YS_版面数据", "YS_广告数据"}
 
         If e.Form.Controls("RadioButton2").Checked Then
             If MessageBox.Show("覆盖方式是将数据库中相同日期的数据先删除再追加. 确认吗?", "信息提示", MessageBoxButtons.OKCancel, MessageBoxIcon.Question) = DialogResult.OK Then
-                For Each t1 In ss
+                For Each t1 In tableNames
                     Functions.Execute("Command", "delete from " & t1 & " where 日期>='" & d1 & "' and 日期<='" & d2 & "'")
                 Next
             Else
@@ -163,7 +163,7 @@ Partial Public Module UserCode
             End If
         End If
 
-        For Each t2 In ss
+        For Each t2 In tableNames
             t1 = ""
             Tables("交流数据导入_Table1").Fill("select * from " & t2 & " where 1=2", "监测数据库", False)
             For Each cc In Tables("交流数据导入_Table1").Cols
@@ -172,7 +172,7 @@ Partial Public Module UserCode
                 End If
             Next
             t1 = t1.Trim(Chr(44))
-            Functions.Execute("FromExcel", s1, t2, DataTables("交流数据导入_Table1"), t1)
+            Functions.Execute("FromExcel", fileName, t2, DataTables("交流数据导入_Table1"), t1)
         Next
 
         Functions.Execute("Command", "delete from YS_广告数据 where 日期>='" & d1 & "' and 日期<='" & d2 & "' and (媒体名称='' or 媒体名称 is null or 刊例费用 <=0 or 刊例费用 is null)")

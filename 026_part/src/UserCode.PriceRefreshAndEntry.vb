@@ -206,7 +206,7 @@ Partial Public Module UserCode
 
 	Sub TextChanged_f549b4a3(ByVal e As ControlEventArgs)
 
-		Dim str2 As String
+		Dim sortOrder As String
 		If e.Sender.Focused Then
           
 			Dim t As Table = Tables("录入窗口_Table1")
@@ -220,12 +220,12 @@ Partial Public Module UserCode
 				Else
 					Dim arr() As String = s.Split("ㄉ")
 					s = arr(0).Replace("'*","'%").Replace("*'","%'")
-					str2 = arr(1)
+					sortOrder = arr(1)
 				End If
 			End If
 			t.Fill("Select * From YS_客户资料 where 客户类型='非代理' and " & s, "监测数据库")
 			t.SetColVisibleWidth("品牌|258|一级行业|110|二级行业|110|三级行业|110|广告主|258")
-			t.Sort = str2
+			t.Sort = sortOrder
            
 		End If
 
@@ -239,7 +239,7 @@ Partial Public Module UserCode
 		t.SetColVisibleWidth("品牌|258|一级行业|110|二级行业|110|三级行业|110|广告主|258")
 		
 		
-		Dim str2 As String
+		Dim sortOrder As String
 		If e.Sender.Text<>"" Then
             
 			
@@ -249,12 +249,12 @@ Partial Public Module UserCode
 			Else
 				Dim arr() As String = s.Split("ㄉ")
 				s = arr(0).Replace("'*","'%").Replace("*'","%'")
-				str2 = arr(1)
+				sortOrder = arr(1)
 			End If
 			t.Fill("Select * From YS_客户资料 where 客户类型='非代理' and " & s, "监测数据库")
 			
 			t.SetColVisibleWidth("品牌|258|一级行业|110|二级行业|110|三级行业|110|广告主|258")
-			t.Sort = str2
+			t.Sort = sortOrder
 			
 		End If
 

@@ -154,9 +154,9 @@ Partial Public Module UserCode
 
     Public Sub Click_e2e4050f(ByVal e As Foxtable.ControlEventArgs)
 
-        Dim K As String = e.Form.Controls("DateTimePicker1").Value
-        Dim Z As String = e.Form.Controls("DateTimePicker2").Value
-        If K = "" Or Z = "" Then
+        Dim startDate As String = e.Form.Controls("DateTimePicker1").Value
+        Dim endDate As String = e.Form.Controls("DateTimePicker2").Value
+        If startDate = "" Or endDate = "" Then
             MessageBox.Show("明细报表必须输入起止日期! ", "信息提示", MessageBoxButtons.OK, MessageBoxIcon.Warning)
         Else
             RibbonMenu.StatusBar.Message1 = "系统正在编译代码...".PadLeft(30)

@@ -10,7 +10,7 @@ Partial Public Module UserCode
         Dim KsRq As String = e.Form.Controls("DateTimePicker3").Value
         Dim JsRq As String = e.Form.Controls("DateTimePicker4").Value
         Dim Yyqy As String = e.Form.Controls("CheckedComboBox5").Value
-        Dim QyIDS As String = e.Form.Controls("CheckedComboBox6").Value
+        Dim mediaNames As String = e.Form.Controls("CheckedComboBox6").Value
 
         Dim Str1 As String = ""
         If KsRq <> "" Then
@@ -28,8 +28,8 @@ Partial Public Module UserCode
             Next
             Str1 = Str1 & " and (" & STr2.Remove(0, 4) & ")"
         End If
-        If QyIDS <> "" Then
-            Dim BzIDS() As String = QyIDS.Replace("'", "''").Split(",")
+        If mediaNames <> "" Then
+            Dim BzIDS() As String = mediaNames.Replace("'", "''").Split(",")
             Dim STr2 As String = ""
             For Each it As String In BzIDS
                 STr2 = STr2 & " or 媒体名称 = '" & it & "'"

@@ -107,13 +107,13 @@ Partial Public Module UserCode
                 MessageBox.Show("该Excel文件不符合数据导入格式! ", "信息提示", MessageBoxButtons.OK, MessageBoxIcon.Warning)
                 Return
             End If
-            Dim sql As SQLCommand = New SQLCommand()
-            sql.ConnectionName = "lssj"
+            Dim cmd As SQLCommand = New SQLCommand()
+            cmd.ConnectionName = "lssj"
             ' Only the header is needed here. HDR=YES makes the first row the column names, and
             ' those are checked against needCols.
-            sql.CommandText = "select top 1 * from [叠版数据$]"
+            cmd.CommandText = "select top 1 * from [叠版数据$]"
 
-            Dim dt As Foxtable.DataTable = sql.ExecuteReader()
+            Dim dt As Foxtable.DataTable = cmd.ExecuteReader()
             ' The same list also tells FromExcel which columns to copy.
             Dim needCols As String = "版面叠次,叠次名称,报型,版别,版面通称,版面名称,纸质,是否地区版"
             Dim ar1() As String = needCols.Split(",")
@@ -221,20 +221,20 @@ Partial Public Module UserCode
             Dim sender As New Foxtable.MailSender
             ' YN2 holds the mail settings joined by "ㄉ". Only indexes 1 to 5 are read here, as
             ' host, port, account, password and sender, so it must have at least six parts.
-            Dim ar1() As String = Vars.Var("YN2").Split("ㄉ")
-            sender.Host = ar1(1)
-            sender.Port = ar1(2)
-            sender.Account = ar1(3)
-            sender.Password = ar1(4)
-            sender.From = ar1(5)
+            Dim mailSettings() As String = Vars.Var("YN2").Split("ㄉ")
+            sender.Host = mailSettings(1)
+            sender.Port = mailSettings(2)
+            sender.Account = mailSettings(3)
+            sender.Password = mailSettings(4)
+            sender.From = mailSettings(5)
             sender.Title = e.Form.Controls("TextBox1").Value
             sender.Content = e.Form.Controls("TextBox2").Value
-            Dim arr1() As String = mailTo.Split(";")
-            If arr1.Length = 0 Then
+            Dim receivers() As String = mailTo.Split(";")
+            If receivers.Length = 0 Then
                 sender.To = mailTo
             Else
-                For i = 0 To arr1.Length - 1
-                    sender.AddReceiver(arr1(i))
+                For i = 0 To receivers.Length - 1
+                    sender.AddReceiver(receivers(i))
                 Next
             End If
             Dim lbx As Foxtable.WinForm.ListBox = e.Form.Controls("ListBox1")
