@@ -93,7 +93,7 @@ Partial Public Module UserCode
         End If
     End Sub
 
-    Private Function EscapeSqlText_d543e95f(ByVal Value As Object) As String
+    Private Function EscapeSqlText(ByVal Value As Object) As String
         Dim Text As String = ""
         ' Nothing and DBNull become an empty string, and single quotes are doubled so the value
         ' stays inside its quoted literal.
@@ -115,7 +115,7 @@ Partial Public Module UserCode
             ' With no current row, Table3 keeps its previous contents but is still formatted.
             CurRow = Tables("查询窗口_Table2").Current
             If CurRow IsNot Nothing Then
-                tSql = "select * from ys_叠版数据 where 区域='" & EscapeSqlText_d543e95f(CurRow("区域")) & "' and 媒体名称='" & EscapeSqlText_d543e95f(CurRow("媒体名称")) & "' and 日期='" & EscapeSqlText_d543e95f(CurRow("日期")) & "' and 版面叠次='" & EscapeSqlText_d543e95f(CurRow("版面叠次")) & "' and 叠次名称='" & EscapeSqlText_d543e95f(CurRow("叠次名称")) & "' and 报型='" & EscapeSqlText_d543e95f(CurRow("报型")) & "'"
+                tSql = "select * from ys_叠版数据 where 区域='" & EscapeSqlText(CurRow("区域")) & "' and 媒体名称='" & EscapeSqlText(CurRow("媒体名称")) & "' and 日期='" & EscapeSqlText(CurRow("日期")) & "' and 版面叠次='" & EscapeSqlText(CurRow("版面叠次")) & "' and 叠次名称='" & EscapeSqlText(CurRow("叠次名称")) & "' and 报型='" & EscapeSqlText(CurRow("报型")) & "'"
                 Tables("查询窗口_Table3").Fill(tSql, "监测数据库", True)
             End If
         End If
