@@ -271,38 +271,38 @@ Partial Public Module UserCode
         TbG.AutoAddNew = True
         ' G1 must hold exactly one "§", and the part after it must have 14 "ㄉ" fields, or nothing
         ' is restored.
-        Dim Say() As String = Tables("_查询").Item(0, "G1").Split("§")
-        If Say.Length = 2 Then
-            Dim Say2() As String = Say(1).Split("ㄉ")
-            If Say2.Length = 14 Then
+        Dim g1Parts() As String = Tables("_查询").Item(0, "G1").Split("§")
+        If g1Parts.Length = 2 Then
+            Dim fields() As String = g1Parts(1).Split("ㄉ")
+            If fields.Length = 14 Then
                 '上次汇报设置起止日期
                 For I As Integer = 0 To 1
-                    e.Form.Controls("DateTimePicker" & I + 1).Value = Say2(I)
+                    e.Form.Controls("DateTimePicker" & I + 1).Value = fields(I)
                 Next
-                e.Form.Controls("ComboBox1").Value = Say2(2)
-                If Say2(3) <> "" Then
-                    ' Saved table rows have the form "A;B|A;B". Each entry needs a ";" or Say5(1)
+                e.Form.Controls("ComboBox1").Value = fields(2)
+                If fields(3) <> "" Then
+                    ' Saved table rows have the form "A;B|A;B". Each entry needs a ";" or cells(1)
                     ' throws.
-                    Dim Say3() As String = Say2(3).Split("|")
-                    For Each Say4 As String In Say3
-                        Dim Say5() As String = Say4.Split(";")
+                    Dim tableRows() As String = fields(3).Split("|")
+                    For Each rowText As String In tableRows
+                        Dim cells() As String = rowText.Split(";")
                         Dim DR As Row = Tables("统计区间设置_Table1").AddNew
-                        DR("A") = Say5(0)
-                        DR("B") = Say5(1)
+                        DR("A") = cells(0)
+                        DR("B") = cells(1)
                     Next
                 End If
-                e.Form.Controls("TextBox1").Value = Say2(4)
+                e.Form.Controls("TextBox1").Value = fields(4)
                 ' Fields 5 to 8 and 12 to 13 restore radio buttons, 9 the numeric box and 10 to 11
                 ' the check boxes.
-                e.Form.Controls("RadioButton1").Checked = Say2(5)
-                e.Form.Controls("RadioButton2").Checked = Say2(6)
-                e.Form.Controls("RadioButton3").Checked = Say2(7)
-                e.Form.Controls("RadioButton4").Checked = Say2(8)
-                e.Form.Controls("NumericComboBox1").Value = Say2(9)
-                e.Form.Controls("CheckBox1").Checked = Say2(10)
-                e.Form.Controls("CheckBox2").Checked = Say2(11)
-                e.Form.Controls("RadioButton5").Checked = Say2(12)
-                e.Form.Controls("RadioButton6").Checked = Say2(13)
+                e.Form.Controls("RadioButton1").Checked = fields(5)
+                e.Form.Controls("RadioButton2").Checked = fields(6)
+                e.Form.Controls("RadioButton3").Checked = fields(7)
+                e.Form.Controls("RadioButton4").Checked = fields(8)
+                e.Form.Controls("NumericComboBox1").Value = fields(9)
+                e.Form.Controls("CheckBox1").Checked = fields(10)
+                e.Form.Controls("CheckBox2").Checked = fields(11)
+                e.Form.Controls("RadioButton5").Checked = fields(12)
+                e.Form.Controls("RadioButton6").Checked = fields(13)
             End If
         End If
 

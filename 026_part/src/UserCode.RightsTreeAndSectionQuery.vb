@@ -106,36 +106,36 @@ Partial Public Module UserCode
     End Sub
 
     Public Sub AfterLoad_b048856b(ByVal e As FormEventArgs)
-        Dim Str, s As String
+        Dim formTitle, s As String
         If Forms("用户管理").Opened Or Forms("Web用户管理").Opened Then
-            Str = "权限设置窗口"
+            formTitle = "权限设置窗口"
             s = CurrentTable.Value
         ElseIf Forms("交流数据导出").Opened Then
-            Str = "导出范围设置"
+            formTitle = "导出范围设置"
             s = Forms("交流数据导出").Controls("TextBox1").Value
         ElseIf Forms("查询条件").Opened Then
             Select Case Tables("_查询")(0, "J", False)
                 Case "媒体权限"
-                    Str = "按媒体设置条件"
+                    formTitle = "按媒体设置条件"
                     s = Forms("查询条件").Controls("TextBox1").Value
                 Case "行业权限"
-                    Str = "按行业设置条件"
+                    formTitle = "按行业设置条件"
                     s = Forms("查询条件").Controls("TextBox2").Value
                 Case "部门权限"
-                    Str = "按部门设置条件"
+                    formTitle = "按部门设置条件"
                     s = Forms("查询条件").Controls("TextBox3").Value
             End Select
 
         ElseIf Forms("定制报表").Opened Then
             Select Case Tables("_查询")(0, "J", False)
                 Case "行业权限"
-                    Str = "按行业设置条件"
+                    formTitle = "按行业设置条件"
                 Case "部门权限"
-                    Str = "按部门设置条件"
+                    formTitle = "按部门设置条件"
             End Select
             s = Forms("定制报表").Controls("TextBox2").Value
         End If
-        Forms("权限列表").Text = Str
+        Forms("权限列表").Text = formTitle
 
         Dim Tb As Foxtable.DataTable, PST As String
         Select Case Tables("_查询")(0, "J", False)
