@@ -62,7 +62,7 @@ Partial Public Module UserCode
         JoinCols(0) = "区域"
         JoinCols(1) = "媒体名称"
         ' This is an inner join, so ad rows with no matching 区域 and 媒体名称 in 采集_媒体列表 are left out.
-        gtbA.AddTable("YS_广告数据", JoinCols, "采集_媒体列表", JoinCols, JoinModeEnum.InnerJoin)
+        gtbA.AddTable("YS_广告数据", JoinCols, "采集_媒体列表", JoinCols, JoinModeEnum.Inner)
 
         For Each Item As String In Fz
             If Item = "月份" Then
@@ -83,7 +83,7 @@ Partial Public Module UserCode
         Dim gtbB As New SQLGroupTableBuilder("b4", "YS_广告数据")
         gtbB.ConnectionName = "监测数据库"
         gtbB.Filter = IIf(Fz(0) = "月份", Hyqx, Bmqx).Replace("日期", "Ys_广告数据.日期").Replace("区域", "YS_广告数据.区域").Replace("媒体名称", "YS_广告数据.媒体名称")
-        gtbB.AddTable("YS_广告数据", JoinCols, "采集_媒体列表", JoinCols, JoinModeEnum.InnerJoin)
+        gtbB.AddTable("YS_广告数据", JoinCols, "采集_媒体列表", JoinCols, JoinModeEnum.Inner)
 
         For Each Item As String In Fz
             If Item = "月份" Then
@@ -254,7 +254,7 @@ Partial Public Module UserCode
                 Case "累计值"
                     Agg = AggregateEnum.CumulativeSum
                 Case "平均值"
-                    Agg = AggregateEnum.Avg
+                    Agg = AggregateEnum.Average
                 Case "最大值"
                     Agg = AggregateEnum.Max
                 Case "最小值"
