@@ -5,11 +5,11 @@ Imports Foxtable.Lib
 Partial Public Module UserCode
 
     Public Function ATJ_GG(ByVal Args() As Object)
-        Dim MakeStr As String = Args(0)
-        Dim MakeStr1 As String = Args(1)
+        Dim PeriodFilter As String = Args(0)
+        Dim YtdFilter As String = Args(1)
 
-        Dim Str As String = Args(2)
-        Dim Str1 As String = Args(3)
+        Dim LastPeriodFilter As String = Args(2)
+        Dim LastYtdFilter As String = Args(3)
         Dim Arr() As String = Args(4)
         Dim ArrStr As String = ""
         For Each item As String In Arr
@@ -21,8 +21,8 @@ Partial Public Module UserCode
             sort = Arr(0) & "," & sort
         End If
         Dim datasource(3) As fxDataSource
-        Dim mBest As String() = {"本期", "同期", "累计", "同期累计"}
-        Dim timestr As String() = {MakeStr, Str, MakeStr1, Str1}
+        Dim Periods As String() = {"本期", "同期", "累计", "同期累计"}
+        Dim timestr As String() = {PeriodFilter, LastPeriodFilter, YtdFilter, LastYtdFilter}
         Dim groups() As String = {"区域", "媒体名称"}
 
         For m As Integer = 0 To 3
@@ -37,9 +37,9 @@ Partial Public Module UserCode
                 ds1.Groups.AddDef("{YS_广告数据}." & field_name)
             Next
 
-            ds1.Totals.AddExp("广告占版数_" & mBest(m), "面积/整版面积", False)
+            ds1.Totals.AddExp("广告占版数_" & Periods(m), "面积/整版面积", False)
             ' Converts to units of 10,000, e.g. 推算费用 250000 gives 25 (万元).
-            ds1.Totals.AddExp("广告推算额_" & mBest(m), "推算费用/10000", False)
+            ds1.Totals.AddExp("广告推算额_" & Periods(m), "推算费用/10000", False)
             ds1.VerticalTotal = IIf(Arr.Length = 2, False, True)
             ds1.GroupProportion = True
             datasource(m) = ds1.BuildDataSource()

@@ -7,11 +7,11 @@ Partial Public Module UserCode
 
 
         '输出_统计专用分组表查询
-        Dim Mtqx, Rqqx, Bmqx, Hyqx As String
-        Mtqx = Args(0)
-        Rqqx = Args(1)
-        Bmqx = Args(2)
-        Hyqx = Args(3)
+        Dim PeriodFilter, YtdFilter, LastPeriodFilter, LastYtdFilter As String
+        PeriodFilter = Args(0)
+        YtdFilter = Args(1)
+        LastPeriodFilter = Args(2)
+        LastYtdFilter = Args(3)
         Dim Fz As String() = Args(4)
         Dim Zd As String
         Zd = Fz(0)
@@ -25,7 +25,7 @@ Partial Public Module UserCode
         End If
         Dim TimeVertical As Boolean = IIf(Fz(0) = "月份", True, False)
 
-        Dim sql As String = "select " & Zd & IIf(Fz(0) = "月份", " as 月份", "") & ",CONVERT(int,sum(版数)) as 版数,Count(distinct 日期) as 天数,sum(面积) as 面积 from ys_版面数据 where " & IIf(Fz(0) = "月份", Rqqx, Mtqx) & " group by " & Zd
+        Dim sql As String = "select " & Zd & IIf(Fz(0) = "月份", " as 月份", "") & ",CONVERT(int,sum(版数)) as 版数,Count(distinct 日期) as 天数,sum(面积) as 面积 from ys_版面数据 where " & IIf(Fz(0) = "月份", YtdFilter, PeriodFilter) & " group by " & Zd
         Dim Gtb1 As New GroupTableBuilder("b1", sql, "监测数据库")
         For Each Item As String In Fz
             Gtb1.Groups.AddDef(Item)
@@ -37,10 +37,10 @@ Partial Public Module UserCode
         Dim zddb As fxDataSource = Gtb1.BuildDataSource()
 
         '替换
-        sql = sql.Replace(Rqqx, Hyqx).Replace(Mtqx, Bmqx)
+        sql = sql.Replace(YtdFilter, LastYtdFilter).Replace(PeriodFilter, LastPeriodFilter)
 
         ' The SQL is last year's version of the first query, made by plain text replacement of the
-        ' filters. This relies on the Rqqx and Mtqx text appearing nowhere else in the statement.
+        ' filters. This relies on the current filter text appearing nowhere else in the statement.
         Dim Gtb2 As New GroupTableBuilder("b2", sql, "监测数据库")
         For Each Item As String In Fz
             Gtb2.Groups.AddDef(Item)
@@ -57,7 +57,7 @@ Partial Public Module UserCode
         gtbA.ConnectionName = "监测数据库"
         ' Filter columns are qualified with the table name because the join below brings in
         ' 采集_媒体列表, which also has 区域 and 媒体名称.
-        gtbA.Filter = IIf(Fz(0) = "月份", Rqqx, Mtqx).Replace("日期", "Ys_广告数据.日期").Replace("区域", "YS_广告数据.区域").Replace("媒体名称", "YS_广告数据.媒体名称")
+        gtbA.Filter = IIf(Fz(0) = "月份", YtdFilter, PeriodFilter).Replace("日期", "Ys_广告数据.日期").Replace("区域", "YS_广告数据.区域").Replace("媒体名称", "YS_广告数据.媒体名称")
         Dim JoinCols(1) As String
         JoinCols(0) = "区域"
         JoinCols(1) = "媒体名称"
@@ -82,7 +82,7 @@ Partial Public Module UserCode
 
         Dim gtbB As New SQLGroupTableBuilder("b4", "YS_广告数据")
         gtbB.ConnectionName = "监测数据库"
-        gtbB.Filter = IIf(Fz(0) = "月份", Hyqx, Bmqx).Replace("日期", "Ys_广告数据.日期").Replace("区域", "YS_广告数据.区域").Replace("媒体名称", "YS_广告数据.媒体名称")
+        gtbB.Filter = IIf(Fz(0) = "月份", LastYtdFilter, LastPeriodFilter).Replace("日期", "Ys_广告数据.日期").Replace("区域", "YS_广告数据.区域").Replace("媒体名称", "YS_广告数据.媒体名称")
         gtbB.AddTable("YS_广告数据", JoinCols, "采集_媒体列表", JoinCols, JoinModeEnum.Inner)
 
         For Each Item As String In Fz
@@ -151,17 +151,17 @@ Partial Public Module UserCode
 
             Dim ZdL As String() = {"总版数_今年", "总版数_去年", "总版数_同比增幅", "日均版数_今年", "日均版数_去年", "日均版数_增减数", "广告占版数_今年", "广告占版数_去年", "广告占版数_同比增幅", "广告占版率_今年", "广告占版率_去年", "广告占版率_变动数", "广告推算额_今年", "广告推算额_去年", "广告推算额_同比增幅"}
 
-            Dim neoModelList As New List(Of String)
-            neoModelList.AddRange(Fz)
-            neoModelList.AddRange(ZdL)
+            Dim colOrder As New List(Of String)
+            colOrder.AddRange(Fz)
+            colOrder.AddRange(ZdL)
 
             ' Group columns come first, then the ZdL columns in their listed order.
-            For i As Integer = 0 To neoModelList.Count - 1
-                .Cols(neoModelList(i)).Move(i)
+            For i As Integer = 0 To colOrder.Count - 1
+                .Cols(colOrder(i)).Move(i)
             Next
 
             ' Every column after those is removed, such as 总面积 and 出版天数.
-            For i As Integer = .Cols.Count - 1 To neoModelList.Count Step -1
+            For i As Integer = .Cols.Count - 1 To colOrder.Count Step -1
                 .Cols.Remove(.Cols(i).Name)
             Next
 

@@ -34,14 +34,14 @@ Partial Public Module UserCode
         Dim bMjYb As Boolean '面积支持亿为单位
         Dim nLJZ As Decimal
         Dim sCustumText As String
-        Dim bLZQGBHBL As Boolean '是否设置结构比例
-        Dim sTfJgbl As String
+        Dim bJGBL As Boolean '是否设置结构比例
+        Dim sJgblText As String
         Dim bJGBH As Boolean '是否设置结构变化
-        Dim yFfba As String
+        Dim sJgbhText As String
         Dim bFJCB As Boolean '分解成本
-        Dim yWfba As String
+        Dim sFeblText As String
         Dim bFEBH As Boolean '是否设置份额变化
-        Dim sTfFfbh As String
+        Dim sFebhText As String
         Dim bPJZZL As Boolean '是否列增长率
         Dim yZzl As String
         Dim bLJ As Boolean '是否纵向累计
@@ -63,14 +63,14 @@ Partial Public Module UserCode
         bMjYb = arr(14)
         nLJZ = IIf(arr(15) = "", 0, arr(15))
         sCustumText = arr(16)
-        bLZQGBHBL = arr(17)
-        sTfJgbl = arr(18)
+        bJGBL = arr(17)
+        sJgblText = arr(18)
         bJGBH = arr(19)
-        yFfba = arr(20)
+        sJgbhText = arr(20)
         bFJCB = arr(21)
-        yWfba = arr(22)
+        sFeblText = arr(22)
         bFEBH = arr(23)
-        sTfFfbh = arr(24)
+        sFebhText = arr(24)
         bPJZZL = arr(25)
         yZzl = arr(26)
         bLJ = arr(27)
@@ -91,7 +91,7 @@ Partial Public Module UserCode
         Dim arrCity1() As String
         Dim sCity As String
 
-        Dim strnum As Integer
+        Dim nDs As Integer
         Dim Obj1 As Table '生成对象
 
         'DataTable、DataSource变量
@@ -168,14 +168,14 @@ Partial Public Module UserCode
         RibbonMenu.StatusBar.ProgressBar.Visible = True
         RibbonMenu.StatusBar.ProgressBar.Maximum = arrCity.Length
         ReDim Ds1(arrCity.Length * (Time3 + 1))
-        strnum = 0
+        nDs = 0
         For Each sCity In arrCity
 
             Dim YJG As String
             For x = Time3 To 0 Step -1
                 YJG = IIf(sCustZdyBhXmz <> "", sCity + "_", "§") & (Time2 - x) & sj
 
-                If (bFJCB Or bPJZZL Or sCustZdyBhXmz <> "" And bLZQGBHBL = True And sCity <> "总体") Then
+                If (bFJCB Or bPJZZL Or sCustZdyBhXmz <> "" And bJGBL = True And sCity <> "总体") Then
                     YJG += "_值"
                 End If
 
@@ -204,8 +204,8 @@ Partial Public Module UserCode
                 sb.VerticalTotal = IIf(bLJ = True, True, False)
                 sb.GroupProportion = IIf(bFJCB, True, False)
 
-                Ds1(strnum) = sb.BuildDataSource
-                strnum += 1
+                Ds1(nDs) = sb.BuildDataSource
+                nDs += 1
             Next
             iJd += 1
             RibbonMenu.StatusBar.ProgressBar.Value = iJd
@@ -244,7 +244,7 @@ Partial Public Module UserCode
                 Dim YJG As String
                 YJG = IIf(sCustZdyBhXmz <> "", i + "_", "§") & (Time2 - j) & sj
 
-                If (bFJCB Or bPJZZL Or sCustZdyBhXmz <> "" And bLZQGBHBL = True And i <> "总体") Then
+                If (bFJCB Or bPJZZL Or sCustZdyBhXmz <> "" And bJGBL = True And i <> "总体") Then
                     YJG += "_值"
                 End If
 
@@ -252,13 +252,13 @@ Partial Public Module UserCode
                 iCol = iCol + 1
                 Obj1.Cols(YJG).Move(iCol)
 
-                If bLZQGBHBL = True And i <> "总体" Then '结构比例
+                If bJGBL = True And i <> "总体" Then '结构比例
                     Dim QK, HJ As String
                     QK = i & "_" & (Time2 - j) & "_jgbl"
                     HJ = "总体_" & (Time2 - j) & sj & IIf(bFJCB = True Or bPJZZL = True, "_值", "")
 
                     Obj1.DataTable.DataCols.Add(QK, GetType(Double), "IIf([" + HJ + "]>0,[" + YJG + "]/[" + HJ + "],Null)")
-                    Obj1.DataTable.DataCols(QK).Caption = i & "_" & (Time2 - j) & sj & "_" & IIf(sTfJgbl = "", "结构比例", sTfJgbl)
+                    Obj1.DataTable.DataCols(QK).Caption = i & "_" & (Time2 - j) & sj & "_" & IIf(sJgblText = "", "结构比例", sJgblText)
                     iCol = iCol + 1
                     Obj1.Cols(QK).Move(iCol)
 
@@ -269,7 +269,7 @@ Partial Public Module UserCode
                         JX1 = i & "_" & (Time2 - j - 1) & "_jgbl"
 
                         Obj1.DataTable.DataCols.Add(QK1, GetType(Double), "IIf([" + JX1 + "]>0 and [" + JX + "]>0,IIf([" + JX + "]-[" + JX1 + "]=0,Null,([" + JX + "]-[" + JX1 + "])),Null)")
-                        Obj1.DataTable.DataCols(QK1).Caption = i & "_" & (Time2 - j) & sj & "_" & IIf(yFfba = "", "结构变化", yFfba)
+                        Obj1.DataTable.DataCols(QK1).Caption = i & "_" & (Time2 - j) & sj & "_" & IIf(sJgbhText = "", "结构变化", sJgbhText)
                         iCol = iCol + 1
                         Obj1.Cols(QK1).Move(iCol)
                     End If
@@ -285,7 +285,7 @@ Partial Public Module UserCode
                         YJG1 = YJG1.Replace("值gdr", "值" + arrCity1(arrCity1.Length - 2) + "gpr")
                     End If
 
-                    Obj1.DataTable.DataCols(YJG1).Caption = IIf(sCustZdyBhXmz <> "", i + "_", "") & (Time2 - j) & sj & "_" & IIf(yWfba = "", "份额比例", yWfba)
+                    Obj1.DataTable.DataCols(YJG1).Caption = IIf(sCustZdyBhXmz <> "", i + "_", "") & (Time2 - j) & sj & "_" & IIf(sFeblText = "", "份额比例", sFeblText)
                     iCol = iCol + 1
                     Obj1.Cols(YJG1).Move(iCol)
 
@@ -295,7 +295,7 @@ Partial Public Module UserCode
                         YJG3 = YJG1.Replace((Time2 - j) & sj, (Time2 - j - 1) & sj)
 
                         Obj1.DataTable.DataCols.Add(YJG2, GetType(Double), "IIf([" + YJG3 + "]>0 and [" + YJG1 + "]>0,IIf([" + YJG1 + "]-[" + YJG3 + "]=0,Null,([" + YJG1 + "]-[" + YJG3 + "])),Null)")
-                        Obj1.DataTable.DataCols(YJG2).Caption = IIf(sCustZdyBhXmz <> "", i + "_", "") & (Time2 - j) & sj & "_" & IIf(sTfFfbh = "", "份额变化", sTfFfbh)
+                        Obj1.DataTable.DataCols(YJG2).Caption = IIf(sCustZdyBhXmz <> "", i + "_", "") & (Time2 - j) & sj & "_" & IIf(sFebhText = "", "份额变化", sFebhText)
                         iCol = iCol + 1
                         Obj1.Cols(YJG2).Move(iCol)
 
