@@ -196,7 +196,7 @@ Partial Public Module UserCode
 
         Dim strWgszInfoA As String() = strWgszInfo(1).Split(",")
 
-        Dim UsedLeft As String = "N"
+        Dim strLabelsApplied As String = "N"
         If strWgszInfo(1) > "" AndAlso (strWgszInfoA(2) = True Or strWgszInfoA(3) = True Or strWgszInfoA(4) = True) Then '文字标注
             ' Field 2 maps to ShowCategoryName, 3 to ShowValue and 4 to ShowPercentage. The file
             ' needs at least two "ㄉ" parts and, unless the second is still empty, nine comma
@@ -211,10 +211,10 @@ Partial Public Module UserCode
                 ' Runs after the value format, so when percentages are shown, "0.00%" replaces it.
                 bSerie.DataLabels().NumberFormat = "0.00%"
             End If
-            UsedLeft = "Y"
+            strLabelsApplied = "Y"
         End If
         ' The name passed on starts with "Y" when labels were applied and with "N" otherwise.
-        GlobalProperties.Functions.Execute("App_Wgsz", UsedLeft & "数据系列_" & bSerie.Name, vBook, bSerie, Args(3), Args(4), Args(5))
+        GlobalProperties.Functions.Execute("App_Wgsz", strLabelsApplied & "数据系列_" & bSerie.Name, vBook, bSerie, Args(3), Args(4), Args(5))
 
         If strWgszInfo(1) > "" AndAlso strWgszInfoA(6) = True Then '系列分割
             ' The parent is the series' chart group, and field 7 becomes its split value.
@@ -232,8 +232,8 @@ Partial Public Module UserCode
         Dim t As Table = GlobalProperties.CurrentTable
         Dim intFirstDataRow As Integer = t.HeaderRows + 1
         Dim t_lastRow As Integer = t.HeaderRows + GlobalProperties.CurrentTable.Rows.Count
-        Dim i, intBestCaptionLine, intRowIndex, intTempCaptionLine As Integer
-        Dim strColString, strExcelIsNumeric As String
+        Dim i, intFirstMergeCol, intRowIndex, intLastMergeCol As Integer
+        Dim strColString, strSeekNumeric As String
         For Each c As Col In t.Cols
             If c.Visible = True Then
                 strColString &= "," & "(" & c.Index & ")" & c.Caption
@@ -241,15 +241,15 @@ Partial Public Module UserCode
                 ' Merging is enabled only when the first visible column is not numeric. If no
                 ' numeric column follows, only column 1 is merged.
                 If c.DataCol.IsNumeric = False And i = 1 Then
-                    intBestCaptionLine = 1
-                    intTempCaptionLine = 1
+                    intFirstMergeCol = 1
+                    intLastMergeCol = 1
                 End If
-                ' Only the first numeric visible column is recorded. intTempCaptionLine becomes
+                ' Only the first numeric visible column is recorded. intLastMergeCol becomes
                 ' the count of visible columns before it, so text, text, number merges columns 2
                 ' down to 1.
-                If c.DataCol.IsNumeric = True And strExcelIsNumeric <> "N" Then
-                    intTempCaptionLine = i - 1
-                    strExcelIsNumeric = "N"
+                If c.DataCol.IsNumeric = True And strSeekNumeric <> "N" Then
+                    intLastMergeCol = i - 1
+                    strSeekNumeric = "N"
                 End If
             End If
         Next
@@ -268,8 +268,8 @@ Partial Public Module UserCode
         ' Lets the status bar repaint before the long Excel work.
         Application.DoEvents()
 
-        Dim BookFileName As String = GlobalProperties.ProjectPath & "Net\PageSetup.Txt"
-        Dim s As String = GlobalProperties.FileSys.ReadAllText(BookFileName)
+        Dim SetupFileName As String = GlobalProperties.ProjectPath & "Net\PageSetup.Txt"
+        Dim s As String = GlobalProperties.FileSys.ReadAllText(SetupFileName)
         ' Settings are read by line position, each as "key=value", and only the text after the
         ' first "=" is used. The file needs at least 42 lines.
         Dim sArray() As String = s.Split(vbCr)
@@ -285,17 +285,17 @@ Partial Public Module UserCode
         Dim objSheet As Excel.Worksheet = objExcelBook.Worksheets(1)
 
         '合并单元格
-        If intBestCaptionLine >= 1 Then
+        If intFirstMergeCol >= 1 Then
             ' Columns are merged right to left. A merge keeps only the top-left value, so merging
             ' a left column first would blank the cells that the inner check compares.
-            For intcol As Integer = intTempCaptionLine To intBestCaptionLine Step -1
+            For intcol As Integer = intLastMergeCol To intFirstMergeCol Step -1
                 intRowIndex = intFirstDataRow
                 ' Runs one row past the last data row, so the final group is closed by comparing
                 ' it against the cell below the data.
                 For introw As Integer = intFirstDataRow + 1 To t_lastRow + 1
                     If objSheet.Cells(introw, intcol).Value <> objSheet.Cells(intRowIndex, intcol).Value Then
                         Dim objRange As Excel.Range = objSheet.Range(objSheet.Cells(intRowIndex, intcol), objSheet.Cells(introw - 1, intcol))
-                        If intcol = intBestCaptionLine Then
+                        If intcol = intFirstMergeCol Then
                             objRange.Merge()
                             objRange.VerticalAlignment = Microsoft.Office.Interop.Excel.Constants.xlCenter
                         Else

@@ -28,10 +28,10 @@ Partial Public Module UserCode
 
 
         t = Tables("输出_Table1")
-        Const ClassColName As String = "CtoN"
+        Const ColNameFunction As String = "CtoN"
         ' s is the category column and c the value column, both resolved through CtoN.
-        s = Functions.Execute(ClassColName, t, cs)
-        c = Functions.Execute(ClassColName, t, css)
+        s = Functions.Execute(ColNameFunction, t, cs)
+        c = Functions.Execute(ColNameFunction, t, css)
 
         ' Both charts get identical settings and data. Only their size can differ, through
         ' ATOCHARTWH.
@@ -100,7 +100,7 @@ Partial Public Module UserCode
                 ' second chart's pass also sees this single column.
                 ss = css.Split(",") '将多选择的数据转换成组
                 css = ss(0)
-                c = Functions.Execute(ClassColName, t, css)
+                c = Functions.Execute(ColNameFunction, t, css)
                 Dim division As Double
                 ' The total of that column is the base for each slice's percentage. For example,
                 ' 30 out of 120 shows as 25%.
@@ -134,7 +134,7 @@ Partial Public Module UserCode
                         Dim cSeries2 As Foxtable.WinForm.ChartSeries = ch.SeriesList2.Add   '增加系列
                         cSeries2.Text = r '图例
                         cSeries2.Length = t.Rows.Count    '设置一组多少
-                        c = Functions.Execute(ClassColName, t, r)
+                        c = Functions.Execute(ColNameFunction, t, r)
 
                         For n = 0 To t.Rows.Count - 1
                             ' X is the row index, so it lines up with the value labels set per
@@ -170,7 +170,7 @@ Partial Public Module UserCode
                         Dim cSeries As Foxtable.WinForm.ChartSeries = ch.SeriesList.Add   '增加系列
                         cSeries.Text = r '图例
                         cSeries.Length = t.Rows.Count    '设置一组多少
-                        c = Functions.Execute(ClassColName, t, r)
+                        c = Functions.Execute(ColNameFunction, t, r)
 
                         For i = 0 To t.Rows.Count - 1
                             cSeries.X(i) = i   '不设置X轴的值则自动编号

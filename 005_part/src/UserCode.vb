@@ -12,17 +12,15 @@ Partial Public Module UserCode
 
     Public Function AAPP_CHART(ByVal Args() As Object)
         Dim ArgsArray() As String
-        Dim Index1, Index2 As Integer
         Dim xszt, yjxs As Boolean
-        Dim ztlx, ChartObj As String
-        Dim bhbgs, zbrsimin As Boolean
+        Dim ztlx, ChartSubtype As String
+        Dim bhbgs, xsbt As Boolean
         Dim dtbnr, y1zk, zldtydsj, y2zk As String
-        Dim y1sfxsmin As Boolean
+        Dim y1sfxsbt As Boolean
         Dim y1bt As String
-        Dim y1zxs, y1zyds, y2sfxsmax As Boolean
+        Dim y1zxs, y1zyds, y2sfxsbt As Boolean
         Dim y2bt As String
-        Dim xlzl, htxbzly As Boolean
-        Dim byzb As String
+        Dim xlzl, xssjb As Boolean
         Dim sftbt As Boolean
         Dim y1zkst As String
         Dim zbxsw As Boolean
@@ -32,10 +30,10 @@ Partial Public Module UserCode
         Dim xzbsj As String
         Dim xzblie As String
         Dim wxrgs() As String
-        Dim ztlxarr() As String
+        Dim xzbarr() As String
         Dim zjyarr() As Integer
         Dim zjymin, zjymax As Integer
-        Dim ztscs, ztcks As Integer
+        Dim firstDataRow, lastDataRow As Integer
         Dim lie1 As Integer
         Dim lieming As String
         Dim sjyarr() As String
@@ -49,38 +47,38 @@ Partial Public Module UserCode
         Dim WorkBook As Excel.Workbook
         Dim WorkSheet As Excel.Worksheet
         Dim bhczdm As String
-        Dim weixingorg As List(Of String)
+        Dim secondaryList As List(Of String)
         Dim xlfxlss As String
         Dim zf As Integer
         Dim bingtulx As Integer
-        Dim hanghangsxt(), wjnr(), bingtusz(), bingtunr() As String
+        Dim xlsz(), wjnr(), bingtusz(), bingtunr() As String
 
         ' Args(0) holds at least 27 fields joined by "ㄉ" in fixed positions. Each is converted
         ' implicitly to Integer or Boolean, so a non-numeric size or a flag other than True/False
         ' throws here.
         ArgsArray = Args(0).Split("ㄉ")
 
-        Index1 = ArgsArray(0)
-        Index2 = ArgsArray(1)
+        chartwidth = ArgsArray(0)
+        chartheight = ArgsArray(1)
         xszt = ArgsArray(2)
         yjxs = ArgsArray(3)
         ztlx = ArgsArray(4)
-        ChartObj = ArgsArray(5)
+        ChartSubtype = ArgsArray(5)
         bhbgs = ArgsArray(6)
-        zbrsimin = ArgsArray(7)
+        xsbt = ArgsArray(7)
         dtbnr = ArgsArray(8)
         y1zk = ArgsArray(9)
         zldtydsj = ArgsArray(10)
         y2zk = ArgsArray(11)
-        y1sfxsmin = ArgsArray(12)
+        y1sfxsbt = ArgsArray(12)
         y1bt = ArgsArray(13)
         y1zxs = ArgsArray(14)
         y1zyds = ArgsArray(15)
-        y2sfxsmax = ArgsArray(16)
+        y2sfxsbt = ArgsArray(16)
         y2bt = ArgsArray(17)
         xlzl = ArgsArray(18)
-        htxbzly = ArgsArray(19)
-        byzb = ArgsArray(20)
+        xssjb = ArgsArray(19)
+        xzblie = ArgsArray(20)
         sftbt = ArgsArray(21)
         y1zkst = ArgsArray(22)
         zbxsw = ArgsArray(23)
@@ -89,18 +87,17 @@ Partial Public Module UserCode
         xzyds = ArgsArray(26)
 
         Dim wxsj As String = dtbnr
-        xzblie = byzb
 
         If xzblie <> "" Then
 
-            ztlxarr = xzblie.Split(",")
-            If ztlxarr.Length > 1 Then
-                zjyarr = New Integer(ztlxarr.Length - 1) {}
+            xzbarr = xzblie.Split(",")
+            If xzbarr.Length > 1 Then
+                zjyarr = New Integer(xzbarr.Length - 1) {}
 
-                For i = 0 To ztlxarr.Length - 1
+                For i = 0 To xzbarr.Length - 1
                     ' Tokens look like "(n)Name". Taking the text from index 1 up to the last ")"
                     ' gives n, e.g. "(3)Sales" gives 3.
-                    zjyarr(i) = ztlxarr(i).Substring(1, ztlxarr(i).LastIndexOf(")") - 1)
+                    zjyarr(i) = xzbarr(i).Substring(1, xzbarr(i).LastIndexOf(")") - 1)
                 Next
                 ' Sorting gives the lowest and highest listed columns. The category range spans
                 ' every column between them, including unlisted ones.
@@ -117,8 +114,6 @@ Partial Public Module UserCode
         WorkBook = Args(2)
         WorkSheet = Args(3)
 
-        chartwidth = Index1
-        chartheight = Index2
 
         ' The anchor is two rows past the last data row, leaving one blank row. For example, with
         ' 1 header row and 10 rows the chart starts at row 13.
@@ -134,18 +129,18 @@ Partial Public Module UserCode
         tu = chartobject.Chart
 
         Functions.Execute("App_Wgsz", "图表区", WorkBook, tu, 1, 2, 3)
-        tu.ChartType = Functions.Execute("App_ChartType", ztlx, ChartObj)
+        tu.ChartType = Functions.Execute("App_ChartType", ztlx, ChartSubtype)
 
         wxrgs = wxsj.Split(",")
 
         ' Data rows run from just after the headers to the last row, e.g. rows 2–11 for 1 header
         ' row and 10 rows.
-        ztscs = Table.HeaderRows + 1
-        ztcks = Table.HeaderRows + Table.Rows.Count
+        firstDataRow = Table.HeaderRows + 1
+        lastDataRow = Table.HeaderRows + Table.Rows.Count
 
         For Each lieming In wxrgs
             lie1 = lieming.Substring(1, lieming.LastIndexOf(")") - 1)
-            DataSource = DataSource & "," & Functions.Execute("App_ColChr", lie1) & ztscs & ":" & Functions.Execute("App_ColChr", lie1) & ztcks
+            DataSource = DataSource & "," & Functions.Execute("App_ColChr", lie1) & firstDataRow & ":" & Functions.Execute("App_ColChr", lie1) & lastDataRow
         Next
         ' Every area was prefixed with a comma, so the leading one is removed here.
         DataSource = DataSource.Trim(",")
@@ -171,16 +166,16 @@ Partial Public Module UserCode
         If xzblie <> "" Then
             ' This is an R1C1 reference. For example, sheet Sheet1, rows 2–11 and columns 1–2 give
             ' "=Sheet1!R2C1:R11C2".
-            xzbsj = "=" & WorkSheet.Name & "!R" & ztscs & "C" & zjymin & ":R" & ztcks & "C" & zjymax
+            xzbsj = "=" & WorkSheet.Name & "!R" & firstDataRow & "C" & zjymin & ":R" & lastDataRow & "C" & zjymax
         End If
 
         If ztlx <> "饼图" Then
 
             bhczdm = zldtydsj
-            weixingorg = New List(Of String)
+            secondaryList = New List(Of String)
 
             If bhczdm > "" Then
-                weixingorg.AddRange(bhczdm.Split(","))
+                secondaryList.AddRange(bhczdm.Split(","))
             End If
             ' Style slots 1–12 go to the chart area, plot area, legend and title. Each series
             ' takes the next three slots: 16–18, then 19–21, and so on.
@@ -205,11 +200,11 @@ Partial Public Module UserCode
 
                 Functions.Execute("App_Series", xlfxlss, WorkBook, yarrys, yslk + 1, yslk + 2, yslk + 3)
 
-                zf = Functions.Execute("App_ChartType", ztlx, ChartObj)
+                zf = Functions.Execute("App_ChartType", ztlx, ChartSubtype)
 
                 ' The comparison uses the whole token, including its "(n)" prefix, so saved
                 ' secondary-axis entries must be written the same way.
-                If Not weixingorg.Contains(wxrgs(i - 1)) Then
+                If Not secondaryList.Contains(wxrgs(i - 1)) Then
                     yarrys.ChartType = zf
                 Else
                     yarrys.AxisGroup = Excel.XlAxisGroup.xlSecondary
@@ -218,8 +213,8 @@ Partial Public Module UserCode
                         ' the chart type code. If there is no file, or that part is still empty,
                         ' the series keeps the main chart type.
                         wjnr = FileSys.ReadAllText(xlfxlss).Split("ㄉ")
-                        hanghangsxt = wjnr(1).Split(",")
-                        zf = hanghangsxt(1)
+                        xlsz = wjnr(1).Split(",")
+                        zf = xlsz(1)
                     End If
                     yarrys.ChartType = zf
                 End If
@@ -239,7 +234,7 @@ Partial Public Module UserCode
                 ' The chart type is reset and labels applied only when at least one label flag is
                 ' on.
                 If CBool(bingtusz(2)) Or CBool(bingtusz(3)) Or CBool(bingtusz(4)) Then
-                    bingtulx = Functions.Execute("App_ChartType", ztlx, ChartObj)
+                    bingtulx = Functions.Execute("App_ChartType", ztlx, ChartSubtype)
                     tu.ChartType = bingtulx
                     yarrys.ApplyDataLabels(Excel.XlDataLabelsType.xlDataLabelsShowValue, AutoText:=True, ShowCategoryName:=bingtusz(2), ShowValue:=bingtusz(3), ShowPercentage:=bingtusz(4))
 
@@ -276,7 +271,7 @@ Partial Public Module UserCode
 
 
             End If
-            If y1sfxsmin = True And y1bt <> "" Then
+            If y1sfxsbt = True And y1bt <> "" Then
 
                 With tu.Axes(Excel.XlAxisType.xlValue, Excel.XlAxisGroup.xlPrimary)
 
@@ -287,7 +282,7 @@ Partial Public Module UserCode
 
 
             End If
-            If y2sfxsmax = True And y2bt <> "" Then
+            If y2sfxsbt = True And y2bt <> "" Then
 
 
                 With tu.Axes(Excel.XlAxisType.xlValue, Excel.XlAxisGroup.xlSecondary)
@@ -329,13 +324,13 @@ Partial Public Module UserCode
         End If
 
 
-        tu.HasTitle = zbrsimin
+        tu.HasTitle = xsbt
 
-        If zbrsimin = True Then
+        If xsbt = True Then
             Functions.Execute("App_Wgsz", "标题", WorkBook, tu, 10, 11, 12)
         End If
 
-        tu.HasDataTable = htxbzly
+        tu.HasDataTable = xssjb
 
     End Function
     ''' <summary>
