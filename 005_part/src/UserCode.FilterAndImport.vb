@@ -12,29 +12,29 @@ Partial Public Module UserCode
 
     Public Function AFILTER(ByVal Args() As Object)
         Dim Str As String
-        Dim Print As Table
+        Dim t As Table
         Dim s As String
 
-        Print = Args(0)
+        t = Args(0)
         s = Args(1)
-        Str = Functions.Execute("Filter_tj", Print, s)
+        Str = Functions.Execute("Filter_tj", t, s)
 
         If Str = "" Then
-            Print.Filter = ""
+            t.Filter = ""
         Else
             Dim Arr() As String
             Dim Filter As String
             ' The part before ㄉ is the filter and the part after is used as the sort column list.
             Arr = Str.Split("ㄉ")
             Filter = Arr(0)
-            Print.Filter = Filter
-            Print.Sort = Arr(1)
+            t.Filter = Filter
+            t.Sort = Arr(1)
         End If
-        Print.Position = 0
+        t.Position = 0
     End Function
 
     Public Function AFILTER_TJ(ByVal Args() As Object)
-        Dim Print As Table = Args(0)
+        Dim t As Table = Args(0)
 
 
         Dim slFilter As New List(Of String)
@@ -49,7 +49,7 @@ Partial Public Module UserCode
         '获取查询列列表
         Dim c As Col
         Dim Cols As String
-        For Each c In Print.Cols
+        For Each c In t.Cols
             If c.Visible = True Then Cols = Cols & "," & c.Name
         Next
         Cols = Cols.TrimStart(",")
@@ -66,10 +66,10 @@ Partial Public Module UserCode
             If i < slColName.Count Then
                 ' A numeric column gets a condition only when the value is a number, and the value
                 ' is written unquoted. Other values for numeric columns are ignored.
-                If Print.Cols(slColName(i)).DataCol.IsNumeric = True And Trim(p).Length > 0 And IsNumeric(p) Then  '数字列对应的筛选值
+                If t.Cols(slColName(i)).DataCol.IsNumeric = True And Trim(p).Length > 0 And IsNumeric(p) Then  '数字列对应的筛选值
                     Str = Str & " and " & slColName(i) & " = " & p
                     FilterCols = FilterCols & "," & slColName(i)
-                ElseIf Print.Cols(slColName(i)).DataCol.IsString = True And p <> "" Then  '字符列对应的筛选值
+                ElseIf t.Cols(slColName(i)).DataCol.IsString = True And p <> "" Then  '字符列对应的筛选值
                     Str = Str & " and " & slColName(i) & " like '*" & p & "*'"
                     FilterCols = FilterCols & "," & slColName(i)
                 End If

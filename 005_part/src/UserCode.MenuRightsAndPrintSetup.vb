@@ -158,34 +158,34 @@ Partial Public Module UserCode
 
     Function AMENU_YM(ByVal Args() As Object)
         Dim Item As Object = Args(0)  '按钮
-        Dim isHide As Boolean = Args(1)  '是否可用
-        ' True enables the item, whatever the parameter name suggests.
-        Item.Enabled = isHide
+        Dim isEnabled As Boolean = Args(1)  '是否可用
+        ' True enables the item and False disables it.
+        Item.Enabled = isEnabled
         ' Submenus recurse, so a submenu and all of its descendants get the same state.
         If Item.GetType.Name = "ContextCommandMenu" Then
             For Each item2 As Object In Item.Items
-                Functions.Execute("Menu_YM", item2, isHide)
+                Functions.Execute("Menu_YM", item2, isEnabled)
             Next
         End If
     End Function
 
     Function AMJBDS(ByVal Args() As Object)
-        Dim rqjfw = Args(0)
-        Dim strtime As String
-        Dim strArr() As String = rqjfw.Split("|")
+        Dim areaSpecs = Args(0)
+        Dim strCase As String
+        Dim strArr() As String = areaSpecs.Split("|")
         For Each item As String In strArr
             Dim strA() As String = item.Split(";")
             ' Each entry needs at least four ';' fields, or indexing throws; an empty argument
             ' throws too. Field 2 is ignored. Field 3 is inserted unquoted, so it must be a
             ' numeric SQL expression. Single quotes in fields 0 and 1 are doubled.
-            strtime = strtime & " when 区域='" & strA(0).Replace("'", "''") & "' and 媒体名称='" & strA(1).Replace("'", "''") & "' then " & strA(3)
+            strCase = strCase & " when 区域='" & strA(0).Replace("'", "''") & "' and 媒体名称='" & strA(1).Replace("'", "''") & "' then " & strA(3)
         Next
-        strtime = "case" & strtime & " else 0 end"
+        strCase = "case" & strCase & " else 0 end"
         ' For "A;B;x;2" this gives: Case when case when 区域='A' and 媒体名称='B' then 2 else 0 end>0
         ' then [面积]/case … end Else 0 End. The >0 test avoids dividing by zero. Unmatched rows
         ' yield 0.
-        strtime = "Case when " & strtime & ">0 then [面积]/" & strtime & " Else 0 End "
-        Return (strtime)
+        strCase = "Case when " & strCase & ">0 then [面积]/" & strCase & " Else 0 End "
+        Return strCase
     End Function
 
     Function APRINT_SETUP(ByVal Args As Object())

@@ -220,15 +220,15 @@ Partial Public Module UserCode
                 ' Fields are separated by "ㄉ". The first is the remote flag. A remote column reads
                 ' host, account and password from fields 1 to 3. A local column reads its folder
                 ' from field 1.
-                Dim son = s.Split("ㄉ")
-                Dim B As Boolean = son(0) '选择是否远程
+                Dim fields = s.Split("ㄉ")
+                Dim B As Boolean = fields(0) '选择是否远程
                 col.Remote = B
                 If B = True Then
-                    col.FTPClient.Host = son(1)
-                    col.FTPClient.Account = son(2)
-                    col.FTPClient.Password = son(3)
+                    col.FTPClient.Host = fields(1)
+                    col.FTPClient.Account = fields(2)
+                    col.FTPClient.Password = fields(3)
                 Else
-                    col.DefaultFolder = son(1)
+                    col.DefaultFolder = fields(1)
                 End If
 
             End If
@@ -255,30 +255,30 @@ Partial Public Module UserCode
     Function ATREEVALUE(ByVal Args() As Object)
         Dim tv As WinForm.TreeView = Args(0)
 
-        Dim j As String
+        Dim paths As String
         For Each tn As WinForm.TreeNode In tv.Nodes
             If tn.Checked = True Then
                 If tn.Nodes.Count = 0 Or GlobalProperties.Functions.Execute("TreeChecks", tn) = 0 Then
-                    j &= tn.Name & "|"
+                    paths &= tn.Name & "|"
                 Else
                     Dim o As WinForm.TreeNode = tv.Nodes(tn.Name)
                     For Each tn1 As WinForm.TreeNode In o.Nodes
                         If tn1.Checked = True Then
                             If tn1.Nodes.Count = 0 Or GlobalProperties.Functions.Execute("TreeChecks", tn1) = 0 Then
-                                j &= tn.Name & ";" & tn1.Name & "|"
+                                paths &= tn.Name & ";" & tn1.Name & "|"
                             Else
                                 Dim p As WinForm.TreeNode = o.Nodes(tn1.Name)
                                 For Each tn2 As WinForm.TreeNode In p.Nodes
                                     If tn2.Checked = True Then
                                         If tn2.Nodes.Count = 0 Or GlobalProperties.Functions.Execute("TreeChecks", tn2) = 0 Then
-                                            j &= tn.Name & ";" & tn1.Name & ";" & tn2.Name & "|"
+                                            paths &= tn.Name & ";" & tn1.Name & ";" & tn2.Name & "|"
                                         Else
                                             Dim q As WinForm.TreeNode = p.Nodes(tn2.Name)
                                             For Each tn3 As WinForm.TreeNode In q.Nodes
                                                 ' At the fourth level, checked nodes are taken
                                                 ' whether or not they have checked children.
                                                 If tn3.Checked = True Then
-                                                    j &= tn.Name & ";" & tn1.Name & ";" & tn2.Name & ";" & tn3.Name & "|"
+                                                    paths &= tn.Name & ";" & tn1.Name & ";" & tn2.Name & ";" & tn3.Name & "|"
                                                 End If
                                             Next
                                         End If
@@ -291,8 +291,8 @@ Partial Public Module UserCode
             End If
         Next
         ' Removes the trailing "|" after the last path.
-        If j <> "" Then j = j.Trim("|")
-        Return j
+        If paths <> "" Then paths = paths.Trim("|")
+        Return paths
     End Function
     Function AUSERRZ(ByVal Args() As Object)
 
