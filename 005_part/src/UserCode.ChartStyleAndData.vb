@@ -161,8 +161,7 @@ Partial Public Module UserCode
     Dim SQLCommand As New SQLCommand
     SQLCommand.ConnectionName = "监测数据库"
     SQLCommand.CommandText = Args(0)
-    Dim DD As Foxtable.DataTable = SQLCommand.ExecuteReader
-    ADATA = DD
+    ADATA = SQLCommand.ExecuteReader
   End Function
 
   Function ADATE(ByVal Args() As Object)

@@ -180,8 +180,7 @@ Partial Public Module UserCode
         ' Only the first §-part is used. Its ㄉ fields are: groups, totals, extra filter, four
         ' option flags, a ten-thousand flag, and three area options.
         Dim strArgs As String() = Args(0).Split("§")
-        Dim strTemp As String = strArgs(0)
-        strArgs = strTemp.Split("ㄉ")
+        strArgs = strArgs(0).Split("ㄉ")
         Dim Name, Caption, Summary, DateGroup As String
         Dim Tb As Table
         Dim str, fml As String

@@ -23,11 +23,9 @@ Partial Public Module UserCode
             t.Filter = ""
         Else
             Dim Arr() As String
-            Dim Filter As String
             ' The part before ㄉ is the filter and the part after is used as the sort column list.
             Arr = Str.Split("ㄉ")
-            Filter = Arr(0)
-            t.Filter = Filter
+            t.Filter = Arr(0)
             t.Sort = Arr(1)
         End If
         t.Position = 0

@@ -20,10 +20,9 @@ Partial Public Module UserCode
 			If str <> "" Then
 				Dim sa As String() = str.Split(",")
 				Dim name As String = sa(0)
-				Dim s2 As Integer = CInt(sa(1))
+				Dim fsize As Integer = CInt(sa(1))
 				Dim style As FontStyle = CType(CInt(sa(2)), FontStyle)
-				Dim TitleFont As New Font(name, s2, style)
-				.TitleFont = TitleFont
+				.TitleFont = New Font(name, fsize, style)
 			End If
 			.SubTitle = Strings(10).Substring(Strings(10).IndexOf("=") + 1) & "|" & _
 						  Strings(11).Substring(Strings(11).IndexOf("=") + 1) & "|" & _
@@ -32,10 +31,9 @@ Partial Public Module UserCode
 			If str <> "" Then
 				Dim sa As String() = str.Split(",")
 				Dim name As String = sa(0)
-				Dim s2 As Integer = CInt(sa(1))
+				Dim fsize As Integer = CInt(sa(1))
 				Dim style As FontStyle = CType(CInt(sa(2)), FontStyle)
-				Dim SubtitleFont As New Font(name, s2, style)
-				.SubtitleFont = SubtitleFont
+				.SubtitleFont = New Font(name, fsize, style)
 			End If
 			.SpaceAfterTitle = CInt(Strings(14).Substring(Strings(14).IndexOf("=") + 1))
 			.SpaceAfterSubtitle = CInt(Strings(15).Substring(Strings(15).IndexOf("=") + 1))
@@ -49,10 +47,9 @@ Partial Public Module UserCode
 			If str <> "" Then
 				Dim sa As String() = str.Split(",")
 				Dim name As String = sa(0)
-				Dim s2 As Integer = CInt(sa(1))
+				Dim fsize As Integer = CInt(sa(1))
 				Dim style As FontStyle = CType(CInt(sa(2)), FontStyle)
-				Dim PageHeaderFont As New Font(name, s2, style)
-				.PageHeaderFont = PageHeaderFont
+				.PageHeaderFont = New Font(name, fsize, style)
 			End If
 			.SpaceAfterPagerHeader = CInt(Strings(23).Substring(Strings(23).IndexOf("=") + 1))
 			.PageHeaderLine = CBool(Strings(24).Substring(Strings(24).IndexOf("=") + 1))
@@ -63,10 +60,9 @@ Partial Public Module UserCode
 			If str <> "" Then
 				Dim sa As String() = str.Split(",")
 				Dim name As String = sa(0)
-				Dim s2 As Integer = CInt(sa(1))
+				Dim fsize As Integer = CInt(sa(1))
 				Dim style As FontStyle = CType(CInt(sa(2)), FontStyle)
-				Dim PageFooterFont As New Font(name, s2, style)
-				.PageFooterFont = PageFooterFont
+				.PageFooterFont = New Font(name, fsize, style)
 			End If
 			.SpaceBeforePagerFooter = CInt(Strings(29).Substring(Strings(29).IndexOf("=") + 1))
 			.PageFooterLine = CBool(Strings(30).Substring(Strings(30).IndexOf("=") + 1))
@@ -97,7 +93,7 @@ Partial Public Module UserCode
 	End Function
 
 	Public Function AROWFILTER(ByVal ParamArray Args() As Object)
-		Dim tb As Table = CType(Args(0), Table)
+		Dim tb As Table = Args(0)
 		Dim r As Row = tb.Current
 		Dim s As String
 		For Each c As Col In tb.Cols
@@ -106,7 +102,7 @@ Partial Public Module UserCode
 					If r.Item(c.Name).Trim = "" Then
 						s = s & " and (" & c.Name & "='' or " & c.Name & " Is Null)"
 					Else
-						s = s & " and " & c.Name & "='" & CStr(r.Item(c.Name) & "").Replace("'", "''") & "'"
+						s = s & " and " & c.Name & "='" & (r.Item(c.Name) & "").Replace("'", "''") & "'"
 					End If
 				ElseIf r.IsNull(c.Name) Then
 					s = s & " and " & c.Name & " Is Null"
@@ -122,7 +118,6 @@ Partial Public Module UserCode
 	End Function
 
 	Public Function AROWS(ByVal ParamArray Args() As Object)
-		Dim tmp As Row
 		Dim RR As Row = GlobalProperties.Tables("_录入").Current
 		If Not RR Is Nothing Then
 			With GlobalProperties.Tables("_录入")
@@ -163,13 +158,13 @@ Partial Public Module UserCode
 	End Function
 
 	Public Function AROWUPDATE(ByVal ParamArray Args() As Object)
-		Dim tb As Table = CType(Args(0), Table)
-		Dim r As DataRow = CType(Args(1), DataRow)
+		Dim tb As Table = Args(0)
+		Dim r As DataRow = Args(1)
 		Dim s As String
 		For Each c As Col In tb.Cols
 			If c.Visible Then
 				If c.DataCol.IsString Then
-					s = s & "," & c.Name & "='" & CStr(r.Item(c.Name) & "").Replace("'", "''") & "'"
+					s = s & "," & c.Name & "='" & (r.Item(c.Name) & "").Replace("'", "''") & "'"
 				ElseIf r.IsNull(c.Name) Then
 					s = s & "," & c.Name & "=Null"
 				ElseIf c.DataCol.IsDate Then
@@ -183,7 +178,6 @@ Partial Public Module UserCode
 		Return s
 	End Function
 	Public Function ASORT(ByVal ParamArray Args() As Object)
-		Dim list As New List(Of String)
 		Dim s As String
 		For Each c As Col In Args(0).Cols
 			If c.Visible = True Then
@@ -208,14 +202,14 @@ Partial Public Module UserCode
 		End Try
 	End Function
 	Public Function ASTRFILTER(ByVal ParamArray Args() As Object)
-		Dim r As Row = CType(Args(0), Row)
+		Dim r As Row = Args(0)
 		Dim s As String
 		Dim Strs As String() = Args(1).Split(",")
 		For Each str As String In Strs
 			If r.Item(str) = "" Then
 				s = s & " and (" & str & "='' or " & str & " is null)"
 			Else
-				s = s & " and " & str & "='" & CStr(r.Item(str) & "").Replace("'", "''") & "'"
+				s = s & " and " & str & "='" & (r.Item(str) & "").Replace("'", "''") & "'"
 			End If
 		Next
 		s = s.Remove(0, 5)
