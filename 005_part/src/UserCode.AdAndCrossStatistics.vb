@@ -71,18 +71,18 @@ Partial Public Module UserCode
         ' name plus "gpr" instead.
         Dim oldexps() As String = {"本期", "本期gdr", "同期", "同期gdr", "本期增幅", "累计", "累计gdr", "同期累计", "同期累计gdr", "累计增幅"}
         Dim newexps() As String = {"本期_今年_值", "本期_今年_占比", "本期_去年_值", "本期_去年_占比", "本期_同比增幅", "累计_今年_值", "累计_今年_占比", "累计_去年_值", "累计_去年_占比", "累计_同比增幅"}
-        Dim tablestr As String
+        Dim colName As String
 
         For Each capName As String In Caps
             For i As Integer = 0 To oldexps.Length - 1
-                tablestr = capName & "_" & oldexps(i)
+                colName = capName & "_" & oldexps(i)
                 If Arr.Length = 2 Then
-                    tablestr = tablestr.Replace("gdr", Arr(0) + "gpr")
+                    colName = colName.Replace("gdr", Arr(0) + "gpr")
                 End If
-                table.Cols(tablestr).Caption = capName & "_" & newexps(i).Replace("值", IIf(capName = "广告占版数", "占版数", "万元"))
+                table.Cols(colName).Caption = capName & "_" & newexps(i).Replace("值", IIf(capName = "广告占版数", "占版数", "万元"))
                 ' Each caption's ten columns move to positions 0–9, so 广告推算额 ends up ahead of
                 ' 广告占版数.
-                table.Cols(tablestr).Move(i)
+                table.Cols(colName).Move(i)
             Next
         Next
         For i As Integer = 0 To Arr.Length - 1

@@ -137,16 +137,16 @@ Partial Public Module UserCode
 
   Function ACTON(ByVal Args() As Object)
     ' ** ACTON 格式转化 "编号.版别" ==> 字段名 **
-    Dim AA As Foxtable.Table = args(0)
+    Dim Tb As Foxtable.Table = args(0)
     Dim CONS As String = Args(1)   '出版信息
     Dim BIAN As String = ""         '初始化字符串
     If CONS.Contains(")") Then
       Dim BH As Integer = CONS.Substring(1, CONS.IndexOf(")") - 1)
-      BIAN = AA.Cols(BH).Name
+      BIAN = Tb.Cols(BH).Name
     Else
       Dim CONA() As String = CONS.Split(",")   '分解出版信息
       For Each ELE As String In CONA
-        For Each CEE As Foxtable.Col In AA.Cols
+        For Each CEE As Foxtable.Col In Tb.Cols
           If ELE = CEE.Caption Then
             BIAN = BIAN & "," & CEE.Name
           End If

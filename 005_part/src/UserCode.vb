@@ -42,7 +42,7 @@ Partial Public Module UserCode
         Dim chartwidth As Integer
         Dim chartobject As Excel.ChartObject
         Dim tu As Excel.Chart
-        Dim yarrys As Excel.Series
+        Dim xilie As Excel.Series
         Dim Table As Foxtable.Table
         Dim WorkBook As Excel.Workbook
         Dim WorkSheet As Excel.Worksheet
@@ -186,28 +186,28 @@ Partial Public Module UserCode
             For i = 1 To If(xlzl, wxrgs.Length, 0)
                 ' Series i is paired with token i-1, so the series order must match the token
                 ' order.
-                yarrys = tu.SeriesCollection(i)
+                xilie = tu.SeriesCollection(i)
 
 
                 If xzblie <> "" Then
-                    yarrys.XValues = xzbsj
+                    xilie.XValues = xzbsj
                 End If
 
 
-                yarrys.Name = wxrgs(i - 1).Substring(wxrgs(i - 1).LastIndexOf(")") + 1)
+                xilie.Name = wxrgs(i - 1).Substring(wxrgs(i - 1).LastIndexOf(")") + 1)
 
-                xlfxlss = ProjectPath & "Net\Chart\数据系列_" & yarrys.Name & ".txt"
+                xlfxlss = ProjectPath & "Net\Chart\数据系列_" & xilie.Name & ".txt"
 
-                Functions.Execute("App_Series", xlfxlss, WorkBook, yarrys, yslk + 1, yslk + 2, yslk + 3)
+                Functions.Execute("App_Series", xlfxlss, WorkBook, xilie, yslk + 1, yslk + 2, yslk + 3)
 
                 zf = Functions.Execute("App_ChartType", ztlx, ChartSubtype)
 
                 ' The comparison uses the whole token, including its "(n)" prefix, so saved
                 ' secondary-axis entries must be written the same way.
                 If Not secondaryList.Contains(wxrgs(i - 1)) Then
-                    yarrys.ChartType = zf
+                    xilie.ChartType = zf
                 Else
-                    yarrys.AxisGroup = Excel.XlAxisGroup.xlSecondary
+                    xilie.AxisGroup = Excel.XlAxisGroup.xlSecondary
                     If FileSys.FileExists(xlfxlss) AndAlso Not FileSys.ReadAllText(xlfxlss).EndsWith("ㄉ") Then
                         ' In the saved file, the second "ㄉ" part is a comma list whose item 1 is
                         ' the chart type code. If there is no file, or that part is still empty,
@@ -216,14 +216,14 @@ Partial Public Module UserCode
                         xlsz = wjnr(1).Split(",")
                         zf = xlsz(1)
                     End If
-                    yarrys.ChartType = zf
+                    xilie.ChartType = zf
                 End If
                 yslk = yslk + 3
             Next
 
         Else
             xlfxlss = ProjectPath & "Net\Chart\数据系列_" & wxrgs(0).Substring(wxrgs(0).LastIndexOf(")") + 1) & ".txt"
-            yarrys = tu.SeriesCollection(1)
+            xilie = tu.SeriesCollection(1)
 
             If FileSys.FileExists(xlfxlss) AndAlso Not FileSys.ReadAllText(xlfxlss).EndsWith("ㄉ") Then
                 bingtunr = FileSys.ReadAllText(xlfxlss).Split("ㄉ")
@@ -236,21 +236,21 @@ Partial Public Module UserCode
                 If CBool(bingtusz(2)) Or CBool(bingtusz(3)) Or CBool(bingtusz(4)) Then
                     bingtulx = Functions.Execute("App_ChartType", ztlx, ChartSubtype)
                     tu.ChartType = bingtulx
-                    yarrys.ApplyDataLabels(Excel.XlDataLabelsType.xlDataLabelsShowValue, AutoText:=True, ShowCategoryName:=bingtusz(2), ShowValue:=bingtusz(3), ShowPercentage:=bingtusz(4))
+                    xilie.ApplyDataLabels(Excel.XlDataLabelsType.xlDataLabelsShowValue, AutoText:=True, ShowCategoryName:=bingtusz(2), ShowValue:=bingtusz(3), ShowPercentage:=bingtusz(4))
 
                     If CBool(bingtusz(4)) Then
-                        yarrys.DataLabels.NumberFormatLocal = "0.00%"
+                        xilie.DataLabels.NumberFormatLocal = "0.00%"
                     End If
 
                     If xzblie <> "" Then
-                        yarrys.XValues = xzbsj
+                        xilie.XValues = xzbsj
                     End If
                 End If
 
 
                 If CBool(bingtusz(6)) Then
                     ' SplitValue belongs to the series' parent chart group.
-                    yarrys.Parent.SplitValue = bingtusz(7)
+                    xilie.Parent.SplitValue = bingtusz(7)
                 End If
 
             End If
