@@ -11,11 +11,6 @@ Partial Public Module UserCode
         Dim LastPeriodFilter As String = Args(2)
         Dim LastYtdFilter As String = Args(3)
         Dim Arr() As String = Args(4)
-        Dim ArrStr As String = ""
-        For Each item As String In Arr
-            ArrStr += "," & item
-        Next
-        ArrStr = ArrStr.Trim(",")
         Dim sort As String = "广告推算额_本期 Desc"
         If Arr.Length = 2 Then
             sort = Arr(0) & "," & sort
