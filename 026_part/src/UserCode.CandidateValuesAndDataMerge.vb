@@ -5,10 +5,10 @@ Imports Foxtable.GlobalProperties
 Partial Public Module UserCode
 '候选值窗口加载
 	Public Sub AfterLoad_17d8fa73(ByVal e As Foxtable.FormEventArgs)
-		Dim Form1 = e.Form.Controls("DateTimePicker1")
-		Form1.Value = Vars.Var("Date")
-		Dim Form2 = e.Form.Controls("DateTimePicker2")
-		Form2.Value = Today
+		Dim Picker1 = e.Form.Controls("DateTimePicker1")
+		Picker1.Value = Vars.Var("Date")
+		Dim Picker2 = e.Form.Controls("DateTimePicker2")
+		Picker2.Value = Today
 		DataTables("候选值_Table1").SysStyles("EmptyArea").BackColor = Color.White
 		Dim Sql, AdType, Chead As String
 		' When 价格体系管理 is open, its current row replaces Dq, Media and Price before any query below

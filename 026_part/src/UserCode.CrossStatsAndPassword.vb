@@ -6,9 +6,9 @@ Partial Public Module UserCode
     '工程代码请写在本区域内******************************************************
 
     Public Sub AfterLoad_1ba0e30f(ByVal e As Foxtable.FormEventArgs)
-        Dim condition1 As String, DataTable2 As Foxtable.DataTable
-        condition1 = "Select distinct 广告类型 from 采集_广告类型 where 区域='" & Replace(Vars("r")("区域") & "", "'", "''") & "' and 媒体名称='" & Replace(Vars("r")("媒体名称") & "", "'", "''") & "'"
-        Functions.Execute("Query", condition1, "广告类型")
+        Dim sql As String, DataTable2 As Foxtable.DataTable
+        sql = "Select distinct 广告类型 from 采集_广告类型 where 区域='" & Replace(Vars("r")("区域") & "", "'", "''") & "' and 媒体名称='" & Replace(Vars("r")("媒体名称") & "", "'", "''") & "'"
+        Functions.Execute("Query", sql, "广告类型")
         e.Form.Controls("ComboBox1").ComboList = Vars("List")
         e.Form.Controls("ComboBox1").Value = Vars("r")("广告类型")
         e.Form.Controls("TextBox1").Value = Vars("r")("计价版位")
@@ -33,9 +33,9 @@ Partial Public Module UserCode
 
 
     Public Sub AfterLoad_1c9271df(ByVal e As Foxtable.FormEventArgs)
-        Dim i1 As Integer, t1 As Foxtable.Table, dim1 As String, dim2 As String
-        dim1 = ProjectConfig.GetConfigValue("tjxm", "")
-        dim2 = ProjectConfig.GetConfigValue("tjly", "")
+        Dim i1 As Integer, t1 As Foxtable.Table, ZdList As String, TjSource As String
+        ZdList = ProjectConfig.GetConfigValue("tjxm", "")
+        TjSource = ProjectConfig.GetConfigValue("tjly", "")
         For n1 As Integer = 1 To 2
             t1 = Tables("交叉统计_Table" & CStr(n1))
             t1.DataTable.SysStyles("EmptyArea").BackColor = Color.White
@@ -44,7 +44,7 @@ Partial Public Module UserCode
             t1.Cols("B").Caption = "显示名称"
             t1.Cols("C").Caption = "日期分组"
             t1.Cols("A").AllowDirectType = False
-            t1.Cols("A").ComboList = dim1
+            t1.Cols("A").ComboList = ZdList
             t1.Cols("C").AllowDirectType = False
             t1.Cols("C").ComboList = "年|季|月|周|日"
             t1.BuildHeader()
@@ -58,10 +58,10 @@ Partial Public Module UserCode
         t1.Cols("C").Caption = "统计类型"
         t1.BuildHeader()
         t1.Cols("A").AllowDirectType = False
-        t1.Cols("A").ComboList = dim1
+        t1.Cols("A").ComboList = ZdList
         t1.AutoAddNew = True
         Tables("_查询")(0, "I2") = Nothing
-        If dim2 = "明细" Then
+        If TjSource = "明细" Then
             t1 = Tables("查询窗口_Table1")
             Dim filter As String
             filter = " and " & Vars("Rqqx") & " and " & Vars("Mtqx") & " and " & Vars("Hyqx") & " and " & Vars("Bmqx")
@@ -70,12 +70,12 @@ Partial Public Module UserCode
             e.Form.Controls("TextBox3").Enabled = False
             e.Form.Controls("Button4").Enabled = False
 
-        ElseIf dim2 = "新增" Then
+        ElseIf TjSource = "新增" Then
             Exit Sub
         Else
             Dim str1() As String
             Dim Item1() As String, itm1 As String, r1 As Foxtable.Row, item2() As String
-            str1 = dim2.Split("§"c)
+            str1 = TjSource.Split("§"c)
             If str1.Length = 2 Then
                 Tables("_查询")(0, "I2") = str1(1)
             End If

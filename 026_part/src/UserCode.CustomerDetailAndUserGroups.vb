@@ -12,18 +12,18 @@ Partial Public Module UserCode
         Dim sClientField As String, sSource As String, sHistorySource As String
         Dim dt As Foxtable.Table() '定义要返回的表格对象集合
         Dim sql As String, i As Integer
-        Dim sMedia As String, sCategory As String, sRegionField As String
+        Dim sMedia As String, sCategory As String, sRegion As String
         Dim r As Foxtable.Row = Tables("输出_Table1").Current
-        sRegionField = r.Item("区域")
+        sRegion = r.Item("区域")
         sMedia = r.Item("媒体名称")
         sCategory = r.Item("行业类别")
 
         '指定窗口标题
-        e.Form.Text = "【" & sRegionField & " - " & sMedia & "】     查询行业: " & sCategory
+        e.Form.Text = "【" & sRegion & " - " & sMedia & "】     查询行业: " & sCategory
 
         ' Quotes are doubled only after the title is set, so the title shows the raw text while
         ' the SQL gets escaped literals.
-        sRegionField = Replace(sRegionField, "'", "''")
+        sRegion = Replace(sRegion, "'", "''")
         sMedia = Replace(sMedia, "'", "''")
         sCategory = Replace(sCategory, "'", "''")
 
@@ -31,8 +31,8 @@ Partial Public Module UserCode
         Fields = Tables("_查询")(0, "G2").Split("§")
         sClientField = Fields(1)
 
-        sWhere = Fields(2) & " and 区域='" & sRegionField & "'"
-        sHistoryWhere = Fields(3) & " and 区域='" & sRegionField & "'"
+        sWhere = Fields(2) & " and 区域='" & sRegion & "'"
+        sHistoryWhere = Fields(3) & " and 区域='" & sRegion & "'"
 
         ' Costs are stored in units and shown in ten-thousands, rounded to two places, so 1234567
         ' becomes 123.46.

@@ -127,7 +127,7 @@ Partial Public Module UserCode
 
     Public Sub AfterLoad_f88b2b33(ByVal e As Foxtable.FormEventArgs)
         Dim ZdList As String = ProjectConfig.GetConfigValue("tjxm", "")
-        Dim ColText As String = ProjectConfig.GetConfigValue("tjly", "")
+        Dim TjSource As String = ProjectConfig.GetConfigValue("tjly", "")
         Dim Table As Table
         Table = Foxtable.GlobalProperties.Tables("分组统计_Table1")
         Table.DataTable.SysStyles("EmptyArea").BackColor = Color.White
@@ -153,7 +153,7 @@ Partial Public Module UserCode
         Table.AutoAddNew = True
         ' I1 is cleared first, so only a definition containing a § part sets it again.
         Foxtable.GlobalProperties.Tables("_查询")(0, "I1", False) = Nothing
-        If ColText = "明细" Then
+        If TjSource = "明细" Then
             Table = Foxtable.GlobalProperties.Tables("查询窗口_Table1")
             Dim FilterStr As String = " and " & Foxtable.GlobalProperties.Vars.Var("Rqqx") & " and " & Foxtable.GlobalProperties.Vars.Var("Mtqx") & " and " & Foxtable.GlobalProperties.Vars.Var("Hyqx") & " and " & Foxtable.GlobalProperties.Vars.Var("Bmqx")
             ' Removes the appended permission conditions, leaving only the user's own load
@@ -166,7 +166,7 @@ Partial Public Module UserCode
             e.Form.Controls("Button4").Enabled = False
             Return
         End If
-        If ColText = "新增" Then Return
+        If TjSource = "新增" Then Return
         Dim Arr() As String
         Dim TjArr() As String
         Dim Row As Row
@@ -176,7 +176,7 @@ Partial Public Module UserCode
         ' The text before § splits on ㄉ. Part 0 goes to TextBox3 and parts 1–2 to the two grids.
         ' Part 3 goes to TextBox1, parts 4–9 to the check boxes, and parts 10–11 to the numeric
         ' box and TextBox2. Missing trailing parts leave their controls untouched.
-        Arr = ColText.Split("§")
+        Arr = TjSource.Split("§")
         If Arr.Length = 2 Then
             Foxtable.GlobalProperties.Tables("_查询")(0, "I1", False) = Arr(1)
         End If

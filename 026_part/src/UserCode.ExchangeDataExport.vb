@@ -8,8 +8,8 @@ Partial Public Module UserCode
 
         '参数获取
         Dim StrSQLWhere As String = e.Form.Controls("TextBox1").Value             'SQL WHERE语句
-        Dim StragDate As String = e.Form.Controls("DateTimePicker1").Value    '检视日期开始
-        Dim StragDate2 As String = e.Form.Controls("DateTimePicker2").Value   '检视截至日期 
+        Dim StartDate As String = e.Form.Controls("DateTimePicker1").Value    '检视日期开始
+        Dim EndDate As String = e.Form.Controls("DateTimePicker2").Value   '检视截至日期 
         Dim StrXLS As String = e.Form.Controls("TextBox2").Value              '导出文法文件名
         '验证输入数据
         If (StrSQLWhere = "") Or (StrXLS = "") Then
@@ -19,7 +19,7 @@ Partial Public Module UserCode
         '补全XLS文件名(加入导出目录)
         StrXLS = GlobalProperties.ProjectPath & "Out\" & IIf(StrXLS.ToLower.EndsWith(".xls"), StrXLS, StrXLS & ".xls")
         'SQL条件完整
-        StrSQLWhere = GlobalProperties.Functions.Execute("Menu_MH", StrSQLWhere, "区域,媒体名称") & " and 日期>='" & StragDate & "' and 日期<='" & StragDate2 & "'"
+        StrSQLWhere = GlobalProperties.Functions.Execute("Menu_MH", StrSQLWhere, "区域,媒体名称") & " and 日期>='" & StartDate & "' and 日期<='" & EndDate & "'"
         Dim arrYsk(2) As String
         arrYsk(0) = "YS_叠版数据"
         arrYsk(1) = "YS_版面数据"

@@ -66,27 +66,27 @@ Partial Public Module UserCode
 
     Public Sub SelectedIndexChanged_2f7a382c(ByVal e As Foxtable.ControlEventArgs)
         If e.Sender.SelectedIndex = 1 Then
-            Dim dt1 As String = "", dt2 As String = ""
+            Dim ValueCols As String = "", CategoryCols As String = ""
             For Each n As Foxtable.Col In Tables("输出_Table1").Cols
                 If n.Visible Then
                     If n.DataCol.IsNumeric Then
                         ' Entries look like "(3)金额", with the column index before the caption.
-                        dt1 = dt1 & "|(" & n.Index & ")" & n.Caption
+                        ValueCols = ValueCols & "|(" & n.Index & ")" & n.Caption
                     End If
                     ' Int32 columns are also numeric, so they can appear in both lists.
                     If n.DataCol.IsString Or n.DataCol.IsDate Or n.DataCol.DataType.Name = "Int32" Then
-                        dt2 = dt2 & "|(" & n.Index & ")" & n.Caption
+                        CategoryCols = CategoryCols & "|(" & n.Index & ")" & n.Caption
                     End If
                 End If
             Next
             ' Trim removes the leading "|" left by the first entry.
-            dt2 = dt2.Trim("|")
-            dt1 = dt1.Trim("|")
+            CategoryCols = CategoryCols.Trim("|")
+            ValueCols = ValueCols.Trim("|")
             ' The lists are rebuilt and cleared only when the visible columns changed. Otherwise
             ' the chart is redrawn if there are rows.
-            If dt2 <> e.Form.Controls("ComboBox1").ComboList Or dt1 <> e.Form.Controls("CheckedComboBox1").ComboList Then
-                e.Form.Controls("ComboBox1").ComboList = dt2
-                e.Form.Controls("CheckedComboBox1").ComboList = dt1
+            If CategoryCols <> e.Form.Controls("ComboBox1").ComboList Or ValueCols <> e.Form.Controls("CheckedComboBox1").ComboList Then
+                e.Form.Controls("ComboBox1").ComboList = CategoryCols
+                e.Form.Controls("CheckedComboBox1").ComboList = ValueCols
                 e.Form.Controls("ComboBox1").Value = ""
                 e.Form.Controls("CheckedComboBox1").Value = ""
             ElseIf Tables("输出_Table1").Rows.Count > 0 Then
@@ -151,7 +151,7 @@ Partial Public Module UserCode
         dlg.Filter = "Excel文件|*.xls"
         If dlg.ShowDialog = System.Windows.Forms.DialogResult.OK Then
             Dim Sqcm As Foxtable.SQLCommand
-            Dim Sql As String
+            Dim FieldList As String
             Dim Dt As Foxtable.DataTable
             Dim tbl() As String = New String() {"YS_叠版数据$", "YS_版面数据$", "YS_广告数据$"}  '准备判断这三个表在Excel文件中是否都存在
             ' An old lssj connection is removed first so Add does not collide with it.
@@ -176,12 +176,12 @@ Partial Public Module UserCode
                 ' The where 1=2 filter fills only the columns of the database table, with no rows,
                 ' so the sort list gives the expected field names.
                 Tables("交流数据导入_Table1").Fill("select * from " + tn.Trim("$") + " where 1=2", "监测数据库", False)
-                Sql = Functions.Execute("Sort", Tables("交流数据导入_Table1")).Replace(",", "|")
+                FieldList = Functions.Execute("Sort", Tables("交流数据导入_Table1")).Replace(",", "|")
                 Sqcm.ConnectionName = "lssj"   '连接到Excel
                 ' One row is enough because only the column names are checked.
                 Sqcm.CommandText = "select top 1 * from [" + tn + "]"       '取Excel的第一行数据
                 Dt = Sqcm.ExecuteReader
-                For Each str As String In Sql.Split("|")
+                For Each str As String In FieldList.Split("|")
                     ' 备注 and ID are not required in the workbook; every other expected field must
                     ' be a column of the sheet.
                     If str <> "备注" And str <> "ID" Then

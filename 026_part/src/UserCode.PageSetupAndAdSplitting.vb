@@ -38,11 +38,11 @@ Partial Public Module UserCode
         Dim strs() As String = sText.Split(ChrW(13)) '换行符
 
         '纸张宽度
-        Dim iWidth As Integer = strs(0).Substring(strs(0).IndexOf("=") + 1)
+        Dim iPaperCode As Integer = strs(0).Substring(strs(0).IndexOf("=") + 1)
         Dim sPaper As String  '纸张
         ' Maps the stored paper code to the name shown in ComboBox1; only the listed codes set a
         ' name.
-        Select Case iWidth
+        Select Case iPaperCode
             Case 66 : sPaper = "A2"
             Case 8 : sPaper = "A3"
             Case 9 : sPaper = "A4"

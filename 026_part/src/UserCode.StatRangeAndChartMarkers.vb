@@ -54,29 +54,29 @@ Partial Public Module UserCode
             Return
         End If
 
-        Dim str, stra, strb, strj, strc As String
+        Dim IniPath, RangeList, PeriodText, OldG1, Settings As String
         Dim arr() As String
 
         '准备查询条件
         For I As Integer = 0 To 1
             ' Start and end dates, in that order, each followed by the "ㄉ" separator.
-            strb = strb & e.Form.Controls("DateTimePicker" & CInt(I + 1)).Value & "ㄉ"
+            PeriodText = PeriodText & e.Form.Controls("DateTimePicker" & CInt(I + 1)).Value & "ㄉ"
         Next
-        strb &= e.Form.Controls("ComboBox1").Value
+        PeriodText &= e.Form.Controls("ComboBox1").Value
 
         ' Only rows that have both A and B add an "A;B" pair to the range list.
         For Each r As Row In Tables("统计区间设置_Table1").Rows
             If r("A") IsNot Nothing And r("B") IsNot Nothing Then
-                stra = stra & "|" & r("A") & ";" & r("B")
+                RangeList = RangeList & "|" & r("A") & ";" & r("B")
             End If
         Next
         ' This drops the leading "|" left by the loop, so "|a;b|c;d" becomes "a;b|c;d".
-        If stra <> "" Then stra = stra.Trim("|")
+        If RangeList <> "" Then RangeList = RangeList.Trim("|")
 
 
         ' Field order is fixed: start date, end date, ComboBox1, range list, TextBox1, then option
         ' values, all split by "ㄉ". Reading code must use the same order.
-        strc = "§" & strb & "ㄉ" & stra & "ㄉ" & e.Form.Controls("TextBox1").Value & "ㄉ" _
+        Settings = "§" & PeriodText & "ㄉ" & RangeList & "ㄉ" & e.Form.Controls("TextBox1").Value & "ㄉ" _
             & e.Form.Controls("RadioButton1").Checked & "ㄉ" _
             & e.Form.Controls("RadioButton2").Checked & "ㄉ" _
             & e.Form.Controls("RadioButton3").Checked & "ㄉ" _
@@ -89,18 +89,18 @@ Partial Public Module UserCode
 
         ' Only the part of G1 before the first "§" is kept and everything after it is replaced, so
         ' "P§old" becomes "P§new". If G1 has no "§", the whole old value is kept in front.
-        strj = CStr(Tables("_查询")(0, "G1"))
-        If strj > "" Then
-            arr = strj.Split("§")
-            strc = arr(0) + strc
+        OldG1 = CStr(Tables("_查询")(0, "G1"))
+        If OldG1 > "" Then
+            arr = OldG1.Split("§")
+            Settings = arr(0) + Settings
         End If
-        Tables("_查询")(0, "G1") = strc
+        Tables("_查询")(0, "G1") = Settings
 
-        str = ProjectPath + "Net\Httjsz.Ini"
+        IniPath = ProjectPath + "Net\Httjsz.Ini"
         ' G1 keeps the plain text while the ini file gets the encrypted copy. False overwrites the
         ' file instead of appending.
-        strc = EncryptText(strc, "YOUR_PASSWORD", "YOUR_KEY")
-        FileSys.WriteAllText(str, strc, False)
+        Settings = EncryptText(Settings, "YOUR_PASSWORD", "YOUR_KEY")
+        FileSys.WriteAllText(IniPath, Settings, False)
 
         e.Form.Close()
     End Sub
@@ -177,11 +177,11 @@ Partial Public Module UserCode
 
     Public Sub Click_3daceeab(ByVal e As Foxtable.ControlEventArgs)
 
-        Dim dig As New System.Windows.Forms.FontDialog
+        Dim dlg As New System.Windows.Forms.FontDialog
         ' The dialog opens with the current font, and Cancel leaves it as it is.
-        dig.Font = e.Form.Controls("TextBox1").Font
-        If dig.ShowDialog() = Windows.Forms.DialogResult.OK Then
-            e.Form.Controls("TextBox1").Font = dig.Font
+        dlg.Font = e.Form.Controls("TextBox1").Font
+        If dlg.ShowDialog() = Windows.Forms.DialogResult.OK Then
+            e.Form.Controls("TextBox1").Font = dlg.Font
         End If
 
 
