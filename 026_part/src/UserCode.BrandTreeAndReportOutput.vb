@@ -115,9 +115,9 @@ Partial Public Module UserCode
             ' These four columns are copied from the chosen row into the row held in Vars "r"
             ' before the form closes.
             Dim str() As String = {"来源地", "一级部门", "二级部门", "三级部门"}
-            Dim i As String
-            For Each i In str
-                Vars.Var("r")(i) = r(i)
+            Dim ColName As String
+            For Each ColName In str
+                Vars.Var("r")(ColName) = r(ColName)
             Next
             e.Form.Close()
         Else
@@ -217,11 +217,11 @@ Partial Public Module UserCode
 
         RibbonMenu.StatusBar.Message1 = "系统正在编译代码...".PadLeft(30)
         Application.DoEvents()
-        Dim url As String = ProjectPath & "ReportCode.txt"
+        Dim FilePath As String = ProjectPath & "ReportCode.txt"
         ' The file must hold at least four segments separated by "§": segment 0 becomes Zdy and
         ' segment 3 becomes Yjbb. Segments 1 and 2 are not read here, and fewer than four segments
         ' makes str(3) throw.
-        Dim str() As String = FileSys.ReadAllText(url, Text.Encoding.Default).Split("§")
+        Dim str() As String = FileSys.ReadAllText(FilePath, Text.Encoding.Default).Split("§")
         ' Both functions are added before the single Complie call, so they are compiled together
         ' before Zdy runs.
         Try

@@ -15,29 +15,29 @@ Partial Public Module UserCode
         Dim Fontname As String
         Dim fontstyle As System.Drawing.FontStyle
         Dim Fontsize As Integer
-        Dim ColorName As String = GlobalProperties.Tables("_查询")(0, "N", False)
-        e.Form.Text = "【" + ColorName + "】项目设置"
+        Dim PartName As String = GlobalProperties.Tables("_查询")(0, "N", False)
+        e.Form.Text = "【" + PartName + "】项目设置"
 
-        If ColorName.Contains("数据系列") Then
-            e.Form.Text = "【" + ColorName.Substring(ColorName.IndexOf("_") + 1) + "】项目设置"
-            ColorName = ColorName.Substring(1)
+        If PartName.Contains("数据系列") Then
+            e.Form.Text = "【" + PartName.Substring(PartName.IndexOf("_") + 1) + "】项目设置"
+            PartName = PartName.Substring(1)
         End If
 
 
-        If ColorName = "绘图区" Then
+        If PartName = "绘图区" Then
             e.Form.Controls("GroupBox3").Enabled = False
         End If
-        If ColorName <> "标题" Then
+        If PartName <> "标题" Then
             e.Form.Controls("GroupBox4").Enabled = False
         End If
-        If ColorName <> "图例" Then
+        If PartName <> "图例" Then
             e.Form.Controls("GroupBox5").Enabled = False
         End If
 
-        mypath = GlobalProperties.ProjectPath + "Net\Chart\" + ColorName + ".txt"
+        mypath = GlobalProperties.ProjectPath + "Net\Chart\" + PartName + ".txt"
         If GlobalProperties.FileSys.FileExists(mypath) = True Then
             ParaGroup = (GlobalProperties.FileSys.ReadAllText(mypath)).Split(",")
-            If ColorName.Contains("数据系列") Then
+            If PartName.Contains("数据系列") Then
                 ParaGroup = (GlobalProperties.FileSys.ReadAllText(mypath)).Split("ㄉ")
                 h = ParaGroup(0)
                 ParaGroup = h.Split(",")
@@ -95,7 +95,7 @@ Partial Public Module UserCode
         Dim Table As Foxtable.Table = GlobalProperties.Tables("候选值2_Table1")
         Dim c As Foxtable.Row = Table.Current
         If c Is Nothing = False Then
-            Dim mysql, mywhere, syjl, str, str0 As String
+            Dim mysql, mywhere, RowWhere, SetWhere, DateWhere As String
             Dim str1() As String
 
             Dim YN2() As String = GlobalProperties.Vars.Var("YN2").Split("|")
@@ -103,7 +103,7 @@ Partial Public Module UserCode
                 mywhere += " and " + YN2(i).Substring(0, YN2(i).IndexOf(",")) + "='" + YN2(i).Substring(YN2(i).IndexOf(",") + 1).Replace("'", "''") + "'"
             Next
             mywhere = mywhere.Remove(0, 5)
-            syjl = GlobalProperties.Functions.Execute("RowFilter", Table)
+            RowWhere = GlobalProperties.Functions.Execute("RowFilter", Table)
             GlobalProperties.Vars.Var("r") = c
             If GlobalProperties.Vars.Var("YN1") = "报型" Then
                 GlobalProperties.Forms("媒体报型").Open(Integer.MaxValue, Integer.MaxValue)
@@ -117,36 +117,36 @@ Partial Public Module UserCode
                 If e.Form.Controls("CheckBox1").Checked = True Then
                     Foxtable.RibbonMenu.StatusBar.Message2 = "正在同步更新关联数据, 请稍候...".PadLeft(30)
                     System.Windows.Forms.Application.DoEvents()
-                    str = GlobalProperties.Functions.Execute("RowUpdate", Table, c.DataRow)
-                    Dim str3 As String = e.Form.Controls("DateTimePicker1").Value
-                    Dim str4 As String = e.Form.Controls("DateTimePicker2").Value
-                    If str3 <> "" Then
-                        str0 = " and 日期>='" & str3 & "'"
+                    SetWhere = GlobalProperties.Functions.Execute("RowUpdate", Table, c.DataRow)
+                    Dim StartDate As String = e.Form.Controls("DateTimePicker1").Value
+                    Dim EndDate As String = e.Form.Controls("DateTimePicker2").Value
+                    If StartDate <> "" Then
+                        DateWhere = " and 日期>='" & StartDate & "'"
                     End If
 
-                    If str4 <> "" Then
-                        str0 += " and 日期<='" & str4 & "'"
+                    If EndDate <> "" Then
+                        DateWhere += " and 日期<='" & EndDate & "'"
                     End If
-                    If str0 = "" Then
-                        str0 = "1=1"
+                    If DateWhere = "" Then
+                        DateWhere = "1=1"
                     Else
-                        str0 = "(" + str0.Remove(0, 5) + ")"
+                        DateWhere = "(" + DateWhere.Remove(0, 5) + ")"
                     End If
                     If GlobalProperties.Vars.Var("YN1") = "报型" Then
-                        str1 = str.Split(",")
-                        Dim strWhere As String() = syjl.Replace(" and ", ",").Split(",")
+                        str1 = SetWhere.Split(",")
+                        Dim strWhere As String() = RowWhere.Replace(" and ", ",").Split(",")
 
                         mysql = "update 采集_媒体列表 set " & str1(0) & ",整版面积=" & c("面积") & " where " & mywhere & " and " & strWhere(0)
                         GlobalProperties.Functions.Execute("Command", mysql)
                         mysql = "update 采集_叠类 set " & str1(0) & " where " & mywhere & " and " & strWhere(0)
                         GlobalProperties.Functions.Execute("Command", mysql)
-                        mysql = "update ys_叠版数据 set " & str1(0) & ",面积=" & c("面积") & " where " & mywhere & " and " & strWhere(0) & " and " & str0
+                        mysql = "update ys_叠版数据 set " & str1(0) & ",面积=" & c("面积") & " where " & mywhere & " and " & strWhere(0) & " and " & DateWhere
                         GlobalProperties.Functions.Execute("Command", mysql)
-                        mysql = "update ys_版面数据 set " & str1(0) & ",面积=round(版数*" & c("面积") & ",2) where " & mywhere & " and " & strWhere(0) & " and " & str0
+                        mysql = "update ys_版面数据 set " & str1(0) & ",面积=round(版数*" & c("面积") & ",2) where " & mywhere & " and " & strWhere(0) & " and " & DateWhere
                         GlobalProperties.Functions.Execute("Command", mysql)
 
                     Else
-                        mysql = "update ys_广告数据 set " & str & " where " & mywhere & " and " & syjl & " and " & str0
+                        mysql = "update ys_广告数据 set " & SetWhere & " where " & mywhere & " and " & RowWhere & " and " & DateWhere
                         GlobalProperties.Functions.Execute("Command", mysql)
                     End If
                     Foxtable.RibbonMenu.StatusBar.Reset()

@@ -39,10 +39,10 @@ Partial Public Module UserCode
     End Sub
 
     Public Sub Click_61cbdfe4(ByVal e As Foxtable.ControlEventArgs)
-        Dim textName1 As String = e.Form.Controls("CheckedComboBox1").Value
-        Dim textName As String = e.Form.Controls("CheckedComboBox2").Value
+        Dim ValueCols As String = e.Form.Controls("CheckedComboBox1").Value
+        Dim CategoryCols As String = e.Form.Controls("CheckedComboBox2").Value
         '2 数值轴(Y)不能为空或 x轴没有选择分类轴的时候 
-        If textName1 = "" Then
+        If ValueCols = "" Then
             MessageBox.Show("数据系列中的数值轴(Y)必须设置! ", "信息提示", MessageBoxButtons.OK, MessageBoxIcon.Warning)
 
             Exit Sub
@@ -51,8 +51,8 @@ Partial Public Module UserCode
 
             Exit Sub
             '4 x轴必须是连续的列 
-        ElseIf textName <> "" Then
-            Dim arr1 As String() = textName.Split(",")
+        ElseIf CategoryCols <> "" Then
+            Dim arr1 As String() = CategoryCols.Split(",")
             ' A single category column needs no continuity check.
             If arr1.Length > 1 Then
                 Dim arr2(arr1.Length - 1) As Integer

@@ -86,13 +86,13 @@ Partial Public Module UserCode
                 MessageBox.Show("为保证管理有序, 请给当前的统计项目设置一个不重复的名称! ", "信息提示", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Warning)
                 Exit Sub
             End If
-            Dim tv As Foxtable.WinForm.TreeNode
+            Dim GroupNode As Foxtable.WinForm.TreeNode
             If tag = "新增" Then
-                tv = CType(Forms("输出").Controls("TreeView1").SelectedNode, Foxtable.WinForm.TreeNode)
+                GroupNode = CType(Forms("输出").Controls("TreeView1").SelectedNode, Foxtable.WinForm.TreeNode)
             Else
-                tv = CType(Forms("输出").Controls("TreeView1").SelectedNode.ParentNode, Foxtable.WinForm.TreeNode)
+                GroupNode = CType(Forms("输出").Controls("TreeView1").SelectedNode.ParentNode, Foxtable.WinForm.TreeNode)
             End If
-            For Each tn As Foxtable.WinForm.TreeNode In tv.Nodes
+            For Each tn As Foxtable.WinForm.TreeNode In GroupNode.Nodes
                 If CType(tn, Foxtable.CustomTreeNodeProperty).Text = e.Form.Controls("TextBox3").Value AndAlso (tag = "新增" Or Forms("输出").Controls("TreeView1").SelectedNode.Text <> e.Form.Controls("TextBox3").Value) Then
                     MessageBox.Show("保存的项目名称不能与现有的重复, 请重新设置! ", "信息提示", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Warning)
                     Exit Sub

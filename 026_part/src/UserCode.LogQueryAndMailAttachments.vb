@@ -146,11 +146,11 @@ Partial Public Module UserCode
 
 
     Public Sub ValueChanged_6b310c47(ByVal e As Foxtable.ControlEventArgs)
-        Dim Dqq1 As Date = e.Form.Controls("DateTimePicker1").Value
+        Dim Rq As Date = e.Form.Controls("DateTimePicker1").Value
         Vars("Dq") = e.Sender.Value
         ' Vars("Dq") is stored before the query is built, because the region filter reads it back.
         ' Only price rows whose 起–止 range covers the chosen date are listed.
-        Dim sql = "Select distinct 媒体名称 from 采集_价格体系 where " & Vars("Mtqx") & " and 起<='" & Dqq1 & "' and 止>='" & Dqq1 & "' and 区域='" & Replace(CStr(Vars("Dq")), "'", "''") & "'"
+        Dim sql = "Select distinct 媒体名称 from 采集_价格体系 where " & Vars("Mtqx") & " and 起<='" & Rq & "' and 止>='" & Rq & "' and 区域='" & Replace(CStr(Vars("Dq")), "'", "''") & "'"
         Functions.Execute("Query", sql, "媒体名称") '生成"媒体名称"列表
         ' Query leaves its result in Vars("List"), which is read here right after the call.
         e.Form.Controls("ComboBox2").ComboList = Vars("List")

@@ -35,8 +35,8 @@ Partial Public Module UserCode
     Public Sub Click_5f5f3f85(ByVal e As Foxtable.ControlEventArgs)
         Dim r As Row = Tables("候选值_Table1").Current
         If r IsNot Nothing Then
-            Dim Store As String = "区域='" & Replace(CStr(Vars("Dq")), "'", "''") & "' and 媒体名称='" & Replace(CStr(Vars("Media")), "'", "''") & "'"
-            Dim Social As String = Functions.Execute("RowFilter", Tables("候选值_Table1"))
+            Dim MediaWhere As String = "区域='" & Replace(CStr(Vars("Dq")), "'", "''") & "' and 媒体名称='" & Replace(CStr(Vars("Media")), "'", "''") & "'"
+            Dim RowWhere As String = Functions.Execute("RowFilter", Tables("候选值_Table1"))
             Vars("r") = r
             If "区域,报型,来源地,叠次种类,版块种类,发布形式".Contains(Vars("ColName")) Then
                 Forms("单值").Open()
@@ -64,32 +64,32 @@ Partial Public Module UserCode
                     End If
                     Select Case Vars("ColName")
                         Case "版面叠次"
-                            Dim WhereString As String = " set " & SetWhere & " where " & Store & " and " & Social & " and " & DateWhere
+                            Dim WhereString As String = " set " & SetWhere & " where " & MediaWhere & " and " & RowWhere & " and " & DateWhere
                             Functions.Execute("Command", "update ys_叠版数据" & WhereString)
                             Functions.Execute("Command", "update ys_版面数据" & WhereString)
                             Functions.Execute("Command", "update ys_广告数据" & WhereString)
                         Case "版面名称"
-                            Dim WhereString As String = " set " & SetWhere & " where " & Store & " and " & Social & " and " & DateWhere
+                            Dim WhereString As String = " set " & SetWhere & " where " & MediaWhere & " and " & RowWhere & " and " & DateWhere
                             Functions.Execute("Command", "update ys_叠版数据" & WhereString)
                             Functions.Execute("Command", "update ys_广告数据" & WhereString)
                         Case "规格"
                             Dim Array1() As String = SetWhere.Split(",")
-                            Dim Array2() As String = Social.Replace(" and ", ",").Split(",")
-                            Dim WhereString As String = "update 采集_刊例价格 set " & Array1(0) & "," & Array1(3) & " where " & Array2(0) & " and " & Array2(3) & " and " & Store
+                            Dim Array2() As String = RowWhere.Replace(" and ", ",").Split(",")
+                            Dim WhereString As String = "update 采集_刊例价格 set " & Array1(0) & "," & Array1(3) & " where " & Array2(0) & " and " & Array2(3) & " and " & MediaWhere
                             Functions.Execute("Command", WhereString)
                             Dim AreaText As String = CDbl(r("面积")).ToString(System.Globalization.CultureInfo.InvariantCulture)
-                            WhereString = "update ys_广告数据 set " & Array1(0) & "," & Array1(1) & "," & Array1(2) & "," & Array1(3) & ",面积=round(广告条数*" & AreaText & ",2) where " & Store & " and " & DateWhere & " and " & Array2(0) & " and " & Array2(1) & " and " & Array2(2) & " and " & Array2(3)
+                            WhereString = "update ys_广告数据 set " & Array1(0) & "," & Array1(1) & "," & Array1(2) & "," & Array1(3) & ",面积=round(广告条数*" & AreaText & ",2) where " & MediaWhere & " and " & DateWhere & " and " & Array2(0) & " and " & Array2(1) & " and " & Array2(2) & " and " & Array2(3)
                             Functions.Execute("Command", WhereString)
                         Case "计价版位"
-                            Dim WhereString As String = "update 采集_刊例价格 set " & SetWhere & " where " & Store & " and " & Social
+                            Dim WhereString As String = "update 采集_刊例价格 set " & SetWhere & " where " & MediaWhere & " and " & RowWhere
                             Functions.Execute("Command", WhereString)
-                            WhereString = "update ys_广告数据 set " & SetWhere & " where " & Store & " and " & Social & " and " & DateWhere
+                            WhereString = "update ys_广告数据 set " & SetWhere & " where " & MediaWhere & " and " & RowWhere & " and " & DateWhere
                             Functions.Execute("Command", WhereString)
                         Case "品牌"
-                            Dim WhereString As String = "update ys_广告数据 set " & SetWhere & " where " & Social & " and " & DateWhere
+                            Dim WhereString As String = "update ys_广告数据 set " & SetWhere & " where " & RowWhere & " and " & DateWhere
                             Functions.Execute("Command", WhereString)
                             Dim Array1() As String = SetWhere.Split(",")
-                            Dim Array2() As String = Social.Replace(" and ", ",").Split(",")
+                            Dim Array2() As String = RowWhere.Replace(" and ", ",").Split(",")
                             WhereString = "update ys_商品名称 set " & Array1(0) & "," & Array1(1) & " where " & Array2(0) & " and " & Array2(1)
                             Functions.Execute("Command", WhereString)
                             WhereString = "update ys_关联信息 set " & Array1(0) & "," & Array1(1) & "," & Array1(2) & " where " & Array2(0) & " and " & Array2(1) & " and " & Array2(2)
@@ -97,12 +97,12 @@ Partial Public Module UserCode
                             WhereString = "update ys_品牌部门 set " & Array1(0) & "," & Array1(1) & "," & Array1(2) & " where " & Array2(0) & " and " & Array2(1) & " and " & Array2(2)
                             Functions.Execute("Command", WhereString)
                         Case "代理"
-                            Dim WhereString As String = "update ys_广告数据 set " & SetWhere.Replace("客户全称=", "代理机构=") & " where " & Social.Replace("客户全称=", "代理机构=") & " and " & DateWhere
+                            Dim WhereString As String = "update ys_广告数据 set " & SetWhere.Replace("客户全称=", "代理机构=") & " where " & RowWhere.Replace("客户全称=", "代理机构=") & " and " & DateWhere
                             Functions.Execute("Command", WhereString)
                         Case "区域"
                             Dim Name() As String = {"YS_叠版数据", "YS_版面数据", "YS_广告数据", "采集_报型", "采集_媒体列表", "采集_叠类", "采集_版类", "采集_广告类型", "采集_计价版位", "采集_规格列表", "采集_行业设置", "采集_价格体系", "采集_刊例价格"}
                             For Each TableName As String In Name
-                                Dim WhereString As String = " set " & SetWhere.Replace("地区或类别=", "区域=") & " where " & Social.Replace("地区或类别=", "区域=")
+                                Dim WhereString As String = " set " & SetWhere.Replace("地区或类别=", "区域=") & " where " & RowWhere.Replace("地区或类别=", "区域=")
                                 If TableName = "YS_叠版数据" Or TableName = "YS_版面数据" Or TableName = "YS_广告数据" Then
                                     WhereString = WhereString & " and " & DateWhere
                                 End If
@@ -111,7 +111,7 @@ Partial Public Module UserCode
                         Case "报型"
                             Dim Name() As String = {"YS_叠版数据", "YS_版面数据", "YS_广告数据", "采集_报型", "采集_媒体列表", "采集_叠类"}
                             For Each TableName As String In Name
-                                Dim WhereString As String = " set " & SetWhere & " where " & Social
+                                Dim WhereString As String = " set " & SetWhere & " where " & RowWhere
                                 If TableName = "YS_叠版数据" Or TableName = "YS_版面数据" Or TableName = "YS_广告数据" Then
                                     WhereString = WhereString & " and " & DateWhere
                                 End If
@@ -119,7 +119,7 @@ Partial Public Module UserCode
                             Next
                         Case "媒体名称"
                             Dim Array1() As String = SetWhere.Split(",")
-                            Dim Array2() As String = Social.Replace(" and ", ",").Split(",")
+                            Dim Array2() As String = RowWhere.Replace(" and ", ",").Split(",")
                             Dim Name() As String = {"YS_叠版数据", "YS_版面数据", "YS_广告数据", "采集_报型", "采集_叠类", "采集_版类", "采集_广告类型", "采集_价格体系", "采集_计价版位", "采集_刊例价格", "采集_行业设置", "采集_规格列表"}
                             For Each TableName As String In Name
                                 Dim WhereString As String = " set " & Array1(0) & "," & Array1(1) & " where " & Array2(0) & " and " & Array2(1)
@@ -131,7 +131,7 @@ Partial Public Module UserCode
                         Case "叠次种类"
                             Dim Name() As String = {"YS_叠版数据", "YS_版面数据", "YS_广告数据", "采集_叠类"}
                             For Each TableName As String In Name
-                                Dim WhereString As String = " set " & SetWhere.Replace("叠次种类=", "叠次名称=") & " where " & Social.Replace("叠次种类=", "叠次名称=")
+                                Dim WhereString As String = " set " & SetWhere.Replace("叠次种类=", "叠次名称=") & " where " & RowWhere.Replace("叠次种类=", "叠次名称=")
                                 If TableName = "YS_叠版数据" Or TableName = "YS_版面数据" Or TableName = "YS_广告数据" Then
                                     WhereString = WhereString & " and " & DateWhere
                                 End If
@@ -140,28 +140,28 @@ Partial Public Module UserCode
                         Case "版块种类"
                             Dim Name() As String = {"YS_叠版数据", "YS_广告数据", "采集_版类"}
                             For Each TableName As String In Name
-                                Dim WhereString As String = " set " & SetWhere.Replace("版块种类=", "版面通称=") & " where " & Social.Replace("版块种类=", "版面通称=")
+                                Dim WhereString As String = " set " & SetWhere.Replace("版块种类=", "版面通称=") & " where " & RowWhere.Replace("版块种类=", "版面通称=")
                                 If TableName = "YS_叠版数据" Or TableName = "YS_广告数据" Then
                                     WhereString = WhereString & " and " & DateWhere
                                 End If
                                 Functions.Execute("Command", "update " & TableName & WhereString)
                             Next
                         Case "发布形式"
-                            Dim WhereString As String = "update ys_广告数据 set " & SetWhere & " where " & Social & " and " & DateWhere
+                            Dim WhereString As String = "update ys_广告数据 set " & SetWhere & " where " & RowWhere & " and " & DateWhere
                             Functions.Execute("Command", WhereString)
                         Case "来源地"
-                            Dim WhereString As String = " set " & SetWhere & " where " & Social
+                            Dim WhereString As String = " set " & SetWhere & " where " & RowWhere
                             Functions.Execute("Command", "update ys_广告数据" & WhereString & " and " & DateWhere)
                             Functions.Execute("Command", "update 采集_部门" & WhereString)
                             Functions.Execute("Command", "update 采集_部门人员" & WhereString)
                         Case "部门人员"
-                            Dim WhereString As String = " set " & SetWhere & " where " & Social
+                            Dim WhereString As String = " set " & SetWhere & " where " & RowWhere
                             Functions.Execute("Command", "update ys_广告数据" & WhereString & " and " & DateWhere)
                             Functions.Execute("Command", "update 采集_部门人员" & WhereString)
                             Functions.Execute("Command", "update YS_品牌部门" & WhereString)
                         Case "行业类别"
                             Dim Array1() As String = SetWhere.Split(",")
-                            Dim Array2() As String = Social.Replace(" and ", ",").Split(",")
+                            Dim Array2() As String = RowWhere.Replace(" and ", ",").Split(",")
                             Dim WhereString As String = " set " & Array1(0) & "," & Array1(1) & "," & Array1(2) & " where " & Array2(0) & " and " & Array2(1) & " and " & Array2(2)
                             Functions.Execute("Command", "update ys_广告数据" & WhereString & " and " & DateWhere)
                             Functions.Execute("Command", "update ys_客户资料" & WhereString)

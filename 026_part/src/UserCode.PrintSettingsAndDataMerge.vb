@@ -320,18 +320,18 @@ Partial Public Module UserCode
     ''' <param name="e">事件参数</param>
     Public Sub Click_893698bc(ByVal e As Foxtable.ControlEventArgs)
 
-        Dim UpDate As String = e.Form.Controls("DateTimePicker1").Value
+        Dim StartDate As String = e.Form.Controls("DateTimePicker1").Value
         Dim EndDate As String = e.Form.Controls("DateTimePicker2").Value
         Dim TJ As String
         Dim Tb As Table
 
-        If UpDate = "" And EndDate = "" Then
+        If StartDate = "" And EndDate = "" Then
             MessageBox.Show("起止日期至少要输入一项! ", "信息提示", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             Exit Sub
         End If
 
-        If UpDate <> "" Then
-            TJ = " and date >= '" & UpDate & "'"
+        If StartDate <> "" Then
+            TJ = " and date >= '" & StartDate & "'"
         End If
 
         If EndDate <> "" Then
@@ -385,11 +385,11 @@ Partial Public Module UserCode
     ''' </summary>
     ''' <param name="e">事件参数</param>
     Public Sub DoubleClick_89f6212a(ByVal e As Foxtable.ControlEventArgs)
-        Dim Pd As String = e.Sender.Value
+        Dim SeriesName As String = e.Sender.Value
 
-        If Pd > "" Then
-            Pd = Pd.Substring(Pd.IndexOf(")") + 1)
-            Tables.Item("_查询")(0, "N") = "Z数据系列_" & Pd
+        If SeriesName > "" Then
+            SeriesName = SeriesName.Substring(SeriesName.IndexOf(")") + 1)
+            Tables.Item("_查询")(0, "N") = "Z数据系列_" & SeriesName
             Forms.Item("图表数据系列").Open()
         End If
 

@@ -239,18 +239,18 @@ Partial Public Module UserCode
         End If
 
 
-        Dim text1 As Integer = 0               '初始化非法区域，这样处理就不会报错
-        Dim helh As String()
+        Dim BadCount As Integer = 0               '初始化非法区域，这样处理就不会报错
+        Dim Parts As String()
         If qySelectRow <> "" Then
             For Each str1 As String In qySelectRow.Split("|")    '获取多个区域赋给str
-                helh = str1.Split(";")                       '把区域拆分为单个行
-                If helh.Length <> 4 Then               '查看是否区域是否非法
-                    text1 = text1 + 1  '增加非法计数器
+                Parts = str1.Split(";")                       '把区域拆分为单个行
+                If Parts.Length <> 4 Then               '查看是否区域是否非法
+                    BadCount = BadCount + 1  '增加非法计数器
                 End If
             Next
         End If
 
-        If qySelectRow = "" Or text1 > 0 Then
+        If qySelectRow = "" Or BadCount > 0 Then
             Dim strsql As String
             strsql = "select [_Identify],区域,媒体名称,报型 as 规格,整版面积 as 面积 from 采集_媒体列表"
             t.Fill(strsql, "监测数据库", False)

@@ -235,27 +235,27 @@ Dim t As Foxtable.DataTable
     End Sub
 
     Public Sub Click_520b8ae8(ByVal e As Foxtable.ControlEventArgs)
-Dim rowdata,f As String 
-rowdata= e.Form.Controls("TextBox1").Value
-f = e.Form.Controls("CheckedListBox1").Value
-' Both the row setting and at least one checked column are required.
-If rowdata= "" or f = "" Then
+Dim SheetName,CheckedCols As String 
+SheetName= e.Form.Controls("TextBox1").Value
+CheckedCols = e.Form.Controls("CheckedListBox1").Value
+' Both the sheet name and at least one checked column are required.
+If SheetName= "" or CheckedCols = "" Then
     MessageBox.Show("数据导出设置不完整! ", "信息提示", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
     Exit Sub
 End If
-Dim v As String
-' The outer loop runs over Items, so v keeps list order, not check order. For example, items A,B,C
+Dim ColList As String
+' The outer loop runs over Items, so ColList keeps list order, not check order. For example, items A,B,C
 ' with "C,A" checked give "A,C".
 For Each n As String in e.Form.Controls("CheckedListBox1").Items
-    For Each c As String in f.Split(",")
-        If c=n Then v= v & "," & c
+    For Each c As String in CheckedCols.Split(",")
+        If c=n Then ColList= ColList & "," & c
     Next
 Next
-' v starts as Nothing, so each item adds a leading comma; the trim removes it.
-v = v.Trim(",")
+' ColList starts as Nothing, so each item adds a leading comma; the trim removes it.
+ColList = ColList.Trim(",")
 
 Dim T As Foxtable.Table = CurrentTable
-Dim v2 As Boolean =e.Form.Controls("RadioButton1").Checked
+Dim Overwrite As Boolean =e.Form.Controls("RadioButton1").Checked
 
 Dim sfd As New System.Windows.Forms.SaveFileDialog
 sfd.Filter = "Excel文件|*.xls"
@@ -263,7 +263,7 @@ sfd.Filter = "Excel文件|*.xls"
 sfd.OverwritePrompt = False
 
 If sfd.ShowDialog() = DialogResult.OK Then
-Functions.Execute("ToExcel",  T, v, rowdata, sfd.FileName,v2)
+Functions.Execute("ToExcel",  T, ColList, SheetName, sfd.FileName,Overwrite)
 End If
     End Sub
 
