@@ -10,7 +10,6 @@ Partial Public Module UserCode
 
     Public Sub AfterLoad_4af6fc36(ByVal e As Foxtable.FormEventArgs)
         Dim mypath As String
-        Dim h As String
         Dim ParaGroup() As String
         Dim Fontname As String
         Dim fontstyle As System.Drawing.FontStyle
@@ -39,8 +38,7 @@ Partial Public Module UserCode
             ParaGroup = (GlobalProperties.FileSys.ReadAllText(mypath)).Split(",")
             If PartName.Contains("数据系列") Then
                 ParaGroup = (GlobalProperties.FileSys.ReadAllText(mypath)).Split("ㄉ")
-                h = ParaGroup(0)
-                ParaGroup = h.Split(",")
+                ParaGroup = ParaGroup(0).Split(",")
             End If
 
             Fontname = ParaGroup(0)
@@ -195,7 +193,7 @@ Partial Public Module UserCode
 
     Public Sub ValueChanged_4ed8aec7(ByVal e As Foxtable.ControlEventArgs)
         Dim mysql As String = "Select top 1 * from 采集_报型 where 区域='" & CStr(GlobalProperties.Vars.Var("r")("区域") & "").Replace("'", "''") & "' and 媒体名称='" & CStr(GlobalProperties.Vars.Var("r")("媒体名称") & "").Replace("'", "''") & "' and 报型 = '" & CStr(e.Form.Controls("ComboBox2").Value & "").Replace("'", "''") & "'"
-        Dim t As Foxtable.DataTable = CType(GlobalProperties.Functions.Execute("Data", mysql), Foxtable.DataTable)
+        Dim t As Foxtable.DataTable = GlobalProperties.Functions.Execute("Data", mysql)
         If t.DataRows.Count > 0 Then
             e.Form.Controls("NumericComboBox2").Value = t.DataRows(0)("面积")
         End If

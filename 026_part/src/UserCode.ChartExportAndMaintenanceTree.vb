@@ -117,8 +117,8 @@ Partial Public Module UserCode
 
         Dim pa() As String = (e.Node.FullPath.Split("\"))
         ' Single quotes are doubled so region or media names containing ' keep the filter valid.
-        Dim fi1 As String = "区域 = '" & pa(0).Replace("'", "''") & "' And 媒体名称 = '" & CStr(pa(1)).Replace("'", "''") & "'"
-        e.Form.Controls("Label4").Text = ("【" & CStr(pa(0)) & " - " & CStr(pa(1)) & "】")
+        Dim fi1 As String = "区域 = '" & pa(0).Replace("'", "''") & "' And 媒体名称 = '" & pa(1).Replace("'", "''") & "'"
+        e.Form.Controls("Label4").Text = ("【" & pa(0) & " - " & pa(1) & "】")
         Dim sq As String
         Dim sc As String
 

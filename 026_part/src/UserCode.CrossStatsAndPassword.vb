@@ -37,7 +37,7 @@ Partial Public Module UserCode
         ZdList = ProjectConfig.GetConfigValue("tjxm", "")
         TjSource = ProjectConfig.GetConfigValue("tjly", "")
         For n1 As Integer = 1 To 2
-            t1 = Tables("交叉统计_Table" & CStr(n1))
+            t1 = Tables("交叉统计_Table" & n1)
             t1.DataTable.SysStyles("EmptyArea").BackColor = Color.White
             t1.SetColVisibleWidth("A|138|B|138|C|138")
             t1.Cols("A").Caption = "字段名称"
@@ -83,15 +83,13 @@ Partial Public Module UserCode
             If str1.Length = 14 Then
                 str1(7) = str1(7) & "ㄉ结构比"
                 str1(8) = str1(8) & "ㄉ份额比"
-                Dim str2 As String
-                str2 = String.Join("ㄉ", str1)
-                str1 = str2.Split("ㄉ"c)
+                str1 = String.Join("ㄉ", str1).Split("ㄉ"c)
             End If
             e.Form.Controls("TextBox3").Value = str1(0)
             For i1 = 1 To str1.Length - 1
                 Select Case i1
                     Case 1 To 3
-                        t1 = Tables("交叉统计_Table" & CStr(i1))
+                        t1 = Tables("交叉统计_Table" & i1)
                         Item1 = str1(i1).Split("|"c)
                         For Each itm1 In Item1
                             r1 = t1.AddNew()
@@ -205,7 +203,7 @@ Partial Public Module UserCode
     End Sub
 
     Public Sub Click_20e7a965(ByVal e As Foxtable.ControlEventArgs)
-        Dim tree As Foxtable.WinForm.TreeView = DirectCast(e.Form.Controls("TreeView1"), Foxtable.WinForm.TreeView)
+        Dim tree As Foxtable.WinForm.TreeView = e.Form.Controls("TreeView1")
         For Each node As Foxtable.WinForm.TreeNode In tree.Nodes
             node.Checked = False
         Next

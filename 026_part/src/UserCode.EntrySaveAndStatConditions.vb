@@ -57,26 +57,26 @@ Partial Public Module UserCode
         Dim QueryText As String
         ' Column H picks which saved column, I1 to I9, is restored. Any other value leaves
         ' QueryText Nothing, which compares equal to "" here, so nothing is restored.
-        Dim ColText As String = CStr(GlobalProperties.Tables("_查询").Rows(0).Item("H"))
+        Dim ColText As String = GlobalProperties.Tables("_查询").Rows(0).Item("H")
         Select Case ColText
             Case "分组统计"
-                QueryText = CStr(GlobalProperties.Tables("_查询")(0, "I1", False))
+                QueryText = GlobalProperties.Tables("_查询")(0, "I1", False)
             Case "交叉统计"
-                QueryText = CStr(GlobalProperties.Tables("_查询")(0, "I2", False))
+                QueryText = GlobalProperties.Tables("_查询")(0, "I2", False)
             Case "序列统计"
-                QueryText = CStr(GlobalProperties.Tables("_查询")(0, "I3", False))
+                QueryText = GlobalProperties.Tables("_查询")(0, "I3", False)
             Case "部门人员"
-                QueryText = CStr(GlobalProperties.Tables("_查询")(0, "I4", False))
+                QueryText = GlobalProperties.Tables("_查询")(0, "I4", False)
             Case "编辑审核"
-                QueryText = CStr(GlobalProperties.Tables("_查询")(0, "I5", False))
+                QueryText = GlobalProperties.Tables("_查询")(0, "I5", False)
             Case "明细查询"
-                QueryText = CStr(GlobalProperties.Tables("_查询")(0, "I6", False))
+                QueryText = GlobalProperties.Tables("_查询")(0, "I6", False)
             Case "数据合并"
-                QueryText = CStr(GlobalProperties.Tables("_查询")(0, "I7", False))
+                QueryText = GlobalProperties.Tables("_查询")(0, "I7", False)
             Case "定制报表"
-                QueryText = CStr(GlobalProperties.Tables("_查询")(0, "I8", False))
+                QueryText = GlobalProperties.Tables("_查询")(0, "I8", False)
             Case "客户统计"
-                QueryText = CStr(GlobalProperties.Tables("_查询")(0, "I9", False))
+                QueryText = GlobalProperties.Tables("_查询")(0, "I9", False)
         End Select
         Dim Arr() As String
         ' ComboBox2 and ComboBox3 take ComboBox1's list before saved values are put into them.

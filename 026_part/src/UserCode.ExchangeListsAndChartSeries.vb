@@ -141,15 +141,13 @@ Partial Public Module UserCode
     End Sub
 
     Public Sub Click_0c3a8e69(e As ControlEventArgs)
-        Dim a As String
         Tables("候选值_Table1").AddNew()
         Functions.Execute("KeyToDb", Tables("候选值_Table1"), e.Form.Controls("TextBox1").Text)
         ' The new row is stored in Vars("r") before the editor opens, so the editor can read it.
         Vars("r") = Tables("候选值_Table1").Current
-        a = Vars("ColName")
         ' String.Contains does a substring test, so any column name found anywhere in this text
         ' opens 单值.
-        If "区域,报型,来源地,叠次种类,版块种类,发布形式".Contains(a) Then
+        If "区域,报型,来源地,叠次种类,版块种类,发布形式".Contains(Vars("ColName")) Then
             Forms("单值").Open
         Else
             Forms(Vars("ColName")).Open()

@@ -14,9 +14,9 @@ Partial Public Module UserCode
         '增加项目
         Dim tv = CType(e.Form.Controls("TreeView1"), Foxtable.WinForm.TreeView)
         tv.Select()
-        If tv.SelectedNode.Level = 0 And "fz,jc,xl".Contains(CType(tv.SelectedNode, Foxtable.CustomTreeNodeProperty).Name) Then
+        If tv.SelectedNode.Level = 0 And "fz,jc,xl".Contains(tv.SelectedNode.Name) Then
             ProjectConfig.SaveConfigValue("tjly", "新增")
-            Select Case CType(tv.SelectedNode, Foxtable.CustomTreeNodeProperty).Name
+            Select Case tv.SelectedNode.Name
                 Case "fz"
                     Forms("分组统计").Open()
                 Case "jc"
@@ -88,12 +88,12 @@ Partial Public Module UserCode
             End If
             Dim GroupNode As Foxtable.WinForm.TreeNode
             If tag = "新增" Then
-                GroupNode = CType(Forms("输出").Controls("TreeView1").SelectedNode, Foxtable.WinForm.TreeNode)
+                GroupNode = Forms("输出").Controls("TreeView1").SelectedNode
             Else
-                GroupNode = CType(Forms("输出").Controls("TreeView1").SelectedNode.ParentNode, Foxtable.WinForm.TreeNode)
+                GroupNode = Forms("输出").Controls("TreeView1").SelectedNode.ParentNode
             End If
             For Each tn As Foxtable.WinForm.TreeNode In GroupNode.Nodes
-                If CType(tn, Foxtable.CustomTreeNodeProperty).Text = e.Form.Controls("TextBox3").Value AndAlso (tag = "新增" Or Forms("输出").Controls("TreeView1").SelectedNode.Text <> e.Form.Controls("TextBox3").Value) Then
+                If tn.Text = e.Form.Controls("TextBox3").Value AndAlso (tag = "新增" Or Forms("输出").Controls("TreeView1").SelectedNode.Text <> e.Form.Controls("TextBox3").Value) Then
                     MessageBox.Show("保存的项目名称不能与现有的重复, 请重新设置! ", "信息提示", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Warning)
                     Exit Sub
                 End If

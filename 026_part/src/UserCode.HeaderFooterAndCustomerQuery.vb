@@ -81,11 +81,10 @@ Partial Public Module UserCode
             Dim tempstr As String() = BetweenStr.Split(New Char() {","c})
             Dim Andstr As String : Andstr = ""
             For Each item As String In tempstr
-                Dim Currstr As String = item
                 If "品牌,广告主".Contains(ColName) Then
-                    Andstr = Andstr & " or" & " " & ColName & " like " & "'%" & Currstr & "%'"
+                    Andstr = Andstr & " or" & " " & ColName & " like " & "'%" & item & "%'"
                 Else
-                    Andstr = Andstr & " or" & " " & ColName & "=" & "'" & Currstr & "'"
+                    Andstr = Andstr & " or" & " " & ColName & "=" & "'" & item & "'"
                 End If
             Next
             Str = Str & " and (" & Andstr.Remove(0, 4) & ")"
@@ -104,7 +103,7 @@ Partial Public Module UserCode
         End If
         RibbonMenu.StatusBar.Message2 = "正在查询, 请稍候...".PadLeft(30)
         Application.DoEvents()
-        Dim dtab As Foxtable.DataTable = CType(GlobalProperties.Functions.Execute("Data", "Select distinct " & Value & " from YS_广告数据 where " & Str), Foxtable.DataTable)
+        Dim dtab As Foxtable.DataTable = GlobalProperties.Functions.Execute("Data", "Select distinct " & Value & " from YS_广告数据 where " & Str)
         RibbonMenu.StatusBar.Reset()
         If dtab.DataRows.Count > 0 Then
             e.Form.Controls("TabControl1").TabPages(2).Enabled = True
@@ -163,11 +162,11 @@ Partial Public Module UserCode
     End Sub
 
     Public Sub KeyDown_11405a86(ByVal e As Foxtable.ControlKeyEventArgs)
-        If CType(e, KeyEventArgs).KeyCode = Keys.Up Then
+        If e.KeyCode = Keys.Up Then
             e.Form.Controls("TextBox4").Select()
         End If
-        If CType(e, KeyEventArgs).Control = True Then
-            Select Case CType(e, KeyEventArgs).KeyCode
+        If e.Control = True Then
+            Select Case e.KeyCode
                 Case Keys.D1 : e.Sender.SelectedText = "Ⅰ"
                 Case Keys.D2 : e.Sender.SelectedText = "Ⅱ"
                 Case Keys.D3 : e.Sender.SelectedText = "Ⅲ"

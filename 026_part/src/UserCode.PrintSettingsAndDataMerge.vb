@@ -279,8 +279,7 @@ Partial Public Module UserCode
         e.Form.Controls("TextBox1").Value = str(8).Substring(str(8).IndexOf("=") + 1)  '图表标题内容
         Dim CSTZ As String = str(9).Substring(str(9).IndexOf("=") + 1)  '图表标题字体设置 宋体,28,1
         If CSTZ <> "" Then
-            Dim lstZTXX As String = CSTZ
-            Dim arrZTXX() As String = lstZTXX.Split(",")
+            Dim arrZTXX() As String = CSTZ.Split(",")
             Dim strZT As String = arrZTXX(0)
             Dim intZTDX As Integer = CType(arrZTXX(1), Integer)
             Dim fntDZTZ As FontStyle = CType(arrZTXX(2), FontStyle)
@@ -292,8 +291,7 @@ Partial Public Module UserCode
         e.Form.Controls("TextBox4").Value = str(12).Substring(str(12).IndexOf("=") + 1)  '注释内容
         Dim PZTZ As String = str(13).Substring(str(13).IndexOf("=") + 1)  '批注字体设置 宋体,28,1
         If PZTZ <> "" Then
-            Dim lstZTXX As String = PZTZ
-            Dim arrZTXX() As String = lstZTXX.Split(",")
+            Dim arrZTXX() As String = PZTZ.Split(",")
             Dim strZT As String = arrZTXX(0)
             Dim intZTDX As Integer = CType(arrZTXX(1), Integer)
             Dim fntDZTZ As FontStyle = CType(arrZTXX(2), FontStyle)

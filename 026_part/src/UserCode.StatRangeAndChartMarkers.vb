@@ -60,7 +60,7 @@ Partial Public Module UserCode
         '准备查询条件
         For I As Integer = 0 To 1
             ' Start and end dates, in that order, each followed by the "ㄉ" separator.
-            PeriodText = PeriodText & e.Form.Controls("DateTimePicker" & CInt(I + 1)).Value & "ㄉ"
+            PeriodText = PeriodText & e.Form.Controls("DateTimePicker" & (I + 1)).Value & "ㄉ"
         Next
         PeriodText &= e.Form.Controls("ComboBox1").Value
 
@@ -89,7 +89,7 @@ Partial Public Module UserCode
 
         ' Only the part of G1 before the first "§" is kept and everything after it is replaced, so
         ' "P§old" becomes "P§new". If G1 has no "§", the whole old value is kept in front.
-        OldG1 = CStr(Tables("_查询")(0, "G1"))
+        OldG1 = Tables("_查询")(0, "G1")
         If OldG1 > "" Then
             arr = OldG1.Split("§")
             Settings = arr(0) + Settings
@@ -116,9 +116,7 @@ Partial Public Module UserCode
         If rows.Count = 0 Then
             System.Windows.Forms.MessageBox.Show("请先勾选需要修改的行业! ", "信息提示", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Exclamation)
         Else
-            Dim dr As DialogResult
-            dr = MessageBox.Show("确认所有选择的行业都要进行广告扫描吗? ", "信息提示", MessageBoxButtons.OKCancel, MessageBoxIcon.Question)
-            If dr = DialogResult.OK Then
+            If MessageBox.Show("确认所有选择的行业都要进行广告扫描吗? ", "信息提示", MessageBoxButtons.OKCancel, MessageBoxIcon.Question) = DialogResult.OK Then
                 For Each r As Row In rows
                     ' The value 1 marks each checked industry for ad scanning. It is written only
                     ' after the user confirms.

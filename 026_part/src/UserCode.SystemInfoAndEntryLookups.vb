@@ -30,9 +30,9 @@ Partial Public Module UserCode
 		If TreeView1.SelectedNode.Level = 1 Then
 			' Only children of the three custom-statistics groups (parent names fz, jc, xl) reach
 			' the delete prompt; any other node falls through to a warning.
-			If ("fz,jc,xl").Contains(CType(TreeView1.SelectedNode.ParentNode,CustomTreeNodeProperty).Name) Then
-				If System.Windows.Forms.MessageBox.Show("确认要删除【" & CType(TreeView1.SelectedNode,CustomTreeNodeProperty).Text & "】吗 ? ","删除提示", MessageBoxButtons.OKCancel,MessageBoxIcon.Question) = DialogResult.OK Then
-					Select Case CType(TreeView1.SelectedNode.ParentNode,CustomTreeNodeProperty).Name
+			If ("fz,jc,xl").Contains(TreeView1.SelectedNode.ParentNode.Name) Then
+				If System.Windows.Forms.MessageBox.Show("确认要删除【" & TreeView1.SelectedNode.Text & "】吗 ? ","删除提示", MessageBoxButtons.OKCancel,MessageBoxIcon.Question) = DialogResult.OK Then
+					Select Case TreeView1.SelectedNode.ParentNode.Name
 						Case "fz"
 							FileName = "FztjList.Txt"
 						Case "jc"

@@ -108,7 +108,6 @@ End If
        Dim dt As Foxtable.DataTable
        Dim where As String
        Dim s() As String
-       Dim n
        Dim tc As Foxtable.WinForm.TabControl
        Dim tpCode, tpOther, tpIndustry As Foxtable.WinForm.TabPage
        
@@ -145,7 +144,7 @@ End If
 
           ' Single quotes are doubled so the names can sit inside SQL string literals.
           where = "区域 = '" & s(0).Replace("'", "''") & "' And 媒体名称 = '" & s(1).Replace("'", "''") & "' And 价格体系 = '" & s(2).Replace("'", "''") &"'"
-          tc = CType(e.Form.Controls("TabControl1"), Foxtable.WinForm.TabControl)
+          tc = e.Form.Controls("TabControl1")
           tpCode = tc.TabPages(0)
           tpOther = tc.TabPages(1)
           tpIndustry = tc.TabPages(2)
@@ -159,8 +158,7 @@ End If
                     ' On the first visit to a price system, every row of 采集_行业列表 is copied in with
                     ' 扣率 0 and 图片 0.
                     If dt.DataRows.Count = 0 Then
-                        n = "insert into 采集_行业设置(区域,媒体名称,价格体系,一级行业,二级行业,三级行业,扣率,图片) select '" & s(0).Replace("'", "''") & "' as 区域,'" & s(1).Replace("'", "''") & "' as 媒体名称,'" & s(2).Replace("'", "''") & "' as 价格体系,一级行业,二级行业,三级行业,0 as 扣率,0 as 图片 from 采集_行业列表"
-                              Functions.Execute("Command", n)
+                        Functions.Execute("Command", "insert into 采集_行业设置(区域,媒体名称,价格体系,一级行业,二级行业,三级行业,扣率,图片) select '" & s(0).Replace("'", "''") & "' as 区域,'" & s(1).Replace("'", "''") & "' as 媒体名称,'" & s(2).Replace("'", "''") & "' as 价格体系,一级行业,二级行业,三级行业,0 as 扣率,0 as 图片 from 采集_行业列表")
 
              End if
 
