@@ -176,24 +176,24 @@ Partial Public Module UserCode
 
 
     Public Sub AfterLoad_201d9b9c(ByVal e As Foxtable.FormEventArgs)
-        Dim str0 As String, str1 As String, nu1 As Integer
+        Dim ValueCols As String, CategoryCols As String, ColNo As Integer
 
         For Each col1 As Foxtable.Col In CurrentTable.Cols
             If col1.Visible Then
-                nu1 = nu1 + 1
+                ColNo = ColNo + 1
                 If col1.DataCol.IsNumeric Then
-                    str0 = str0 & "|" & "(" & nu1 & ")" & col1.Caption
+                    ValueCols = ValueCols & "|" & "(" & ColNo & ")" & col1.Caption
                 Else
-                    str1 = str1 & "|" & "(" & nu1 & ")" & col1.Caption
+                    CategoryCols = CategoryCols & "|" & "(" & ColNo & ")" & col1.Caption
                 End If
             End If
         Next
 
-        If str0 > "" Then
-            e.Form.Controls("CheckedComboBox1").ComboList = str0.Trim("|"c)
+        If ValueCols > "" Then
+            e.Form.Controls("CheckedComboBox1").ComboList = ValueCols.Trim("|"c)
         End If
-        If str1 > "" Then
-            e.Form.Controls("CheckedComboBox2").ComboList = str1.Trim("|"c)
+        If CategoryCols > "" Then
+            e.Form.Controls("CheckedComboBox2").ComboList = CategoryCols.Trim("|"c)
         End If
     End Sub
 

@@ -13,28 +13,28 @@ Partial Public Module UserCode
     ''' </summary>
     ''' <param name="e">事件参数</param>
     Public Sub Click_7fb18f8b(ByVal e As Foxtable.ControlEventArgs)
-        Dim cz As Integer
+        Dim iPaperCode As Integer
 
         Select Case e.Form.Controls("ComboBox1").Value
             Case "A2"
-                cz = 66
+                iPaperCode = 66
             Case "A3"
-                cz = 8
+                iPaperCode = 8
             Case "A4"
-                cz = 9
+                iPaperCode = 9
             Case "A5"
-                cz = 11
+                iPaperCode = 11
             Case "B4"
-                cz = 12
+                iPaperCode = 12
             Case "B5"
-                cz = 13
+                iPaperCode = 13
             Case "自定义"
-                cz = 0
+                iPaperCode = 0
         End Select
 
         Dim Path As String = ProjectPath + "Net\PageSetup.Txt" '保存参数文件位置
         Dim str() As String = FileSys.ReadAllText(Path).Split(vbCrLf)
-        str(0) = "纸张=" & cz
+        str(0) = "纸张=" & iPaperCode
         str(1) = vbLf + "宽度=" & CDbl(e.Form.Controls("NumericComboBox1").Value)
         str(2) = vbLf + "高度=" & CDbl(e.Form.Controls("NumericComboBox2").Value)
         str(3) = vbLf + "横向打印=" & e.Form.Controls("RadioButton2").Checked

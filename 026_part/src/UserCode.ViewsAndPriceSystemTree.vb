@@ -9,7 +9,7 @@ Dim T As Foxtable.Table
 Dim Cols(),rcols() As String
 Dim Col As Foxtable.Col
 Dim r As Foxtable.Row
-Dim cs As String
+Dim SkipCols As String
 Dim i As Integer
 
   '将 "EmptyArea" 设置为白色背景
@@ -18,29 +18,29 @@ DataTables("视图_Table1").SysStyles("EmptyArea").BackColor = Color.White
 ' Add mode lists every column of the source table. Any other value of YN2 is a saved view, which
 ' is parsed below.
 If Vars("YN2")="新增" Then'当操作新增时才添加所有默认行，编辑时只读取原有数据行，不新增字段
-    cs="" '无视字段
+    SkipCols="" '无视字段
     Select Case Vars("YN1")
         Case "【数据录入】视图管理"
             T = Tables("_录入")
-            cs="区域,媒体名称,日期,星期,备注,ID" '无视字段
+            SkipCols="区域,媒体名称,日期,星期,备注,ID" '无视字段
         Case "【编辑审核】视图管理"
             T = Tables("编辑审核主窗口_Table1")
-            cs="备注,ID" '无视字段
+            SkipCols="备注,ID" '无视字段
         Case "【广告查询】视图管理"
             T = Tables("查询窗口_Table1")
-            cs="备注,ID" '无视字段
+            SkipCols="备注,ID" '无视字段
         Case "【版面查询】视图管理"
             T = Tables("查询窗口_Table2")
         Case "【客户查询】视图管理"
             T = Tables("查询窗口_Table4")
-            cs="备注,ID" '无视字段
+            SkipCols="备注,ID" '无视字段
         Case "【图表查询】视图管理"
             T = Tables("输出_Table1")
     End Select
 
     For Each Col In T.Cols
-        ' A column is skipped when its whole name is one of the names listed in cs.
-        If Not ("," & cs & ",").Contains("," & col.name & ",")Then
+        ' A column is skipped when its whole name is one of the names listed in SkipCols.
+        If Not ("," & SkipCols & ",").Contains("," & col.name & ",")Then
             Tables("视图_Table1").AddNew
             Tables("视图_Table1").Current("字段名称") = Col.Name
             Tables("视图_Table1").Current("显示名称") = Col.Name 
