@@ -18,7 +18,6 @@ Namespace Foxtable
 
     Public Enum JoinModeEnum
         Inner
-        InnerJoin = Inner
     End Enum
 
     ''' <summary>A group of a builder: a field (optionally split by a date part) or an expression, and the column it gives.</summary>
@@ -436,7 +435,7 @@ Namespace Foxtable
             Dim mean As Double = nums.Average()
             Dim sq As Double = nums.Sum(Function(x) (x - mean) ^ 2)
             Select Case k
-                Case "Average", "Avg" : Return mean
+                Case "Average" : Return mean
                 Case "Max" : Return nums.Max()
                 Case "Min" : Return nums.Min()
                 Case "Var" : Return If(nums.Count > 1, sq / (nums.Count - 1), CObj(DBNull.Value))

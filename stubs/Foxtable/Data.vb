@@ -392,7 +392,6 @@ Namespace Foxtable
         Average
         Max
         Min
-        Avg
         CumulativeSum
         Std
         StdPop

@@ -93,13 +93,3 @@ Namespace Foxtable
     End Module
 
 End Namespace
-
-Namespace Foxtable
-
-    ''' <summary>What a tree node shows: its name and text.</summary>
-    Public MustInherit Class CustomTreeNodeProperty
-        Public MustOverride Property Name As String
-        Public MustOverride Property Text As String
-    End Class
-
-End Namespace

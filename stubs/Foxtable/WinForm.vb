@@ -865,7 +865,6 @@ Namespace Foxtable.WinForm
 
     ''' <summary>A node of a tree view, over a System.Windows.Forms node; its Name is its own text unless set.</summary>
     Public Class TreeNode
-        Inherits CustomTreeNodeProperty
         Public ReadOnly Base As SWF.TreeNode
         Public Sub New(ByVal node As SWF.TreeNode)
             Base = node
@@ -877,7 +876,7 @@ Namespace Foxtable.WinForm
             node.Tag = w
             Return w
         End Function
-        Public Overrides Property Name As String
+        Public Property Name As String
             Get
                 Return If(Base.Name = "", Base.Text, Base.Name)
             End Get
@@ -885,7 +884,7 @@ Namespace Foxtable.WinForm
                 Base.Name = v
             End Set
         End Property
-        Public Overrides Property Text As String
+        Public Property Text As String
             Get
                 Return Base.Text
             End Get
