@@ -37,7 +37,7 @@ Partial Public Module UserCode
         ' width, height, orientation, then top, bottom, left and right margins.
         Dim strs() As String = sText.Split(ChrW(13)) '换行符
 
-        '纸张宽度
+        '纸张
         Dim iPaperCode As Integer = strs(0).Substring(strs(0).IndexOf("=") + 1)
         Dim sPaper As String  '纸张
         ' Maps the stored paper code to the name shown in ComboBox1; only the listed codes set a
