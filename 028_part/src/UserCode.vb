@@ -5,9 +5,9 @@ Public Module UserCode
 
 
     ''' <summary>
-    ''' 当前单元格所在行修改后，或所在行、列发生变化后，On ERP服务器端触发此事件。
+    ''' 当前单元格所在行修改后，或所在行、列发生变化后，触发此事件。
     ''' </summary>
-    ''' <param name="e">包含事件数据的<see cref="Foxtable.TableEventArgs Class|TableEventArgs"/>对象。</param>
+    ''' <param name="e">包含事件数据的<see cref="Foxtable.TableEventArgs"/>对象。</param>
     Public Sub CurrentChanged(ByVal e As TableEventArgs)
         Dim dr As Row = e.Table.Current
         Dim isLinked As Boolean
