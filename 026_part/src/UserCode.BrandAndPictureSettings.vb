@@ -9,7 +9,7 @@ Imports System.Drawing
 Imports System.Drawing.Drawing2D
 Imports System.Drawing.Imaging
 
-Public Module UserCode
+Partial Public Module UserCode
 
     Public Sub AfterLoad_d88a8d27(ByVal e As Foxtable.FormEventArgs)
         Dim b() As String

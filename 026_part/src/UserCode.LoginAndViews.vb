@@ -2,7 +2,7 @@ Option Compare Text
 
 Imports Foxtable
 
-Public Module UserCode
+Partial Public Module UserCode
     Public Sub Click_8acac327(ByVal e As Foxtable.ControlEventArgs)
 
 
