@@ -25,7 +25,7 @@ Partial Public Module UserCode
         Dim StyleL As XLS.Style  '文本样式
         Dim sheet As XLS.Sheet '表格
         Dim style_title1, style_title2 As XLS.Style '标题样式
-        Dim pageN, cyc, MarginL As Integer
+        Dim sheetRow, cyc, MarginL As Integer
         Dim total As Double
         Dim colStr, RowC, RowN, strCols As String()
         Dim ss, ss1, region, media As String
@@ -183,10 +183,10 @@ Partial Public Module UserCode
         Application.DoEvents()
         filString = "select top 10 一级行业,Round(sum(面积)/840,2) as 占版数,Round(sum(推算费用)/10000,2) as 推算费用 from YS_广告数据 where 一级行业<>'其它行业' and " & filtr & " group by 一级行业 order by 推算费用 Desc"
         dtb.Fill(filString, "cx", True)
-        pageN = 30
-        sheet.MergeCell(pageN, 0, 1, 9)
-        sheet(pageN, 0).Value = "图2  广告投放量最高的前10个行业"
-        sheet(pageN, 0).Style = style_title2
+        sheetRow = 30
+        sheet.MergeCell(sheetRow, 0, 1, 9)
+        sheet(sheetRow, 0).Value = "图2  广告投放量最高的前10个行业"
+        sheet(sheetRow, 0).Style = style_title2
         chart2 = New ChartBuilder
         chart2.DataSource = "电子报告_Table1"
         chart2.ChartType = ChartTypeEnum.Bar
@@ -204,9 +204,9 @@ Partial Public Module UserCode
         chart2.AxisY2.Text = "广告占版数"
         chart2.PrintWidth = 162
         chart2.PrintHeight = 110
-        sheet(pageN + 1, 0).Value = New XLS.Picture(chart2.GetImage())
-        pageN = pageN + 25
-        sheet.Rows(pageN).PageBreak = True
+        sheet(sheetRow + 1, 0).Value = New XLS.Picture(chart2.GetImage())
+        sheetRow = sheetRow + 25
+        sheet.Rows(sheetRow).PageBreak = True
 
         e.Form.Controls("Label4").Text = "正在生成 [地市级党报排名] ..."
         Application.DoEvents()
@@ -214,10 +214,10 @@ Partial Public Module UserCode
         Filtr1 = "(select 区域,媒体名称,sum(推算费用) as B From Ys_广告数据 where " & filtr & " group by 区域,媒体名称) B"
         Filtr2 = "select B.区域,B.媒体名称,Round(B/10000,2) as 推算费用,Round(B/A*100,2) as 占 from " & filString & Filtr1 & " where A.区域=B.区域 order by B Desc"
         dtb.Fill(Filtr2, "cx", True)
-        pageN = pageN + 1
-        sheet.MergeCell(pageN, 0, 1, 9)
-        sheet(pageN, 0).Value = "图3  地市级党报广告收入排名"
-        sheet(pageN, 0).Style = style_title2
+        sheetRow = sheetRow + 1
+        sheet.MergeCell(sheetRow, 0, 1, 9)
+        sheet(sheetRow, 0).Value = "图3  地市级党报广告收入排名"
+        sheet(sheetRow, 0).Style = style_title2
         chart3 = New ChartBuilder
         chart3.DataSource = "电子报告_Table1"
         chart3.DataFilter = "媒体名称='东莞日报' or 媒体名称='佛山日报' or 媒体名称='中山日报' or 媒体名称='惠州日报' or 媒体名称='江门日报' or 媒体名称='珠海特区报'"
@@ -236,14 +236,14 @@ Partial Public Module UserCode
         chart3.AxisY2.Text = "在当地占份额%"
         chart3.PrintWidth = 162
         chart3.PrintHeight = 118
-        sheet(pageN + 1, 0).Value = New XLS.Picture(chart3.GetImage())
+        sheet(sheetRow + 1, 0).Value = New XLS.Picture(chart3.GetImage())
 
         e.Form.Controls("Label4").Text = "正在生成 [地市级都市报排名] ..."
         Application.DoEvents()
-        pageN = pageN + 29
-        sheet.MergeCell(pageN, 0, 1, 9)
-        sheet(pageN, 0).Value = "图4  地市级都市报广告收入排名"
-        sheet(pageN, 0).Style = style_title2
+        sheetRow = sheetRow + 29
+        sheet.MergeCell(sheetRow, 0, 1, 9)
+        sheet(sheetRow, 0).Value = "图4  地市级都市报广告收入排名"
+        sheet(sheetRow, 0).Style = style_title2
         chart4 = New ChartBuilder
         chart4.DataSource = "电子报告_Table1"
         chart4.DataFilter = "媒体名称='东莞时报' or 媒体名称='珠江商报' or 媒体名称='珠江时报' or 媒体名称='东江时报' or 媒体名称='中山商报' or 媒体名称='珠江晚报'"
@@ -262,16 +262,16 @@ Partial Public Module UserCode
         chart4.AxisY2.Text = "在当地占份额%"
         chart4.PrintWidth = 162
         chart4.PrintHeight = 118
-        sheet(pageN + 1, 0).Value = New XLS.Picture(chart4.GetImage())
-        pageN = pageN + 28
-        sheet.Rows(pageN).PageBreak = True
+        sheet(sheetRow + 1, 0).Value = New XLS.Picture(chart4.GetImage())
+        sheetRow = sheetRow + 28
+        sheet.Rows(sheetRow).PageBreak = True
 
         e.Form.Controls("Label4").Text = "正在生成 [广州日报各地排名] ..."
         Application.DoEvents()
-        pageN = pageN + 1
-        sheet.MergeCell(pageN, 0, 1, 9)
-        sheet(pageN, 0).Value = "图5  广州日报各地广告竞争力分析"
-        sheet(pageN, 0).Style = style_title2
+        sheetRow = sheetRow + 1
+        sheet.MergeCell(sheetRow, 0, 1, 9)
+        sheet(sheetRow, 0).Value = "图5  广州日报各地广告竞争力分析"
+        sheet(sheetRow, 0).Style = style_title2
         chart5 = New ChartBuilder
         chart5.DataSource = "电子报告_Table1"
         chart5.DataFilter = "媒体名称='广州日报'"
@@ -290,14 +290,14 @@ Partial Public Module UserCode
         chart5.AxisY2.Text = "在当地占份额%"
         chart5.PrintWidth = 162
         chart5.PrintHeight = 118
-        sheet(pageN + 1, 0).Value = New XLS.Picture(chart5.GetImage())
+        sheet(sheetRow + 1, 0).Value = New XLS.Picture(chart5.GetImage())
 
         e.Form.Controls("Label4").Text = "正在生成 [南方都市报各地排名] ..."
         Application.DoEvents()
-        pageN = pageN + 29
-        sheet.MergeCell(pageN, 0, 1, 9)
-        sheet(pageN, 0).Value = "图6  南方都市报各地广告竞争力分析"
-        sheet(pageN, 0).Style = style_title2
+        sheetRow = sheetRow + 29
+        sheet.MergeCell(sheetRow, 0, 1, 9)
+        sheet(sheetRow, 0).Value = "图6  南方都市报各地广告竞争力分析"
+        sheet(sheetRow, 0).Style = style_title2
         chart6 = New ChartBuilder
         chart6.DataSource = "电子报告_Table1"
         chart6.DataFilter = "媒体名称='南方都市报'"
@@ -316,16 +316,16 @@ Partial Public Module UserCode
         chart6.AxisY2.Text = "在当地占份额%"
         chart6.PrintWidth = 162
         chart6.PrintHeight = 118
-        sheet(pageN + 1, 0).Value = New XLS.Picture(chart6.GetImage())
-        pageN = pageN + 28
-        sheet.Rows(pageN).PageBreak = True
+        sheet(sheetRow + 1, 0).Value = New XLS.Picture(chart6.GetImage())
+        sheetRow = sheetRow + 28
+        sheet.Rows(sheetRow).PageBreak = True
 
         e.Form.Controls("Label4").Text = "正在生成 [羊城晚报各地排名] ..."
         Application.DoEvents()
-        pageN = pageN + 1
-        sheet.MergeCell(pageN, 0, 1, 9)
-        sheet(pageN, 0).Value = "图7  羊城晚报各地广告竞争力分析"
-        sheet(pageN, 0).Style = style_title2
+        sheetRow = sheetRow + 1
+        sheet.MergeCell(sheetRow, 0, 1, 9)
+        sheet(sheetRow, 0).Value = "图7  羊城晚报各地广告竞争力分析"
+        sheet(sheetRow, 0).Style = style_title2
         chart7 = New ChartBuilder
         chart7.DataSource = "电子报告_Table1"
         chart7.DataFilter = "媒体名称='羊城晚报'"
@@ -344,14 +344,14 @@ Partial Public Module UserCode
         chart7.AxisY2.Text = "在当地占份额%"
         chart7.PrintWidth = 162
         chart7.PrintHeight = 118
-        sheet(pageN + 1, 0).Value = New XLS.Picture(chart7.GetImage())
+        sheet(sheetRow + 1, 0).Value = New XLS.Picture(chart7.GetImage())
 
         e.Form.Controls("Label4").Text = "正在生成 [南方日报各地排名] ..."
         Application.DoEvents()
-        pageN = pageN + 29
-        sheet.MergeCell(pageN, 0, 1, 9)
-        sheet(pageN, 0).Value = "图8  南方日报各地广告竞争力分析"
-        sheet(pageN, 0).Style = style_title2
+        sheetRow = sheetRow + 29
+        sheet.MergeCell(sheetRow, 0, 1, 9)
+        sheet(sheetRow, 0).Value = "图8  南方日报各地广告竞争力分析"
+        sheet(sheetRow, 0).Style = style_title2
         chart8 = New ChartBuilder
         chart8.DataSource = "电子报告_Table1"
         chart8.DataFilter = "媒体名称='南方日报'"
@@ -370,16 +370,16 @@ Partial Public Module UserCode
         chart8.AxisY2.Text = "在当地占份额%"
         chart8.PrintWidth = 162
         chart8.PrintHeight = 118
-        sheet(pageN + 1, 0).Value = New XLS.Picture(chart8.GetImage())
-        pageN = pageN + 28
-        sheet.Rows(pageN).PageBreak = True
+        sheet(sheetRow + 1, 0).Value = New XLS.Picture(chart8.GetImage())
+        sheetRow = sheetRow + 28
+        sheet.Rows(sheetRow).PageBreak = True
 
         e.Form.Controls("Label4").Text = "正在生成 [新快报各地排名] ..."
         Application.DoEvents()
-        pageN = pageN + 1
-        sheet.MergeCell(pageN, 0, 1, 9)
-        sheet(pageN, 0).Value = "图9  新快报各地广告竞争力分析"
-        sheet(pageN, 0).Style = style_title2
+        sheetRow = sheetRow + 1
+        sheet.MergeCell(sheetRow, 0, 1, 9)
+        sheet(sheetRow, 0).Value = "图9  新快报各地广告竞争力分析"
+        sheet(sheetRow, 0).Style = style_title2
         chart9 = New ChartBuilder
         chart9.DataSource = "电子报告_Table1"
         chart9.DataFilter = "媒体名称='新快报'"
@@ -398,14 +398,14 @@ Partial Public Module UserCode
         chart9.AxisY2.Text = "在当地占份额%"
         chart9.PrintWidth = 162
         chart9.PrintHeight = 118
-        sheet(pageN + 1, 0).Value = New XLS.Picture(chart9.GetImage())
+        sheet(sheetRow + 1, 0).Value = New XLS.Picture(chart9.GetImage())
 
         e.Form.Controls("Label4").Text = "正在生成 [信息时报各地排名] ..."
         Application.DoEvents()
-        pageN = pageN + 29
-        sheet.MergeCell(pageN, 0, 1, 9)
-        sheet(pageN, 0).Value = "图10  信息时报各地广告竞争力分析"
-        sheet(pageN, 0).Style = style_title2
+        sheetRow = sheetRow + 29
+        sheet.MergeCell(sheetRow, 0, 1, 9)
+        sheet(sheetRow, 0).Value = "图10  信息时报各地广告竞争力分析"
+        sheet(sheetRow, 0).Style = style_title2
         chart10 = New ChartBuilder
         chart10.DataSource = "电子报告_Table1"
         chart10.DataFilter = "媒体名称='信息时报'"
@@ -424,19 +424,19 @@ Partial Public Module UserCode
         chart10.AxisY2.Text = "在当地占份额%"
         chart10.PrintWidth = 162
         chart10.PrintHeight = 118
-        sheet(pageN + 1, 0).Value = New XLS.Picture(chart10.GetImage())
-        pageN = pageN + 28
-        sheet.Rows(pageN).PageBreak = True
+        sheet(sheetRow + 1, 0).Value = New XLS.Picture(chart10.GetImage())
+        sheetRow = sheetRow + 28
+        sheet.Rows(sheetRow).PageBreak = True
 
         e.Form.Controls("Label4").Text = "正在生成 [房地产投放媒体] ..."
         Application.DoEvents()
         filString = "select top 10 媒体名称,sum(推算费用) as 推算费用 from ys_广告数据 where 一级行业='房地产' and " & filtr & " group by 媒体名称 order by 推算费用 Desc"
         dtb.Fill(filString, "cx", True)
         If dtb.Rows.Count > 0 Then total = dtb.DataTable.Compute("sum(推算费用)")
-        pageN = pageN + 1
-        sheet.MergeCell(pageN, 0, 1, 9)
-        sheet(pageN, 0).Value = "图11  房地产行业投放广告最多的前10位媒体"
-        sheet(pageN, 0).Style = style_title2
+        sheetRow = sheetRow + 1
+        sheet.MergeCell(sheetRow, 0, 1, 9)
+        sheet(sheetRow, 0).Value = "图11  房地产行业投放广告最多的前10位媒体"
+        sheet(sheetRow, 0).Style = style_title2
         chart11 = New ChartBuilder
         chart11.VisualEffect = True
         chart11.SeriesList.Clear()
@@ -451,17 +451,17 @@ Partial Public Module UserCode
         Next
         chart11.PrintWidth = 162
         chart11.PrintHeight = 118
-        sheet(pageN + 1, 0).Value = New XLS.Picture(chart11.GetImage())
+        sheet(sheetRow + 1, 0).Value = New XLS.Picture(chart11.GetImage())
 
         e.Form.Controls("Label4").Text = "正在生成 [汽车投放媒体] ..."
         Application.DoEvents()
         filString = "select top 10 媒体名称,sum(推算费用) as 推算费用 from ys_广告数据 where 一级行业='汽车' and " & filtr & " group by 媒体名称 order by 推算费用 Desc"
         dtb.Fill(filString, "cx", True)
         If dtb.Rows.Count > 0 Then total = dtb.DataTable.Compute("sum(推算费用)")
-        pageN = pageN + 29
-        sheet.MergeCell(pageN, 0, 1, 9)
-        sheet(pageN, 0).Value = "图12  汽车行业投放广告最多的前10位媒体"
-        sheet(pageN, 0).Style = style_title2
+        sheetRow = sheetRow + 29
+        sheet.MergeCell(sheetRow, 0, 1, 9)
+        sheet(sheetRow, 0).Value = "图12  汽车行业投放广告最多的前10位媒体"
+        sheet(sheetRow, 0).Style = style_title2
         chart12 = New ChartBuilder
         chart12.VisualEffect = True
         chart12.SeriesList.Clear()
@@ -476,9 +476,9 @@ Partial Public Module UserCode
         Next
         chart12.PrintWidth = 162
         chart12.PrintHeight = 118
-        sheet(pageN + 1, 0).Value = New XLS.Picture(chart12.GetImage())
-        pageN = pageN + 28
-        sheet.Rows(pageN).PageBreak = True
+        sheet(sheetRow + 1, 0).Value = New XLS.Picture(chart12.GetImage())
+        sheetRow = sheetRow + 28
+        sheet.Rows(sheetRow).PageBreak = True
 
         e.Form.Controls("Label4").Text = "正在生成 [叠版统计数据] ..."
         Application.DoEvents()
@@ -665,19 +665,19 @@ Partial Public Module UserCode
                     ss = "第九部分"
 
             End Select
-            pageN = pageN + 1
-            sheet.MergeCell(pageN, 0, 1, 9)
-            sheet(pageN, 0).Value = ss & "  " & regions(di) & "篇"
-            sheet(pageN, 0).Style = style_title1
+            sheetRow = sheetRow + 1
+            sheet.MergeCell(sheetRow, 0, 1, 9)
+            sheet(sheetRow, 0).Value = ss & "  " & regions(di) & "篇"
+            sheet(sheetRow, 0).Style = style_title1
             '同期条件
             datestr = "[日期]>='" & Stsdate & "' and [日期]<='" & Etsdate & "' and 区域='" & regions(di) & "'"
             datestr2 = "[日期]>='" & Stsdate2 & "' and [日期]<='" & Etsdate2 & "' and 区域='" & regions(di) & "'"
             datestr3 = "[日期]>='" & Stsdate3 & "' and [日期]<='" & Etsdate3 & "' and 区域='" & regions(di) & "'"
 
-            pageN = pageN + 2
-            sheet.MergeCell(pageN, 0, 1, 9)
-            sheet(pageN, 0).Value = "表1  广告占版及含金量分析"
-            sheet(pageN, 0).Style = style_title2
+            sheetRow = sheetRow + 2
+            sheet.MergeCell(sheetRow, 0, 1, 9)
+            sheet(sheetRow, 0).Value = "表1  广告占版及含金量分析"
+            sheet(sheetRow, 0).Style = style_title2
             '写入媒体
             TB1 = Tables("电子报告_Table1")
             TB1.Filter = "A2='" & regions(di) & "'"
@@ -686,40 +686,40 @@ Partial Public Module UserCode
             colStr = {"A1", "A1", "A1", "A3", "A4", "A5", "A6", "A10", "A12"}
             RowC = {"媒体名称", "", "", "总版数", "", "广告版数", "", "含金量(元/平方厘米)", ""}
             RowN = {"媒体名称", "", "", "出版期数", "期均版数", "占版数", "占版率", "全部版面", "广告版面"}
-            pageN = pageN + 2 '加2
-            sheet.MergeCell(pageN, 3, 1, 2)
-            sheet.MergeCell(pageN, 5, 1, 2)
-            sheet.MergeCell(pageN, 7, 1, 2)
-            sheet.MergeCell(pageN, 0, 2, 3)
-            sheet.Rows(pageN).Height = 22
-            sheet.Rows(pageN + 1).Height = 22
+            sheetRow = sheetRow + 2 '加2
+            sheet.MergeCell(sheetRow, 3, 1, 2)
+            sheet.MergeCell(sheetRow, 5, 1, 2)
+            sheet.MergeCell(sheetRow, 7, 1, 2)
+            sheet.MergeCell(sheetRow, 0, 2, 3)
+            sheet.Rows(sheetRow).Height = 22
+            sheet.Rows(sheetRow + 1).Height = 22
             For i As Integer = 0 To RowC.Length - 1
-                sheet(pageN, i).Value = RowC(i)
-                sheet(pageN, i).Style = style_Normal
-                sheet(pageN + 1, i).Value = RowN(i)
-                sheet(pageN + 1, i).Style = style_Normal
+                sheet(sheetRow, i).Value = RowC(i)
+                sheet(sheetRow, i).Style = style_Normal
+                sheet(sheetRow + 1, i).Value = RowN(i)
+                sheet(sheetRow + 1, i).Style = style_Normal
             Next
-            pageN = pageN + 1
+            sheetRow = sheetRow + 1
             RibbonMenu.StatusBar.ProgressBar.Maximum = TB1.Rows.Count
             For CountN As Integer = 0 To TB1.Rows.Count - 1
-                pageN = pageN + 1
-                sheet.Rows(pageN).Height = 22
+                sheetRow = sheetRow + 1
+                sheet.Rows(sheetRow).Height = 22
                 For I As Integer = 0 To colStr.Length - 1
-                    sheet(pageN, I).Value = TB1.Rows(CountN)(colStr(I))
+                    sheet(sheetRow, I).Value = TB1.Rows(CountN)(colStr(I))
                     If colStr(I) = "A6" Then
-                        sheet(pageN, I).Style = style_Sin_Number
+                        sheet(sheetRow, I).Style = style_Sin_Number
                     ElseIf TB1.Cols(colStr(I)).DataCol.IsNumeric And TB1.Cols(colStr(I)).DataCol.DataType.Name <> "Int32" Then
-                        sheet(pageN, I).Style = style_Sin_Complex
+                        sheet(sheetRow, I).Style = style_Sin_Complex
                     Else
-                        sheet(pageN, I).Style = StyleL
+                        sheet(sheetRow, I).Style = StyleL
                     End If
                     If TB1.Cols(colStr(I)).DataCol.IsNumeric = True Then
                         If TB1.Rows(CountN)(colStr(I)) = 0 Then
-                            sheet(pageN, I).Value = Nothing
+                            sheet(sheetRow, I).Value = Nothing
                         End If
                     End If
                 Next
-                sheet.MergeCell(pageN, 0, 1, 3)
+                sheet.MergeCell(sheetRow, 0, 1, 3)
             Next
 
             chart = New ChartBuilder
@@ -740,15 +740,15 @@ Partial Public Module UserCode
             chart.AxisY2.Text = "广告占版率"
             chart.PrintWidth = 162
             chart.PrintHeight = 118
-            pageN = pageN + 2
-            sheet(pageN, 0).Value = New XLS.Picture(chart.GetImage())
-            sheet.Rows(pageN + 25).PageBreak = True
+            sheetRow = sheetRow + 2
+            sheet(sheetRow, 0).Value = New XLS.Picture(chart.GetImage())
+            sheet.Rows(sheetRow + 25).PageBreak = True
 
             '报告第二部分
-            pageN = pageN + 27
-            sheet.MergeCell(pageN, 0, 1, 9)
-            sheet(pageN, 0).Value = "表2  媒体广告总量分析"
-            sheet(pageN, 0).Style = style_title2
+            sheetRow = sheetRow + 27
+            sheet.MergeCell(sheetRow, 0, 1, 9)
+            sheet(sheetRow, 0).Value = "表2  媒体广告总量分析"
+            sheet(sheetRow, 0).Style = style_title2
             gtb = New SQLGroupTableBuilder("tjb", "YS_广告数据")
             gtb.ConnectionName = "cx"
             '写入条件
@@ -792,40 +792,40 @@ Partial Public Module UserCode
                 RowC = {"媒体名称", "占版数", "", "", "广告额", "", ""}
                 RowN = {"", "占版数", "占总体", "同比", "万元", "占总体", "同比"}
             End If
-            pageN = pageN + 2
+            sheetRow = sheetRow + 2
             If cyc = 0 Or cyc = 2 Then
-                sheet.MergeCell(pageN, 1, 1, 4)
-                sheet.MergeCell(pageN, 5, 1, 4)
+                sheet.MergeCell(sheetRow, 1, 1, 4)
+                sheet.MergeCell(sheetRow, 5, 1, 4)
             Else
-                sheet.MergeCell(pageN, 1, 1, 3)
-                sheet.MergeCell(pageN, 4, 1, 3)
+                sheet.MergeCell(sheetRow, 1, 1, 3)
+                sheet.MergeCell(sheetRow, 4, 1, 3)
             End If
-            sheet.MergeCell(pageN, 0, 2, 1)
-            sheet.Rows(pageN).Height = 22
-            sheet.Rows(pageN + 1).Height = 22
+            sheet.MergeCell(sheetRow, 0, 2, 1)
+            sheet.Rows(sheetRow).Height = 22
+            sheet.Rows(sheetRow + 1).Height = 22
             For i As Integer = 0 To RowC.Length - 1
-                sheet(pageN, i).Value = RowC(i)
-                sheet(pageN, i).Style = style_Normal
-                sheet(pageN + 1, i).Value = RowN(i)
-                sheet(pageN + 1, i).Style = style_Normal
+                sheet(sheetRow, i).Value = RowC(i)
+                sheet(sheetRow, i).Style = style_Normal
+                sheet(sheetRow + 1, i).Value = RowN(i)
+                sheet(sheetRow + 1, i).Style = style_Normal
             Next
-            pageN = pageN + 1
+            sheetRow = sheetRow + 1
             For CountN As Integer = 0 To TB2.Rows.Count - 1
-                pageN = pageN + 1
-                sheet.Rows(pageN).Height = 22
+                sheetRow = sheetRow + 1
+                sheet.Rows(sheetRow).Height = 22
                 For I As Integer = 0 To colStr.Length - 1
-                    sheet(pageN, I).Style = StyleL
-                    sheet(pageN, I).Value = TB2.Rows(CountN)(colStr(I))
+                    sheet(sheetRow, I).Style = StyleL
+                    sheet(sheetRow, I).Value = TB2.Rows(CountN)(colStr(I))
                     If colStr(I).Contains("gpr") = True Or colStr(I).Contains("cle") = True Or colStr(I).Contains("stp") = True Then
-                        sheet(pageN, I).Style = style_Sin_Number
+                        sheet(sheetRow, I).Style = style_Sin_Number
                     ElseIf TB2.Cols(colStr(I)).DataCol.IsNumeric And TB2.Cols(colStr(I)).DataCol.DataType.Name <> "Int32" Then
-                        sheet(pageN, I).Style = style_Sin_Complex
+                        sheet(sheetRow, I).Style = style_Sin_Complex
                     Else
-                        sheet(pageN, I).Style = StyleL
+                        sheet(sheetRow, I).Style = StyleL
                     End If
                     If TB2.Cols(colStr(I)).DataCol.IsNumeric = True Then
                         If TB2.Rows(CountN)(colStr(I)) = 0 Then
-                            sheet(pageN, I).Value = Nothing
+                            sheet(sheetRow, I).Value = Nothing
                         End If
                     End If
                 Next
@@ -850,15 +850,15 @@ Partial Public Module UserCode
             chart2.AxisY2.Text = "占版数"
             chart2.PrintWidth = 162
             chart2.PrintHeight = 118
-            pageN = pageN + 2
-            sheet(pageN, 0).Value = New XLS.Picture(chart2.GetImage())
-            sheet.Rows(pageN + 25).PageBreak = True
+            sheetRow = sheetRow + 2
+            sheet(sheetRow, 0).Value = New XLS.Picture(chart2.GetImage())
+            sheet.Rows(sheetRow + 25).PageBreak = True
 
             '到第三个表
-            pageN = pageN + 27
-            sheet.MergeCell(pageN, 0, 1, 9)
-            sheet(pageN, 0).Value = "表3  行业广告在各媒体的投放版数分析"
-            sheet(pageN, 0).Style = style_title2
+            sheetRow = sheetRow + 27
+            sheet.MergeCell(sheetRow, 0, 1, 9)
+            sheet(sheetRow, 0).Value = "表3  行业广告在各媒体的投放版数分析"
+            sheet(sheetRow, 0).Style = style_title2
             ctb = New SQlCrossTableBuilder("tjb", "YS_广告数据")
             ctb.ConnectionName = "cx"
             '写入条件
@@ -882,42 +882,42 @@ Partial Public Module UserCode
             Next
             strb = strb.Trim(",")
             colStr = strb.Split(",")
-            pageN = pageN + 2
-            sheet.Rows(pageN).Height = 22
-            If colStr.Length < 9 Then sheet.MergeCell(pageN, 0, 1, 10 - colStr.Length)
+            sheetRow = sheetRow + 2
+            sheet.Rows(sheetRow).Height = 22
+            If colStr.Length < 9 Then sheet.MergeCell(sheetRow, 0, 1, 10 - colStr.Length)
             For i As Integer = 0 To 8
-                sheet(pageN, i).Style = style_Normal
+                sheet(sheetRow, i).Style = style_Normal
             Next
             For I As Integer = 0 To colStr.Length - 1
                 If I = 0 Then
-                    sheet(pageN, 0).Value = "行业类别"
-                    sheet(pageN, 0).Style = style_Normal
+                    sheet(sheetRow, 0).Value = "行业类别"
+                    sheet(sheetRow, 0).Style = style_Normal
                 Else
-                    sheet(pageN, I + 9 - colStr.Length).Value = colStr(I)
-                    sheet(pageN, I + 9 - colStr.Length).Style = style_Normal
+                    sheet(sheetRow, I + 9 - colStr.Length).Value = colStr(I)
+                    sheet(sheetRow, I + 9 - colStr.Length).Style = style_Normal
                 End If
             Next
 
             For CountN As Integer = 0 To TB3.Rows.Count - 1
-                pageN = pageN + 1
-                sheet.Rows(pageN).Height = 22
-                If colStr.Length < 9 Then sheet.MergeCell(pageN, 0, 1, 10 - colStr.Length)
+                sheetRow = sheetRow + 1
+                sheet.Rows(sheetRow).Height = 22
+                If colStr.Length < 9 Then sheet.MergeCell(sheetRow, 0, 1, 10 - colStr.Length)
                 For i As Integer = 0 To 8
-                    sheet(pageN, i).Style = StyleL
+                    sheet(sheetRow, i).Style = StyleL
                 Next
                 For I As Integer = 0 To colStr.Length - 1
                     strc = Functions.Execute("CtoN", TB3, colStr(I))
                     If I = 0 Then
-                        sheet(pageN, 0).Value = TB3.Rows(CountN)(strc)
+                        sheet(sheetRow, 0).Value = TB3.Rows(CountN)(strc)
                     Else
-                        sheet(pageN, I + 9 - colStr.Length).Value = TB3.Rows(CountN)(strc)
+                        sheet(sheetRow, I + 9 - colStr.Length).Value = TB3.Rows(CountN)(strc)
                         If TB3.Cols(strc).DataCol.IsNumeric = True Then
-                            sheet(pageN, I + 9 - colStr.Length).Style = style_Sin_Complex
+                            sheet(sheetRow, I + 9 - colStr.Length).Style = style_Sin_Complex
                             If TB3.Rows(CountN)(strc) = 0 Then
-                                sheet(pageN, I + 9 - colStr.Length).Value = Nothing
+                                sheet(sheetRow, I + 9 - colStr.Length).Value = Nothing
                             End If
                         Else
-                            sheet(pageN, I + 9 - colStr.Length).Style = StyleL
+                            sheet(sheetRow, I + 9 - colStr.Length).Style = StyleL
                         End If
                     End If
                 Next
@@ -945,14 +945,14 @@ Partial Public Module UserCode
             chart3.LegendCompass = CompassEnum.East
             chart3.PrintWidth = 162
             chart3.PrintHeight = 100
-            pageN = pageN + 1
-            sheet(pageN, 0).Value = New XLS.Picture(chart3.GetImage())
-            sheet.Rows(pageN + 23).PageBreak = True
+            sheetRow = sheetRow + 1
+            sheet(sheetRow, 0).Value = New XLS.Picture(chart3.GetImage())
+            sheet.Rows(sheetRow + 23).PageBreak = True
 
-            pageN = pageN + 24
-            sheet.MergeCell(pageN, 0, 1, 9)
-            sheet(pageN, 0).Value = "表4  行业广告在各媒体的投放额分析(万元)"
-            sheet(pageN, 0).Style = style_title2
+            sheetRow = sheetRow + 24
+            sheet.MergeCell(sheetRow, 0, 1, 9)
+            sheet(sheetRow, 0).Value = "表4  行业广告在各媒体的投放额分析(万元)"
+            sheet(sheetRow, 0).Style = style_title2
             ctb = New SQlCrossTableBuilder("tjb", "YS_广告数据")
             ctb.ConnectionName = "cx"
             '写入条件
@@ -976,42 +976,42 @@ Partial Public Module UserCode
             Next
             strb = strb.Trim(",")
             colStr = strb.Split(",")
-            pageN = pageN + 2
-            sheet.Rows(pageN).Height = 22
-            If colStr.Length < 9 Then sheet.MergeCell(pageN, 0, 1, 10 - colStr.Length)
+            sheetRow = sheetRow + 2
+            sheet.Rows(sheetRow).Height = 22
+            If colStr.Length < 9 Then sheet.MergeCell(sheetRow, 0, 1, 10 - colStr.Length)
             For i As Integer = 0 To 8
-                sheet(pageN, i).Style = style_Normal
+                sheet(sheetRow, i).Style = style_Normal
             Next
             For I As Integer = 0 To colStr.Length - 1
                 If I = 0 Then
-                    sheet(pageN, 0).Value = "行业类别"
-                    sheet(pageN, 0).Style = style_Normal
+                    sheet(sheetRow, 0).Value = "行业类别"
+                    sheet(sheetRow, 0).Style = style_Normal
                 Else
-                    sheet(pageN, I + 9 - colStr.Length).Value = colStr(I)
-                    sheet(pageN, I + 9 - colStr.Length).Style = style_Normal
+                    sheet(sheetRow, I + 9 - colStr.Length).Value = colStr(I)
+                    sheet(sheetRow, I + 9 - colStr.Length).Style = style_Normal
                 End If
             Next
 
             For CountN As Integer = 0 To TB4.Rows.Count - 1
-                pageN = pageN + 1
-                sheet.Rows(pageN).Height = 22
-                If colStr.Length < 9 Then sheet.MergeCell(pageN, 0, 1, 10 - colStr.Length)
+                sheetRow = sheetRow + 1
+                sheet.Rows(sheetRow).Height = 22
+                If colStr.Length < 9 Then sheet.MergeCell(sheetRow, 0, 1, 10 - colStr.Length)
                 For i As Integer = 0 To 8
-                    sheet(pageN, i).Style = StyleL
+                    sheet(sheetRow, i).Style = StyleL
                 Next
                 For I As Integer = 0 To colStr.Length - 1
                     strc = Functions.Execute("CtoN", TB4, colStr(I))
                     If I = 0 Then
-                        sheet(pageN, 0).Value = TB4.Rows(CountN)(strc)
+                        sheet(sheetRow, 0).Value = TB4.Rows(CountN)(strc)
                     Else
-                        sheet(pageN, I + 9 - colStr.Length).Value = TB4.Rows(CountN)(strc)
+                        sheet(sheetRow, I + 9 - colStr.Length).Value = TB4.Rows(CountN)(strc)
                         If TB4.Cols(strc).DataCol.IsNumeric = True Then
-                            sheet(pageN, I + 9 - colStr.Length).Style = style_Sin_Complex
+                            sheet(sheetRow, I + 9 - colStr.Length).Style = style_Sin_Complex
                             If TB4.Rows(CountN)(strc) = 0 Then
-                                sheet(pageN, I + 9 - colStr.Length).Value = Nothing
+                                sheet(sheetRow, I + 9 - colStr.Length).Value = Nothing
                             End If
                         Else
-                            sheet(pageN, I + 9 - colStr.Length).Style = StyleL
+                            sheet(sheetRow, I + 9 - colStr.Length).Style = StyleL
                         End If
                     End If
                 Next
@@ -1039,14 +1039,14 @@ Partial Public Module UserCode
             chart4.LegendCompass = CompassEnum.East
             chart4.PrintWidth = 162
             chart4.PrintHeight = 100
-            pageN = pageN + 1
-            sheet(pageN, 0).Value = New XLS.Picture(chart4.GetImage())
-            sheet.Rows(pageN + 23).PageBreak = True
+            sheetRow = sheetRow + 1
+            sheet(sheetRow, 0).Value = New XLS.Picture(chart4.GetImage())
+            sheet.Rows(sheetRow + 23).PageBreak = True
             '另一个表
-            pageN = pageN + 24
-            sheet.MergeCell(pageN, 0, 1, 9)
-            sheet(pageN, 0).Value = "表5  前20名广告主在各媒体的投放版数分析"
-            sheet(pageN, 0).Style = style_title2
+            sheetRow = sheetRow + 24
+            sheet.MergeCell(sheetRow, 0, 1, 9)
+            sheet(sheetRow, 0).Value = "表5  前20名广告主在各媒体的投放版数分析"
+            sheet(sheetRow, 0).Style = style_title2
             ctb = New SQlCrossTableBuilder("tjb", "YS_广告数据")
             ctb.ConnectionName = "cx"
             '写入条件
@@ -1072,42 +1072,42 @@ Partial Public Module UserCode
             Next
             strb = strb.Trim(",")
             colStr = strb.Split(",")
-            pageN = pageN + 2
-            sheet.Rows(pageN).Height = 22
-            If colStr.Length < 9 Then sheet.MergeCell(pageN, 0, 1, 10 - colStr.Length)
+            sheetRow = sheetRow + 2
+            sheet.Rows(sheetRow).Height = 22
+            If colStr.Length < 9 Then sheet.MergeCell(sheetRow, 0, 1, 10 - colStr.Length)
             For i As Integer = 0 To 8
-                sheet(pageN, i).Style = style_Normal
+                sheet(sheetRow, i).Style = style_Normal
             Next
             For I As Integer = 0 To colStr.Length - 1
                 If I = 0 Then
-                    sheet(pageN, 0).Value = "品牌名称"
-                    sheet(pageN, 0).Style = style_Normal
+                    sheet(sheetRow, 0).Value = "品牌名称"
+                    sheet(sheetRow, 0).Style = style_Normal
                 Else
-                    sheet(pageN, I + 9 - colStr.Length).Value = colStr(I)
-                    sheet(pageN, I + 9 - colStr.Length).Style = style_Normal
+                    sheet(sheetRow, I + 9 - colStr.Length).Value = colStr(I)
+                    sheet(sheetRow, I + 9 - colStr.Length).Style = style_Normal
                 End If
             Next
 
             For CountN As Integer = 0 To Math.Min(19, TB5.Rows.Count - 1)
-                pageN = pageN + 1
-                sheet.Rows(pageN).Height = 22
-                If colStr.Length < 9 Then sheet.MergeCell(pageN, 0, 1, 10 - colStr.Length)
+                sheetRow = sheetRow + 1
+                sheet.Rows(sheetRow).Height = 22
+                If colStr.Length < 9 Then sheet.MergeCell(sheetRow, 0, 1, 10 - colStr.Length)
                 For i As Integer = 0 To 8
-                    sheet(pageN, i).Style = StyleL
+                    sheet(sheetRow, i).Style = StyleL
                 Next
                 For I As Integer = 0 To colStr.Length - 1
                     strc = Functions.Execute("CtoN", TB5, colStr(I))
                     If I = 0 Then
-                        sheet(pageN, 0).Value = TB5.Rows(CountN)(strc)
+                        sheet(sheetRow, 0).Value = TB5.Rows(CountN)(strc)
                     Else
-                        sheet(pageN, I + 9 - colStr.Length).Value = TB5.Rows(CountN)(strc)
+                        sheet(sheetRow, I + 9 - colStr.Length).Value = TB5.Rows(CountN)(strc)
                         If TB5.Cols(strc).DataCol.IsNumeric = True Then
-                            sheet(pageN, I + 9 - colStr.Length).Style = style_Sin_Complex
+                            sheet(sheetRow, I + 9 - colStr.Length).Style = style_Sin_Complex
                             If TB5.Rows(CountN)(strc) = 0 Then
-                                sheet(pageN, I + 9 - colStr.Length).Value = Nothing
+                                sheet(sheetRow, I + 9 - colStr.Length).Value = Nothing
                             End If
                         Else
-                            sheet(pageN, I + 9 - colStr.Length).Style = StyleL
+                            sheet(sheetRow, I + 9 - colStr.Length).Style = StyleL
                         End If
                     End If
                 Next
@@ -1135,14 +1135,14 @@ Partial Public Module UserCode
             chart5.LegendCompass = CompassEnum.East
             chart5.PrintWidth = 162
             chart5.PrintHeight = 100
-            pageN = pageN + 1
-            sheet(pageN, 0).Value = New XLS.Picture(chart5.GetImage())
-            sheet.Rows(pageN + 23).PageBreak = True
+            sheetRow = sheetRow + 1
+            sheet(sheetRow, 0).Value = New XLS.Picture(chart5.GetImage())
+            sheet.Rows(sheetRow + 23).PageBreak = True
 
-            pageN = pageN + 24
-            sheet.MergeCell(pageN, 0, 1, 9)
-            sheet(pageN, 0).Value = "表6  前20名广告主在各媒体的投放额分析(万元)"
-            sheet(pageN, 0).Style = style_title2
+            sheetRow = sheetRow + 24
+            sheet.MergeCell(sheetRow, 0, 1, 9)
+            sheet(sheetRow, 0).Value = "表6  前20名广告主在各媒体的投放额分析(万元)"
+            sheet(sheetRow, 0).Style = style_title2
             ctb = New SQlCrossTableBuilder("tjb", "YS_广告数据")
             ctb.ConnectionName = "cx"
             '写入条件
@@ -1168,42 +1168,42 @@ Partial Public Module UserCode
             Next
             strb = strb.Trim(",")
             colStr = strb.Split(",")
-            pageN = pageN + 2
-            sheet.Rows(pageN).Height = 22
-            If colStr.Length < 9 Then sheet.MergeCell(pageN, 0, 1, 10 - colStr.Length)
+            sheetRow = sheetRow + 2
+            sheet.Rows(sheetRow).Height = 22
+            If colStr.Length < 9 Then sheet.MergeCell(sheetRow, 0, 1, 10 - colStr.Length)
             For i As Integer = 0 To 8
-                sheet(pageN, i).Style = style_Normal
+                sheet(sheetRow, i).Style = style_Normal
             Next
             For I As Integer = 0 To colStr.Length - 1
                 If I = 0 Then
-                    sheet(pageN, 0).Value = "品牌名称"
-                    sheet(pageN, 0).Style = style_Normal
+                    sheet(sheetRow, 0).Value = "品牌名称"
+                    sheet(sheetRow, 0).Style = style_Normal
                 Else
-                    sheet(pageN, I + 9 - colStr.Length).Value = colStr(I)
-                    sheet(pageN, I + 9 - colStr.Length).Style = style_Normal
+                    sheet(sheetRow, I + 9 - colStr.Length).Value = colStr(I)
+                    sheet(sheetRow, I + 9 - colStr.Length).Style = style_Normal
                 End If
             Next
 
             For CountN As Integer = 0 To Math.Min(19, TB6.Rows.Count - 1)
-                pageN = pageN + 1
-                sheet.Rows(pageN).Height = 22
-                If colStr.Length < 9 Then sheet.MergeCell(pageN, 0, 1, 10 - colStr.Length)
+                sheetRow = sheetRow + 1
+                sheet.Rows(sheetRow).Height = 22
+                If colStr.Length < 9 Then sheet.MergeCell(sheetRow, 0, 1, 10 - colStr.Length)
                 For i As Integer = 0 To 8
-                    sheet(pageN, i).Style = StyleL
+                    sheet(sheetRow, i).Style = StyleL
                 Next
                 For I As Integer = 0 To colStr.Length - 1
                     strc = Functions.Execute("CtoN", TB6, colStr(I))
                     If I = 0 Then
-                        sheet(pageN, 0).Value = TB6.Rows(CountN)(strc)
+                        sheet(sheetRow, 0).Value = TB6.Rows(CountN)(strc)
                     Else
-                        sheet(pageN, I + 9 - colStr.Length).Value = TB6.Rows(CountN)(strc)
+                        sheet(sheetRow, I + 9 - colStr.Length).Value = TB6.Rows(CountN)(strc)
                         If TB6.Cols(strc).DataCol.IsNumeric = True Then
-                            sheet(pageN, I + 9 - colStr.Length).Style = style_Sin_Complex
+                            sheet(sheetRow, I + 9 - colStr.Length).Style = style_Sin_Complex
                             If TB6.Rows(CountN)(strc) = 0 Then
-                                sheet(pageN, I + 9 - colStr.Length).Value = Nothing
+                                sheet(sheetRow, I + 9 - colStr.Length).Value = Nothing
                             End If
                         Else
-                            sheet(pageN, I + 9 - colStr.Length).Style = StyleL
+                            sheet(sheetRow, I + 9 - colStr.Length).Style = StyleL
                         End If
                     End If
                 Next
@@ -1231,15 +1231,15 @@ Partial Public Module UserCode
             chart6.LegendCompass = CompassEnum.East
             chart6.PrintWidth = 162
             chart6.PrintHeight = 100
-            pageN = pageN + 1
-            sheet(pageN, 0).Value = New XLS.Picture(chart6.GetImage())
-            sheet.Rows(pageN + 23).PageBreak = True
+            sheetRow = sheetRow + 1
+            sheet(sheetRow, 0).Value = New XLS.Picture(chart6.GetImage())
+            sheet.Rows(sheetRow + 23).PageBreak = True
 
             '图表7
-            pageN = pageN + 24
-            sheet.MergeCell(pageN, 0, 1, 9)
-            sheet(pageN, 0).Value = "图7  各媒体广告客户开发力度分析"
-            sheet(pageN, 0).Style = style_title2
+            sheetRow = sheetRow + 24
+            sheet.MergeCell(sheetRow, 0, 1, 9)
+            sheet(sheetRow, 0).Value = "图7  各媒体广告客户开发力度分析"
+            sheet(sheetRow, 0).Style = style_title2
             chart7 = New ChartBuilder
             chart7.DataSource = "电子报告_Table7"
             chart7.DataFilter = "区域='" & regions(di) & "' and 行业类别='小计'"
@@ -1257,13 +1257,13 @@ Partial Public Module UserCode
             chart7.AxisX.AnnoRotation = -25 : chart7.Stacked = True '堆叠
             chart7.LegendVisible = True : chart7.LegendCompass = CompassEnum.South '图例
             chart7.PrintWidth = 162 : chart7.PrintHeight = 100 '设置打印的大小
-            sheet(pageN + 1, 0).Value = New XLS.Picture(chart7.GetImage())
-            pageN = pageN + 25
+            sheet(sheetRow + 1, 0).Value = New XLS.Picture(chart7.GetImage())
+            sheetRow = sheetRow + 25
 
             '图表8
-            sheet.MergeCell(pageN, 0, 1, 9)
-            sheet(pageN, 0).Value = "图8  各媒体广告客户忠诚度分析"
-            sheet(pageN, 0).Style = style_title2
+            sheet.MergeCell(sheetRow, 0, 1, 9)
+            sheet(sheetRow, 0).Value = "图8  各媒体广告客户忠诚度分析"
+            sheet(sheetRow, 0).Style = style_title2
             chart8 = New ChartBuilder
             chart8.DataSource = "电子报告_Table8"
             chart8.DataFilter = "区域='" & regions(di) & "' and 行业类别='小计'"
@@ -1281,9 +1281,9 @@ Partial Public Module UserCode
             chart8.AxisX.AnnoRotation = -25 : chart8.Stacked = True '堆叠
             chart8.LegendVisible = True : chart8.LegendCompass = CompassEnum.South '图例
             chart8.PrintWidth = 162 : chart8.PrintHeight = 100 '设置打印的大小
-            sheet(pageN + 1, 0).Value = New XLS.Picture(chart8.GetImage())
-            pageN = pageN + 25
-            sheet.Rows(pageN).PageBreak = True
+            sheet(sheetRow + 1, 0).Value = New XLS.Picture(chart8.GetImage())
+            sheetRow = sheetRow + 25
+            sheet.Rows(sheetRow).PageBreak = True
         Next
         e.Form.Controls("Label4").Text = "保存中..."
         Application.DoEvents()
