@@ -1,9 +1,5 @@
 Option Compare Text
 Imports Foxtable
-Imports Foxtable.Lib.ExtClass
-Imports Foxtable.Lib.Classes
-Imports Foxtable.Lib.Clipboard
-Imports Foxtable.Lib.Diagnostics
 
 Public Module UserCode
 
