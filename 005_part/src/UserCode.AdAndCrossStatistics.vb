@@ -1,6 +1,5 @@
 Option Compare Text
 Imports Foxtable
-Imports Foxtable.Lib
 
 Partial Public Module UserCode
 

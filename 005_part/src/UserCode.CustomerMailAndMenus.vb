@@ -4,9 +4,6 @@ Imports System.Windows.Forms
 Imports System.Math
 Imports Foxtable
 Imports Foxtable.GlobalProperties
-Imports Foxtable.Web
-Imports Foxtable.Font
-Imports Foxtable.Extensions
 
 Partial Public Module UserCode
 

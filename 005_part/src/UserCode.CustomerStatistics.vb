@@ -4,7 +4,6 @@ Imports System.Data
 Imports System.Windows.Forms
 Imports System.Drawing.Color
 Imports Foxtable
-Imports Foxtable.Lib
 
 Partial Public Module UserCode
 

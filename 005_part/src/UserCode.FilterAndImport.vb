@@ -3,7 +3,6 @@ Option Compare Text
 Imports System.Math
 Imports Microsoft.Win32.Registry
 Imports Foxtable
-Imports Foxtable.Controls
 Imports System.Collections.Generic
 Imports System.IO.File
 Imports System.Globalization.CultureInfo

@@ -1,10 +1,5 @@
 Option Compare Text
 Imports Foxtable
-Imports FoxTable.Interface
-Imports FoxTable.Log
-Imports FoxTable.Message
-Imports FoxTable.Preference
-Imports FoxTable.PublicInterface
 Imports Microsoft.Office.Interop
 
 Partial Public Module UserCode

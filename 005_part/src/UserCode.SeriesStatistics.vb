@@ -1,7 +1,6 @@
 Option Compare Text
 
 Imports Foxtable
-Imports Foxtable.Font
 Imports System.Data.OleDb
 Imports System.IO.Ports
 Imports System.Data.SqlClient

@@ -1,10 +1,6 @@
 Option Compare Text
 
 Imports Foxtable
-Imports Foxtable.Web
-Imports Foxtable.Web.UI
-Imports Foxtable.Entities
-Imports Foxtable.Util
 Imports Microsoft.Office.Interop
 
 Partial Public Module UserCode
