@@ -1,6 +1,5 @@
 Option Compare Text
 Imports Foxtable
-Imports Foxtable.Sys.Xml
 Public Module UserCode
     Public Sub PrepareEdit(ByVal e As Foxtable.RowColEventArgs)
         If e.Col.Name = "规格" Then
