@@ -2,9 +2,6 @@ Option Compare Text
 
 Imports System
 Imports Foxtable
-Imports Foxtable.Database
-Imports Foxtable.Sys
-Imports Foxtable.WebUtils
 Imports System.Security.Cryptography
 
 
