@@ -2,7 +2,6 @@ Option Compare Text
 Imports Foxtable
 Imports Foxtable.WinForm
 Imports Foxtable.XLS
-Imports Foxtable.CommandControl
 Imports System.IO
 Imports System.Text
 
