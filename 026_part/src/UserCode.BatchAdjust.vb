@@ -3,7 +3,6 @@ Imports System
 Imports System.Data
 Imports System.Math
 Imports Foxtable
-Imports Foxtable.Script
 
 Partial Public Module UserCode
 

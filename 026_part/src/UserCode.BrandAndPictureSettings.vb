@@ -1,8 +1,5 @@
 Option Compare Text
 Imports Foxtable
-Imports Foxtable.Import
-Imports Foxtable.CacheProvider
-Imports Foxtable.SQL
 Imports System.IO
 Imports System.Security.AccessControl
 Imports System.Drawing

@@ -3,12 +3,7 @@ Option Compare Text
 Imports System.Math
 Imports System.Data.SqlClient
 Imports Foxtable
-Imports Foxtable.Util
-Imports Foxtable.Entities
 Imports Foxtable.WinForm
-Imports Foxtable.WebUtil
-Imports Foxtable.ToWeb
-Imports Foxtable.Printing
 
 Partial Public Module UserCode
 

@@ -5,7 +5,6 @@ Imports System.Math
 Imports System.Windows.Forms
 Imports System.Net.Mail
 Imports Foxtable
-Imports Foxtable.Util
 
 
 Partial Public Module UserCode

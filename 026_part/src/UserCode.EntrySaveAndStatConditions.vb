@@ -1,7 +1,5 @@
 Option Compare Text
 Imports Foxtable
-Imports Foxtable.Util
-Imports Foxtable.Command
 Imports System.Drawing.Imaging
 Imports System.Security.Cryptography
 Partial Public Module UserCode

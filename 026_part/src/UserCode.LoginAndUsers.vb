@@ -1,5 +1,4 @@
 Imports Foxtable
-Imports Foxtable.Command
 
 
 Partial Public Module UserCode

@@ -4,7 +4,6 @@ Imports System.IO
 Imports System.Text
 Imports System.Data.SqlClient
 Imports Foxtable
-Imports Foxtable.Util
 
 Partial Public Module UserCode
 

@@ -1,10 +1,6 @@
 Option Compare Text
 Imports System.Reflection
 Imports Foxtable
-Imports Foxtable.Print
-Imports Foxtable.Util
-Imports Foxtable.Web
-Imports Foxtable.All
 
 
 Partial Public Module UserCode

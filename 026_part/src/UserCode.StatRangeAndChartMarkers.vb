@@ -4,7 +4,6 @@ Imports System.Drawing.Drawing2D
 Imports System.Drawing.Printing
 Imports System.Data.SqlClient
 Imports Foxtable
-Imports Foxtable.Events
 
 Partial Public Module UserCode
 
