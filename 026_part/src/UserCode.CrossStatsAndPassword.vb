@@ -33,95 +33,95 @@ Partial Public Module UserCode
 
 
     Public Sub AfterLoad_1c9271df(ByVal e As Foxtable.FormEventArgs)
-        Dim i1 As Integer, t1 As Foxtable.Table, ZdList As String, TjSource As String
+        Dim PartNo As Integer, FormTable As Foxtable.Table, ZdList As String, TjSource As String
         ZdList = ProjectConfig.GetConfigValue("tjxm", "")
         TjSource = ProjectConfig.GetConfigValue("tjly", "")
         For n1 As Integer = 1 To 2
-            t1 = Tables("交叉统计_Table" & n1)
-            t1.DataTable.SysStyles("EmptyArea").BackColor = Color.White
-            t1.SetColVisibleWidth("A|138|B|138|C|138")
-            t1.Cols("A").Caption = "字段名称"
-            t1.Cols("B").Caption = "显示名称"
-            t1.Cols("C").Caption = "日期分组"
-            t1.Cols("A").AllowDirectType = False
-            t1.Cols("A").ComboList = ZdList
-            t1.Cols("C").AllowDirectType = False
-            t1.Cols("C").ComboList = "年|季|月|周|日"
-            t1.BuildHeader()
-            t1.AutoAddNew = True
+            FormTable = Tables("交叉统计_Table" & n1)
+            FormTable.DataTable.SysStyles("EmptyArea").BackColor = Color.White
+            FormTable.SetColVisibleWidth("A|138|B|138|C|138")
+            FormTable.Cols("A").Caption = "字段名称"
+            FormTable.Cols("B").Caption = "显示名称"
+            FormTable.Cols("C").Caption = "日期分组"
+            FormTable.Cols("A").AllowDirectType = False
+            FormTable.Cols("A").ComboList = ZdList
+            FormTable.Cols("C").AllowDirectType = False
+            FormTable.Cols("C").ComboList = "年|季|月|周|日"
+            FormTable.BuildHeader()
+            FormTable.AutoAddNew = True
         Next
-        t1 = Tables("交叉统计_Table3")
-        t1.DataTable.SysStyles("EmptyArea").BackColor = Color.White
-        t1.SetColVisibleWidth("A|138|B|138|C|138")
-        t1.Cols("A").Caption = "字段名称"
-        t1.Cols("B").Caption = "显示名称"
-        t1.Cols("C").Caption = "统计类型"
-        t1.BuildHeader()
-        t1.Cols("A").AllowDirectType = False
-        t1.Cols("A").ComboList = ZdList
-        t1.AutoAddNew = True
+        FormTable = Tables("交叉统计_Table3")
+        FormTable.DataTable.SysStyles("EmptyArea").BackColor = Color.White
+        FormTable.SetColVisibleWidth("A|138|B|138|C|138")
+        FormTable.Cols("A").Caption = "字段名称"
+        FormTable.Cols("B").Caption = "显示名称"
+        FormTable.Cols("C").Caption = "统计类型"
+        FormTable.BuildHeader()
+        FormTable.Cols("A").AllowDirectType = False
+        FormTable.Cols("A").ComboList = ZdList
+        FormTable.AutoAddNew = True
         Tables("_查询")(0, "I2") = Nothing
         If TjSource = "明细" Then
-            t1 = Tables("查询窗口_Table1")
+            FormTable = Tables("查询窗口_Table1")
             Dim filter As String
             filter = " and " & Vars("Rqqx") & " and " & Vars("Mtqx") & " and " & Vars("Hyqx") & " and " & Vars("Bmqx")
-            filter = t1.DataTable.LoadFilter.Replace(filter, "")
-            e.Form.Controls("TextBox1").Value = IIf(t1.Filter = "", filter, filter & " and (" & t1.Filter & ")")
+            filter = FormTable.DataTable.LoadFilter.Replace(filter, "")
+            e.Form.Controls("TextBox1").Value = IIf(FormTable.Filter = "", filter, filter & " and (" & FormTable.Filter & ")")
             e.Form.Controls("TextBox3").Enabled = False
             e.Form.Controls("Button4").Enabled = False
 
         ElseIf TjSource = "新增" Then
             Exit Sub
         Else
-            Dim str1() As String
-            Dim Item1() As String, itm1 As String, r1 As Foxtable.Row, item2() As String
-            str1 = TjSource.Split("§"c)
-            If str1.Length = 2 Then
-                Tables("_查询")(0, "I2") = str1(1)
+            Dim TjParts() As String
+            Dim Item1() As String, RowText As String, NewRow As Foxtable.Row, item2() As String
+            TjParts = TjSource.Split("§"c)
+            If TjParts.Length = 2 Then
+                Tables("_查询")(0, "I2") = TjParts(1)
             End If
-            str1 = str1(0).Split("ㄉ"c)
-            If str1.Length = 14 Then
-                str1(7) = str1(7) & "ㄉ结构比"
-                str1(8) = str1(8) & "ㄉ份额比"
-                str1 = String.Join("ㄉ", str1).Split("ㄉ"c)
+            TjParts = TjParts(0).Split("ㄉ"c)
+            If TjParts.Length = 14 Then
+                TjParts(7) = TjParts(7) & "ㄉ结构比"
+                TjParts(8) = TjParts(8) & "ㄉ份额比"
+                TjParts = String.Join("ㄉ", TjParts).Split("ㄉ"c)
             End If
-            e.Form.Controls("TextBox3").Value = str1(0)
-            For i1 = 1 To str1.Length - 1
-                Select Case i1
+            e.Form.Controls("TextBox3").Value = TjParts(0)
+            For PartNo = 1 To TjParts.Length - 1
+                Select Case PartNo
                     Case 1 To 3
-                        t1 = Tables("交叉统计_Table" & i1)
-                        Item1 = str1(i1).Split("|"c)
-                        For Each itm1 In Item1
-                            r1 = t1.AddNew()
-                            item2 = itm1.Split(";"c)
-                            r1("A") = item2(0)
-                            r1("B") = item2(1)
-                            r1("C") = item2(2)
+                        FormTable = Tables("交叉统计_Table" & PartNo)
+                        Item1 = TjParts(PartNo).Split("|"c)
+                        For Each RowText In Item1
+                            NewRow = FormTable.AddNew()
+                            item2 = RowText.Split(";"c)
+                            NewRow("A") = item2(0)
+                            NewRow("B") = item2(1)
+                            NewRow("C") = item2(2)
                         Next
                     Case 4
-                        e.Form.Controls("TextBox1").Value = str1(4)
+                        e.Form.Controls("TextBox1").Value = TjParts(4)
                     Case 5
-                        e.Form.Controls("CheckBox1").Checked = str1(5)
+                        e.Form.Controls("CheckBox1").Checked = TjParts(5)
                     Case 6
-                        e.Form.Controls("CheckBox2").Checked = str1(6)
+                        e.Form.Controls("CheckBox2").Checked = TjParts(6)
                     Case 7
-                        e.Form.Controls("CheckBox3").Checked = str1(7)
+                        e.Form.Controls("CheckBox3").Checked = TjParts(7)
                     Case 8
-                        e.Form.Controls("TextBox4").Value = str1(8)
+                        e.Form.Controls("TextBox4").Value = TjParts(8)
                     Case 9
-                        e.Form.Controls("CheckBox4").Checked = str1(9)
+                        e.Form.Controls("CheckBox4").Checked = TjParts(9)
                     Case 10
-                        e.Form.Controls("TextBox5").Value = str1(10)
+                        e.Form.Controls("TextBox5").Value = TjParts(10)
                     Case 11
-                        e.Form.Controls("CheckBox5").Checked = str1(11)
+                        e.Form.Controls("CheckBox5").Checked = TjParts(11)
                     Case 12
-                        e.Form.Controls("CheckBox6").Checked = str1(12)
+                        e.Form.Controls("CheckBox6").Checked = TjParts(12)
                     Case 13
-                        e.Form.Controls("CheckBox7").Checked = str1(13)
+                        e.Form.Controls("CheckBox7").Checked = TjParts(13)
                     Case 14
-                        e.Form.Controls("NumericComboBox1").Value = str1(14)
+                        e.Form.Controls("NumericComboBox1").Value = TjParts(14)
                     Case 15
-                        e.Form.Controls("TextBox2").Value = str1(15)
+                        e.Form.Controls("TextBox2").Value = TjParts(15)
                     Case Else
                         Continue For
                 End Select
