@@ -196,21 +196,21 @@ Partial Public Module UserCode
     ' 警告!!! 不要修改或删除下面的代码行 ！******************
     <Global.System.Diagnostics.CodeAnalysis.SuppressMessageAttribute("Microsoft.VisualBasic.CompilerServices.UsageRule", "CA1801:ReviewUnusedParameters", MessageId:="e")> Public Sub Click_7dab4558(ByVal e As Foxtable.ControlEventArgs)
 
-        Dim s1 As String = e.Form.Controls("DateTimePicker1").Value
-        Dim s2 As String = e.Form.Controls("DateTimePicker2").Value
-        Dim s3 As String = e.Form.Controls("TextBox1").Value
-        Dim s4 As String = e.Form.Controls("TextBox2").Value
+        Dim StartDate As String = e.Form.Controls("DateTimePicker1").Value
+        Dim EndDate As String = e.Form.Controls("DateTimePicker2").Value
+        Dim TitleText As String = e.Form.Controls("TextBox1").Value
+        Dim RangeText As String = e.Form.Controls("TextBox2").Value
         ' Output needs both dates and both text boxes filled. The year check below relies on the
         ' dates being present.
-        If s1 = "" Or s2 = "" Or s3 = "" Or s4 = "" Then
+        If StartDate = "" Or EndDate = "" Or TitleText = "" Or RangeText = "" Then
             MessageBox.Show("设置不完整, 系统无法进行输出! ", "信息提示", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             Return
         End If
 
         ' The picker values arrive as strings and are turned back into dates. A range such as
         ' 20231215 to 20240105 is rejected because the years differ.
-        Dim dt As Date = s1
-        If dt.Year <> CDate(s2).Year Then
+        Dim dt As Date = StartDate
+        If dt.Year <> CDate(EndDate).Year Then
             MessageBox.Show("数据起止日期必须在同一年度! ", "信息提示", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             Return
         End If

@@ -91,10 +91,10 @@ Partial Public Module UserCode
 
     Public Sub Click_4cb2507b(ByVal e As Foxtable.ControlEventArgs)
         Dim Table As Foxtable.Table = GlobalProperties.Tables("候选值2_Table1")
-        Dim c As Foxtable.Row = Table.Current
-        If c Is Nothing = False Then
+        Dim CurrentRow As Foxtable.Row = Table.Current
+        If CurrentRow Is Nothing = False Then
             Dim mysql, mywhere, RowWhere, SetWhere, DateWhere As String
-            Dim str1() As String
+            Dim SetParts() As String
 
             Dim YN2() As String = GlobalProperties.Vars.Var("YN2").Split("|")
             For i As Integer = 0 To YN2.Length - 1
@@ -102,7 +102,7 @@ Partial Public Module UserCode
             Next
             mywhere = mywhere.Remove(0, 5)
             RowWhere = GlobalProperties.Functions.Execute("RowFilter", Table)
-            GlobalProperties.Vars.Var("r") = c
+            GlobalProperties.Vars.Var("r") = CurrentRow
             If GlobalProperties.Vars.Var("YN1") = "报型" Then
                 GlobalProperties.Forms("媒体报型").Open(Integer.MaxValue, Integer.MaxValue)
             ElseIf GlobalProperties.Vars.Var("YN1") = "关联部门" Then
@@ -111,11 +111,11 @@ Partial Public Module UserCode
                 GlobalProperties.Forms("单值").Open(Integer.MaxValue, Integer.MaxValue)
             End If
 
-            If c.DataRow.RowState = Foxtable.DataRowState.Modified Then
+            If CurrentRow.DataRow.RowState = Foxtable.DataRowState.Modified Then
                 If e.Form.Controls("CheckBox1").Checked = True Then
                     Foxtable.RibbonMenu.StatusBar.Message2 = "正在同步更新关联数据, 请稍候...".PadLeft(30)
                     System.Windows.Forms.Application.DoEvents()
-                    SetWhere = GlobalProperties.Functions.Execute("RowUpdate", Table, c.DataRow)
+                    SetWhere = GlobalProperties.Functions.Execute("RowUpdate", Table, CurrentRow.DataRow)
                     Dim StartDate As String = e.Form.Controls("DateTimePicker1").Value
                     Dim EndDate As String = e.Form.Controls("DateTimePicker2").Value
                     If StartDate <> "" Then
@@ -131,16 +131,16 @@ Partial Public Module UserCode
                         DateWhere = "(" + DateWhere.Remove(0, 5) + ")"
                     End If
                     If GlobalProperties.Vars.Var("YN1") = "报型" Then
-                        str1 = SetWhere.Split(",")
+                        SetParts = SetWhere.Split(",")
                         Dim strWhere As String() = RowWhere.Replace(" and ", ",").Split(",")
 
-                        mysql = "update 采集_媒体列表 set " & str1(0) & ",整版面积=" & c("面积") & " where " & mywhere & " and " & strWhere(0)
+                        mysql = "update 采集_媒体列表 set " & SetParts(0) & ",整版面积=" & CurrentRow("面积") & " where " & mywhere & " and " & strWhere(0)
                         GlobalProperties.Functions.Execute("Command", mysql)
-                        mysql = "update 采集_叠类 set " & str1(0) & " where " & mywhere & " and " & strWhere(0)
+                        mysql = "update 采集_叠类 set " & SetParts(0) & " where " & mywhere & " and " & strWhere(0)
                         GlobalProperties.Functions.Execute("Command", mysql)
-                        mysql = "update ys_叠版数据 set " & str1(0) & ",面积=" & c("面积") & " where " & mywhere & " and " & strWhere(0) & " and " & DateWhere
+                        mysql = "update ys_叠版数据 set " & SetParts(0) & ",面积=" & CurrentRow("面积") & " where " & mywhere & " and " & strWhere(0) & " and " & DateWhere
                         GlobalProperties.Functions.Execute("Command", mysql)
-                        mysql = "update ys_版面数据 set " & str1(0) & ",面积=round(版数*" & c("面积") & ",2) where " & mywhere & " and " & strWhere(0) & " and " & DateWhere
+                        mysql = "update ys_版面数据 set " & SetParts(0) & ",面积=round(版数*" & CurrentRow("面积") & ",2) where " & mywhere & " and " & strWhere(0) & " and " & DateWhere
                         GlobalProperties.Functions.Execute("Command", mysql)
 
                     Else

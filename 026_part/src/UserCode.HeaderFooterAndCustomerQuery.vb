@@ -67,20 +67,20 @@ Partial Public Module UserCode
 
     Public Sub Click_0f0ed91d(ByVal e As Foxtable.ControlEventArgs)
         Dim Str As String
-        Dim BetweenStr, ColName As String
+        Dim ValueList, ColName As String
         For Curr As Integer = 1 To 6
             Select Case Curr
-                Case 1 : ColName = "一级行业" : BetweenStr = e.Form.Controls("CheckedComboBox1").Value
-                Case 2 : ColName = "二级行业" : BetweenStr = e.Form.Controls("CheckedComboBox2").Value
-                Case 3 : ColName = "来源地" : BetweenStr = e.Form.Controls("CheckedComboBox3").Value
-                Case 4 : ColName = "一级部门" : BetweenStr = e.Form.Controls("CheckedComboBox4").Value
-                Case 5 : ColName = "品牌" : BetweenStr = e.Form.Controls("TextBox1").Value
-                Case 6 : ColName = "广告主" : BetweenStr = e.Form.Controls("TextBox2").Value
+                Case 1 : ColName = "一级行业" : ValueList = e.Form.Controls("CheckedComboBox1").Value
+                Case 2 : ColName = "二级行业" : ValueList = e.Form.Controls("CheckedComboBox2").Value
+                Case 3 : ColName = "来源地" : ValueList = e.Form.Controls("CheckedComboBox3").Value
+                Case 4 : ColName = "一级部门" : ValueList = e.Form.Controls("CheckedComboBox4").Value
+                Case 5 : ColName = "品牌" : ValueList = e.Form.Controls("TextBox1").Value
+                Case 6 : ColName = "广告主" : ValueList = e.Form.Controls("TextBox2").Value
             End Select
-            If BetweenStr <> "" Then BetweenStr = BetweenStr.Replace("[", "").Replace("'", "''").Replace("*", "[*]") Else Continue For
-            Dim tempstr As String() = BetweenStr.Split(New Char() {","c})
+            If ValueList <> "" Then ValueList = ValueList.Replace("[", "").Replace("'", "''").Replace("*", "[*]") Else Continue For
+            Dim Values As String() = ValueList.Split(New Char() {","c})
             Dim Andstr As String : Andstr = ""
-            For Each item As String In tempstr
+            For Each item As String In Values
                 If "品牌,广告主".Contains(ColName) Then
                     Andstr = Andstr & " or" & " " & ColName & " like " & "'%" & item & "%'"
                 Else
@@ -89,7 +89,7 @@ Partial Public Module UserCode
             Next
             Str = Str & " and (" & Andstr.Remove(0, 4) & ")"
         Next
-        Dim Value As String = ""
+        Dim TreeCol As String = ""
         If Str = "" Then
             MessageBox.Show("请先设置查询条件! ", "警告", MessageBoxButtons.OK, MessageBoxIcon.Warning)
             Exit Sub
@@ -97,13 +97,13 @@ Partial Public Module UserCode
         Str = GlobalProperties.Vars.Var("Rqqx") & " and " & GlobalProperties.Vars.Var("Mtqx") & " and " & GlobalProperties.Vars.Var("Hyqx") & " and " & GlobalProperties.Vars.Var("Bmqx") & " and (" & Str.Remove(0, 5) & ")"
         ProjectConfig.SaveConfigValue("khtj", Str)
         If e.Form.Controls("RadioButton1").Checked Then
-            Value = e.Form.Controls("RadioButton1").Text
+            TreeCol = e.Form.Controls("RadioButton1").Text
         Else
-            Value = e.Form.Controls("RadioButton2").Text
+            TreeCol = e.Form.Controls("RadioButton2").Text
         End If
         RibbonMenu.StatusBar.Message2 = "正在查询, 请稍候...".PadLeft(30)
         Application.DoEvents()
-        Dim dtab As Foxtable.DataTable = GlobalProperties.Functions.Execute("Data", "Select distinct " & Value & " from YS_广告数据 where " & Str)
+        Dim dtab As Foxtable.DataTable = GlobalProperties.Functions.Execute("Data", "Select distinct " & TreeCol & " from YS_广告数据 where " & Str)
         RibbonMenu.StatusBar.Reset()
         If dtab.DataRows.Count > 0 Then
             e.Form.Controls("TabControl1").TabPages(2).Enabled = True
@@ -111,7 +111,7 @@ Partial Public Module UserCode
             e.Form.Controls("TabControl1").Visible = True
             GlobalProperties.Functions.Execute("Menu_CX")
             GlobalProperties.Functions.Execute("Menu_PT")
-            e.Form.Controls("TreeView1").BuildTree(dtab, Value)
+            e.Form.Controls("TreeView1").BuildTree(dtab, TreeCol)
         Else
             MessageBox.Show("系统没有发现符合条件的数据! ", "信息提示", MessageBoxButtons.OK, MessageBoxIcon.Information)
         End If

@@ -287,17 +287,17 @@ Partial Public Module UserCode
         path = GlobalProperties.ProjectPath & "Net\PageSetup.Txt"
 
 
-        Dim str As String
-        Dim str1 As String()
-        str = GlobalProperties.FileSys.ReadAllText(path)
-        str1 = str.Split(Chr(13))
+        Dim allText As String
+        Dim Lines As String()
+        allText = GlobalProperties.FileSys.ReadAllText(path)
+        Lines = allText.Split(Chr(13))
 
-        e.Form.Controls("TextBox1").Value = str1(19).Substring(str1(19).IndexOf("=") + 1)
-        e.Form.Controls("TextBox2").Value = str1(20).Substring(str1(20).IndexOf("=") + 1)
-        e.Form.Controls("TextBox3").Value = str1(21).Substring(str1(21).IndexOf("=") + 1)
+        e.Form.Controls("TextBox1").Value = Lines(19).Substring(Lines(19).IndexOf("=") + 1)
+        e.Form.Controls("TextBox2").Value = Lines(20).Substring(Lines(20).IndexOf("=") + 1)
+        e.Form.Controls("TextBox3").Value = Lines(21).Substring(Lines(21).IndexOf("=") + 1)
 
 
-        Dim sfont As String = str1(22).Substring(str1(22).IndexOf("=") + 1)  '如果有字体设置就设置一下
+        Dim sfont As String = Lines(22).Substring(Lines(22).IndexOf("=") + 1)  '如果有字体设置就设置一下
         If sfont <> "" Then
             Dim FontPageName As String()                        '字体界面的控件名称
             Dim FontName As String                              '字体名称
@@ -315,13 +315,13 @@ Partial Public Module UserCode
         End If
 
 
-        e.Form.Controls("NumericComboBox1").Value = str1(23).Substring(str1(23).IndexOf("=") + 1)
-        e.Form.Controls("CheckBox1").Checked = str1(24).Substring(str1(24).IndexOf("=") + 1)
-        e.Form.Controls("TextBox4").Value = str1(25).Substring(str1(25).IndexOf("=") + 1)
-        e.Form.Controls("TextBox5").Value = str1(26).Substring(str1(26).IndexOf("=") + 1)
-        e.Form.Controls("TextBox6").Value = str1(27).Substring(str1(27).IndexOf("=") + 1)
+        e.Form.Controls("NumericComboBox1").Value = Lines(23).Substring(Lines(23).IndexOf("=") + 1)
+        e.Form.Controls("CheckBox1").Checked = Lines(24).Substring(Lines(24).IndexOf("=") + 1)
+        e.Form.Controls("TextBox4").Value = Lines(25).Substring(Lines(25).IndexOf("=") + 1)
+        e.Form.Controls("TextBox5").Value = Lines(26).Substring(Lines(26).IndexOf("=") + 1)
+        e.Form.Controls("TextBox6").Value = Lines(27).Substring(Lines(27).IndexOf("=") + 1)
 
-        sfont = str1(28).Substring(str1(28).IndexOf("=") + 1)  '如果有字体设置就设置一下
+        sfont = Lines(28).Substring(Lines(28).IndexOf("=") + 1)  '如果有字体设置就设置一下
         If sfont <> "" Then
             Dim FontPageName As String()                        '字体界面的控件名称
             Dim FontName As String                              '字体名称
@@ -339,10 +339,10 @@ Partial Public Module UserCode
         End If
 
 
-        e.Form.Controls("NumericComboBox2").Value = str1(29).Substring(str1(29).IndexOf("=") + 1)
-        e.Form.Controls("CheckBox2").Checked = str1(30).Substring(str1(30).IndexOf("=") + 1)
-        e.Form.Controls("CheckBox3").Checked = str1(31).Substring(str1(31).IndexOf("=") + 1)
-        e.Form.Controls("CheckBox4").Checked = str1(32).Substring(str1(32).IndexOf("=") + 1)
+        e.Form.Controls("NumericComboBox2").Value = Lines(29).Substring(Lines(29).IndexOf("=") + 1)
+        e.Form.Controls("CheckBox2").Checked = Lines(30).Substring(Lines(30).IndexOf("=") + 1)
+        e.Form.Controls("CheckBox3").Checked = Lines(31).Substring(Lines(31).IndexOf("=") + 1)
+        e.Form.Controls("CheckBox4").Checked = Lines(32).Substring(Lines(32).IndexOf("=") + 1)
     End Sub
 
 
